@@ -1,0 +1,479 @@
+Option Explicit On
+Option Strict Off
+
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.GraphicsInterface
+Imports Autodesk.AutoCAD.Geometry
+Imports Autodesk.AutoCAD.Runtime
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.EditorInput
+
+Imports C3DDLL.C3DDLL
+Imports Autodesk.AECC.Interop.Roadway
+Imports Autodesk.AECC.Interop.UiLand
+Imports Autodesk.AECC.Interop.Land
+Imports Autodesk.AECC.Interop.UiRoadway
+
+Namespace C3DDLL
+''' <summary>
+''' Results pass between calls through module-level state. The chain runs ExtractDataPI, then
+''' ExtractDataPontosNotaveis, then organizaTodosPontos, then montaDadosFinais. The output is
+''' matrizDadosFinais, with linhaDadosFinais rows filled.
+''' </summary>
+Public Module DataExtractorHorizontalPorEstaca
+
+    Private g_oAlignDataArr2() As Object
+
+    Public matrizDadosFinais(,) As Object
+    Public linhaDadosFinais As Integer
+
+    Public inicioAlinhamentoEstaca As String
+    Public inicioAlinhamentoNorte As String
+    Public inicioAlinhamentoEste As String
+    Public inicioAlinhamentoInsere As String
+
+    Public fimAlinhamentoEstaca As String
+    Public fimAlinhamentoNorte As String
+    Public fimAlinhamentoEste As String
+    Public fimAlinhamentoInsere As String
+
+    Public controlePC As Integer
+    Public controlePT As Integer
+    Public controleTE As Integer
+    Public controleET As Integer
+    Public controleCE As Integer
+    Public controleEC As Integer
+    Public matrizTodosPontos(,) As Object
+    Public linhaTodosPontos As Integer
+
+    Public matrizPontosPI() As Object
+    Public linhaPontosPI As Integer
+
+
+    Public g_staInc As Double
+
+    Public Const nLengthValueIndex As Integer = 3
+    Public Const nDirectionIndex2 As Integer = 4
+
+    Public Const nLastIndex2 As Integer = 4
+
+    Public Const nStationIndex As Integer = 0
+    Public Const nNorthingIndex As Integer = 1
+    Public Const nEastingIndex As Integer = 2
+    Public Const nDirectionIndex As Integer = 3
+
+    Public Const nLastIndex As Integer = 3
+
+
+    ''' <summary>
+    ''' Coordinates are formatted with the alignment's ambient coordinate settings: unit, precision,
+    ''' rounding and sign.
+    ''' </summary>
+    Public Function FormatCoordSettings(ByVal dDis As Double) As String
+        Dim oCoordSettings As AeccSettingsCoordinate
+        oCoordSettings = g_oAeccDb.Settings.AlignmentSettings.AmbientSettings.CoordinateSettings
+        Dim sDis As String
+        sDis = Formata.FormatDistance(dDis, oCoordSettings.Unit.Value, oCoordSettings.Precision.Value _
+                                 , oCoordSettings.Rounding.Value, oCoordSettings.Sign.Value, True)
+        Return sDis
+    End Function
+
+    Public Function FormatDistSettings(ByVal dDis As Double) As String
+        Dim oCoordSettings As AeccSettingsDistance
+        oCoordSettings = g_oAeccDb.Settings.AlignmentSettings.AmbientSettings.DistanceSettings
+        Dim sDis As String
+        sDis = Formata.FormatDistance(dDis, oCoordSettings.Unit.Value, oCoordSettings.Precision.Value _
+                             , oCoordSettings.Rounding.Value, oCoordSettings.Sign.Value, True)
+        Return sDis
+    End Function
+
+    ''' <summary>
+    ''' Directions follow every ambient direction setting, including format, capitalization and
+    ''' bearing quadrant.
+    ''' </summary>
+    Public Function FormatDirSettings(ByVal dDirection As Double) As String
+        Dim oDirSettings As AeccSettingsDirection
+        oDirSettings = g_oAeccDb.Settings.AlignmentSettings.AmbientSettings.DirectionSettings
+        Dim sDir As String
+        sDir = Formata.FormatDirection(dDirection, oDirSettings.Unit.Value, oDirSettings.Precision.Value, oDirSettings.Rounding.Value _
+                      , oDirSettings.Format.Value, oDirSettings.Direction.Value, oDirSettings.Capitalization.Value _
+                      , oDirSettings.Sign.Value, oDirSettings.MeasurementType.Value, oDirSettings.BearingQuadrant.Value)
+        Return sDir
+    End Function
+
+    Public Sub ExtractDataPI(ByVal oAlignment As AeccAlignment, ByVal stationStart As Double, ByVal stationEnd As Double)
+        Dim oMatrixData(4) As Object
+
+        Dim idxStation As AeccAlignmentStations
+        idxStation = oAlignment.GetStations(AeccStationType.aeccGeometryPoint, 0.0, 0.0)
+
+        Dim oStationSetting As AeccSettingsStation
+        oStationSetting = g_oAeccDb.Settings.AlignmentSettings.AmbientSettings.StationSettings
+
+        ReDim g_oAlignDataArr2(idxStation.Count)
+
+        Dim navigate As Double
+        Dim status As AeccAlignmentReturnValue
+        Dim North, East, Elev As Double
+
+        navigate = oAlignment.StartingStation
+
+        status = oAlignment.PointLocationEx(navigate, 0.0, 0.0, East, North, Elev)
+        ' The start and end fields are set only when the point lies on the alignment. Otherwise
+        ' they keep whatever a previous run left in them.
+        If (status = AeccAlignmentReturnValue.aeccPointOnAlignment) Then
+            inicioAlinhamentoEstaca = CStr(oAlignment.StartingStation)
+            inicioAlinhamentoNorte = CStr(North)
+            inicioAlinhamentoEste = CStr(East)
+        End If
+
+        navigate = oAlignment.EndingStation
+        status = oAlignment.PointLocationEx(navigate, 0.0, 0.0, East, North, Elev)
+        If (status = AeccAlignmentReturnValue.aeccPointOnAlignment) Then
+            fimAlinhamentoEstaca = CStr(oAlignment.EndingStation)
+            fimAlinhamentoNorte = CStr(North)
+            fimAlinhamentoEste = CStr(East)
+        End If
+
+        ' There is one row per whole unit of alignment length, so length 1000.7 gives Int = 1000
+        ' and rows 0..1000. Regular stations and every geometry point from
+        ' ExtractDataPontosNotaveis share these rows.
+        ReDim matrizTodosPontos(Int(oAlignment.EndingStation - oAlignment.StartingStation), 5)
+        linhaTodosPontos = 0
+
+        ' The first station is the multiple of StationIndexIncrement at or below StartingStation +
+        ' 20. For example, start 0 with increment 20 gives 20 * Int(20 / 20) = 20, so the start
+        ' itself is skipped here and is added as its own row by montaDadosFinais.
+        For navigate = oAlignment.StationIndexIncrement * Int((oAlignment.StartingStation + 20) / oAlignment.StationIndexIncrement) To oAlignment.EndingStation Step oAlignment.StationIndexIncrement
+
+            ' Only regular stations inside the requested range are stored. Column 3 stays empty
+            ' for them, so they are printed without a tag.
+            If (navigate >= stationStart And navigate <= stationEnd) Then
+                status = oAlignment.PointLocationEx(navigate, 0.0, 0.0, East, North, Elev)
+                If (status = AeccAlignmentReturnValue.aeccPointOnAlignment) Then
+                    matrizTodosPontos(linhaTodosPontos, 0) = navigate
+                    matrizTodosPontos(linhaTodosPontos, 1) = North
+                    matrizTodosPontos(linhaTodosPontos, 2) = East
+                    matrizTodosPontos(linhaTodosPontos, 3) = ""
+                    linhaTodosPontos = linhaTodosPontos + 1
+                End If
+            End If
+
+        Next
+
+        ExtractDataPontosNotaveis(oAlignment, stationStart, stationEnd)
+    End Sub
+
+    ''' <summary>
+    ''' Only the two unit values mapped here give text. Any other unit returns an empty string.
+    ''' </summary>
+    Private Function GetUnitStr() As String
+
+        Dim tempuStr As String = ""
+        Dim tempAeccDistanceUnitType As Object
+
+        tempAeccDistanceUnitType = g_oAeccDb.Settings.DrawingSettings.AmbientSettings.DistanceSettings.Unit
+        If tempAeccDistanceUnitType = CType(3, AeccCoordinateUnitType) Then
+            tempuStr = "Feet"
+        ElseIf tempAeccDistanceUnitType = CType(1, AeccCoordinateUnitType) Then
+            tempuStr = "Meters"
+        End If
+
+        GetUnitStr = tempuStr
+
+    End Function
+
+    Public Sub ExtractDataPontosNotaveis(ByVal oAlignment As AeccAlignment, ByVal stationStart As Double, ByVal stationEnd As Double)
+
+        Dim oMatrixData(4) As Object
+
+        Dim idxStation As AeccAlignmentStations
+        idxStation = oAlignment.GetStations(AeccStationType.aeccGeometryPoint, 0.0, 0.0)
+
+        Dim oStationSetting As AeccSettingsStation
+        oStationSetting = g_oAeccDb.Settings.AlignmentSettings.AmbientSettings.StationSettings
+
+        ReDim g_oAlignDataArr2(idxStation.Count)
+
+        ' The counters are reset on every call because montaDadosFinais compares opening and
+        ' closing counts from this pass only.
+        controlePC = 0
+        controlePT = 0
+        controleTE = 0
+        controleET = 0
+        controleCE = 0
+        controleEC = 0
+
+        inicioAlinhamentoInsere = ""
+
+
+        ' Geometry points are appended in the order the alignment returns them, after the regular
+        ' stations. Unlike those stations, they are not filtered by stationStart and stationEnd.
+        ' Order is restored by organizaTodosPontos.
+        For Each oAlignmentStation As AeccAlignmentStation In idxStation
+
+
+            If oAlignmentStation.GeometryPointType = 262 Then
+                matrizTodosPontos(linhaTodosPontos, 0) = oAlignmentStation.Station
+                matrizTodosPontos(linhaTodosPontos, 1) = oAlignmentStation.Northing
+                matrizTodosPontos(linhaTodosPontos, 2) = oAlignmentStation.Easting
+                matrizTodosPontos(linhaTodosPontos, 3) = "PCC"
+                linhaTodosPontos = linhaTodosPontos + 1
+            End If
+
+            If oAlignmentStation.GeometryPointType = 263 Then
+                matrizTodosPontos(linhaTodosPontos, 0) = oAlignmentStation.Station
+                matrizTodosPontos(linhaTodosPontos, 1) = oAlignmentStation.Northing
+                matrizTodosPontos(linhaTodosPontos, 2) = oAlignmentStation.Easting
+                matrizTodosPontos(linhaTodosPontos, 3) = "PCR"
+                linhaTodosPontos = linhaTodosPontos + 1
+            End If
+
+            If oAlignmentStation.GeometryPointType = 261 Then
+                matrizTodosPontos(linhaTodosPontos, 0) = oAlignmentStation.Station
+                matrizTodosPontos(linhaTodosPontos, 1) = oAlignmentStation.Northing
+                matrizTodosPontos(linhaTodosPontos, 2) = oAlignmentStation.Easting
+                matrizTodosPontos(linhaTodosPontos, 3) = "PT"
+                linhaTodosPontos = linhaTodosPontos + 1
+                controlePT = controlePT + 1
+                Dim p As String = formataEstacaExibeHorizontalPorEstaca(oAlignment, oAlignmentStation.Station)
+
+                Dim t As String = oAlignment.GetStationStringWithEquations(oAlignmentStation.Station)
+
+
+                ' A PT counted before any PC means the curve was already open at the first row. If
+                ' the alignment start is lower, rounded to 3 decimals, the start row will carry
+                ' the PC tag. Otherwise row 0 is relabelled PC. This happens only on the first PT.
+                If controlePT > controlePC Then
+                    If controlePT = 1 Then
+                        If CDbl(Format(Convert.ToDouble(inicioAlinhamentoEstaca), "0.000")) < CDbl(Format(Convert.ToDouble(matrizTodosPontos(0, 0)), "0.000")) Then
+                            inicioAlinhamentoInsere = "PC"
+                        Else
+                            matrizTodosPontos(0, 3) = "PC"
+                        End If
+                        controlePC = controlePC + 1
+                    End If
+                End If
+
+            End If
+
+            If oAlignmentStation.GeometryPointType = 260 Then
+
+                matrizTodosPontos(linhaTodosPontos, 0) = oAlignmentStation.Station
+                matrizTodosPontos(linhaTodosPontos, 1) = oAlignmentStation.Northing
+                matrizTodosPontos(linhaTodosPontos, 2) = oAlignmentStation.Easting
+                matrizTodosPontos(linhaTodosPontos, 3) = "PC"
+                linhaTodosPontos = linhaTodosPontos + 1
+
+                controlePC = controlePC + 1
+                Dim p As String = formataEstacaExibeHorizontalPorEstaca(oAlignment, oAlignmentStation.Station)
+                Dim t As String = oAlignment.GetStationStringWithEquations(oAlignmentStation.Station)
+
+            End If
+
+            If oAlignmentStation.GeometryPointType = 264 Then
+                matrizTodosPontos(linhaTodosPontos, 0) = oAlignmentStation.Station
+                matrizTodosPontos(linhaTodosPontos, 1) = oAlignmentStation.Northing
+                matrizTodosPontos(linhaTodosPontos, 2) = oAlignmentStation.Easting
+                matrizTodosPontos(linhaTodosPontos, 3) = "TE"
+                linhaTodosPontos = linhaTodosPontos + 1
+                controleTE = controleTE + 1
+
+            End If
+
+            If oAlignmentStation.GeometryPointType = 265 Then
+                matrizTodosPontos(linhaTodosPontos, 0) = oAlignmentStation.Station
+                matrizTodosPontos(linhaTodosPontos, 1) = oAlignmentStation.Northing
+                matrizTodosPontos(linhaTodosPontos, 2) = oAlignmentStation.Easting
+                matrizTodosPontos(linhaTodosPontos, 3) = "ET"
+                linhaTodosPontos = linhaTodosPontos + 1
+                controleET = controleET + 1
+            End If
+
+            If oAlignmentStation.GeometryPointType = 272 Then
+                matrizTodosPontos(linhaTodosPontos, 0) = oAlignmentStation.Station
+                matrizTodosPontos(linhaTodosPontos, 1) = oAlignmentStation.Northing
+                matrizTodosPontos(linhaTodosPontos, 2) = oAlignmentStation.Easting
+                matrizTodosPontos(linhaTodosPontos, 3) = "CE"
+                linhaTodosPontos = linhaTodosPontos + 1
+                controleCE = controleCE + 1
+            End If
+
+            If oAlignmentStation.GeometryPointType = 273 Then
+                matrizTodosPontos(linhaTodosPontos, 0) = oAlignmentStation.Station
+                matrizTodosPontos(linhaTodosPontos, 1) = oAlignmentStation.Northing
+                matrizTodosPontos(linhaTodosPontos, 2) = oAlignmentStation.Easting
+                matrizTodosPontos(linhaTodosPontos, 3) = "EC"
+                linhaTodosPontos = linhaTodosPontos + 1
+                controleEC = controleEC + 1
+            End If
+
+            If oAlignmentStation.GeometryPointType = 277 Then
+                matrizTodosPontos(linhaTodosPontos, 0) = oAlignmentStation.Station
+                matrizTodosPontos(linhaTodosPontos, 1) = oAlignmentStation.Northing
+                matrizTodosPontos(linhaTodosPontos, 2) = oAlignmentStation.Easting
+                matrizTodosPontos(linhaTodosPontos, 3) = "PI"
+                linhaTodosPontos = linhaTodosPontos + 1
+            End If
+
+        Next
+
+        organizaTodosPontos(oAlignment, stationStart, stationEnd)
+
+    End Sub
+
+
+    ''' <summary>
+    ''' This is a bubble sort ascending by station. All four columns are swapped together so
+    ''' coordinates and tag stay with their station. The strict &gt; keeps rows with equal stations
+    ''' in insertion order. With fewer than two rows nothing is swapped.
+    ''' </summary>
+    Public Sub organizaTodosPontos(ByVal oAlignment As AeccAlignment, ByVal stationStart As Double, ByVal stationEnd As Double)
+        Dim D As Integer = linhaTodosPontos - 1
+        Dim E2 As Integer
+        Dim s, l As Integer
+        Dim x, x2 As Double
+        Dim strPontos, strPontos2, strPontos3, strPontos4 As String
+        For l = D To 1 Step -1
+            s = l - 1
+            For E2 = 0 To s
+                x = Convert.ToDouble(matrizTodosPontos(E2, 0)).ToString
+                x2 = Convert.ToDouble(matrizTodosPontos(E2 + 1, 0)).ToString
+
+                If x > x2 Then
+
+                    ' Armazena o conteúdo da primeira linha em um vetor temporario
+
+                    strPontos = matrizTodosPontos(E2, 0)
+                    strPontos2 = matrizTodosPontos(E2, 1)
+                    strPontos3 = matrizTodosPontos(E2, 2)
+                    strPontos4 = matrizTodosPontos(E2, 3)
+                    'Coloca o conteúdo da linha de baixo na linha de cima
+                    matrizTodosPontos(E2, 0) = matrizTodosPontos(E2 + 1, 0)
+                    matrizTodosPontos(E2, 1) = matrizTodosPontos(E2 + 1, 1)
+                    matrizTodosPontos(E2, 2) = matrizTodosPontos(E2 + 1, 2)
+                    matrizTodosPontos(E2, 3) = matrizTodosPontos(E2 + 1, 3)
+                    ' Coloca o conteúdo do vetor temporário (linha de cima) na linha de baixo
+                    matrizTodosPontos(E2 + 1, 0) = strPontos
+                    matrizTodosPontos(E2 + 1, 1) = strPontos2
+                    matrizTodosPontos(E2 + 1, 2) = strPontos3
+                    matrizTodosPontos(E2 + 1, 3) = strPontos4
+
+                End If
+            Next
+        Next
+
+        montaDadosFinais(oAlignment, stationStart, stationEnd)
+
+    End Sub
+
+    Public Sub montaDadosFinais(ByVal oAlignment As AeccAlignment, ByVal stationStart As Double, ByVal stationEnd As Double)
+
+        Dim F As Integer = 0
+        ' The final table allows 300 rows beyond the number of collected points. Columns 0, 1 and
+        ' 2 hold the label, northing and easting.
+        ReDim matrizDadosFinais(linhaTodosPontos + 300, 5)
+        linhaDadosFinais = 0
+        Dim H As Integer = 0
+        Dim inserePC As String = ""
+        Dim loop1 As Integer = 0
+
+        ' Later checks override earlier ones, so CE wins over TE, and TE wins over PC. A
+        ' start-side count lower than its end-side count means a curve or spiral was already open
+        ' at the first row.
+        If controlePC < controlePT Then
+            inserePC = "PC"
+        End If
+        If controleTE < controleET Then
+            inserePC = "TE"
+        End If
+        If controleCE < controleEC Then
+            inserePC = "CE"
+        End If
+
+        Dim iniciaPorPC As Boolean = True
+        ' When iniciaPorPC is False, PI rows are dropped until a PT or ET row closes the open
+        ' curve. PI rows are therefore written only on tangents.
+        If inserePC = "PC" Or inserePC = "TE" Or inicioAlinhamentoInsere = "PC" Or inicioAlinhamentoInsere = "TE" Then
+            iniciaPorPC = False
+        End If
+
+        ' The alignment start gets its own first row only when it lies below the first sorted
+        ' station at 3 decimals. Its suffix is inicioAlinhamentoInsere, which is either empty or
+        ' PC.
+        If CDbl(Format(Convert.ToDouble(inicioAlinhamentoEstaca), "0.000")) < CDbl(Format(CDbl(matrizTodosPontos(0, 0)), "0.000")) Then
+            matrizDadosFinais(0, 0) = formataEstacaExibeHorizontalPorEstaca(oAlignment, Val(inicioAlinhamentoEstaca)).Replace(rplDe, rplPara) & " " & inicioAlinhamentoInsere
+            matrizDadosFinais(0, 1) = Convert.ToDouble(inicioAlinhamentoNorte)
+            matrizDadosFinais(0, 2) = Convert.ToDouble(inicioAlinhamentoEste)
+            linhaDadosFinais = linhaDadosFinais + 1
+        End If
+
+        loop1 = 0
+        ' linhaTodosPontos is one past the last filled row, and the loop below includes its upper
+        ' bound. When the checked row is empty, the count is reduced by one first.
+        If matrizTodosPontos((linhaTodosPontos) - linhaDadosFinais, 0) = Nothing Then
+            linhaTodosPontos = linhaTodosPontos - 1
+        End If
+
+        F = linhaDadosFinais
+        ' loop1 reads matrizTodosPontos and F writes matrizDadosFinais. A skipped PI advances
+        ' loop1 only, so F can fall behind loop1.
+        For H = linhaDadosFinais To linhaTodosPontos
+            If matrizTodosPontos(loop1, 3) = "PC" Or matrizTodosPontos(loop1, 3) = "TE" Then
+                iniciaPorPC = False
+            ElseIf matrizTodosPontos(loop1, 3) = "PT" Or matrizTodosPontos(loop1, 3) = "ET" Then
+                iniciaPorPC = True
+            End If
+
+            ' Each label is the formatted station, with rplDe replaced by rplPara, followed by a
+            ' space and the tag. Regular station rows have an empty tag and so end with a trailing
+            ' space.
+            If matrizTodosPontos(loop1, 3) = "PI" And iniciaPorPC Then
+                matrizDadosFinais(F, 0) = formataEstacaExibeHorizontalPorEstaca(oAlignment, Val(matrizTodosPontos(loop1, 0))).Replace(rplDe, rplPara) & " " & matrizTodosPontos(loop1, 3).Replace(rplDe, rplPara)
+                matrizDadosFinais(F, 1) = CDbl(matrizTodosPontos(loop1, 1))
+                matrizDadosFinais(F, 2) = CDbl(matrizTodosPontos(loop1, 2))
+                linhaDadosFinais = linhaDadosFinais + 1
+                loop1 = loop1 + 1
+                F = F + 1
+            ElseIf (matrizTodosPontos(loop1, 3) <> "PI") Then
+                matrizDadosFinais(F, 0) = formataEstacaExibeHorizontalPorEstaca(oAlignment, Val(matrizTodosPontos(loop1, 0))).Replace(rplDe, rplPara) & " " & matrizTodosPontos(loop1, 3).Replace(rplDe, rplPara)
+                matrizDadosFinais(F, 1) = CDbl(matrizTodosPontos(loop1, 1))
+                matrizDadosFinais(F, 2) = CDbl(matrizTodosPontos(loop1, 2))
+                linhaDadosFinais = linhaDadosFinais + 1
+                loop1 = loop1 + 1
+                F = F + 1
+            ElseIf matrizTodosPontos(loop1, 3) = "PI" And iniciaPorPC = False Then
+                loop1 = loop1 + 1
+            End If
+
+
+        Next
+
+        inserePC = ""
+        ' The end suffix works the same way in reverse. More PCs than PTs means a curve is still
+        ' open at the end, so the end row is tagged PT. ET overrides PT, and EC overrides both.
+        If controlePC > controlePT Then
+            inserePC = "PT"
+        End If
+        If controleTE > controleET Then
+            inserePC = "ET"
+        End If
+        If controleCE > controleEC Then
+            inserePC = "EC"
+        End If
+
+        If inserePC = "PT" Or inserePC = "ET" Then
+            iniciaPorPC = True
+        End If
+        ' The end row is written at F, the first unused row of the final table.
+        If fimAlinhamentoEstaca > matrizTodosPontos(F, 0) Then
+            matrizDadosFinais(F, 0) = formataEstacaExibeHorizontalPorEstaca(oAlignment, Val(fimAlinhamentoEstaca)).Replace(rplDe, rplPara) & " " & inserePC
+            matrizDadosFinais(F, 1) = Convert.ToDouble(fimAlinhamentoNorte)
+            matrizDadosFinais(F, 2) = Convert.ToDouble(fimAlinhamentoEste)
+            linhaDadosFinais = linhaDadosFinais + 1
+        End If
+
+    End Sub
+
+End Module
+End Namespace
