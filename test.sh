@@ -6,7 +6,7 @@ export MONO_IOMAP=all
 dotnet build build.proj -nologo -v:q -clp:ErrorsOnly || { echo "0 passed, 1 failed"; exit 1; }
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
 passed=0; failed=0; status=0
-for dll in tests/*/bin/*Tests.dll; do
+for dll in tests/*/bin/*/*Tests.dll; do
   [ -f "$dll" ] || continue
   xml="$(dirname "$dll")/results.xml"; rm -f "$xml"
   xvfb-run -a mono "$runner" "$dll" -noshadow -parallel none -xml "$xml" || status=1
