@@ -88,6 +88,24 @@ Public Class DLLC3DDLLCommands
     ''' </summary>
     Private Shared Function RegValue(ByVal Hive As Microsoft.Win32.RegistryHive, ByVal Key As String, ByVal ValueName As String, Optional ByRef ErrInfo As String = "") As String
 
+        Try
+            Using oKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.RegistryKey.OpenBaseKey(Hive, Microsoft.Win32.RegistryView.Default).OpenSubKey(Key)
+                If oKey Is Nothing Then
+                    ErrInfo = "Chave de registro não encontrada: " & Key
+                    Return ""
+                End If
+                Dim oValue As Object = oKey.GetValue(ValueName)
+                If oValue Is Nothing Then
+                    ErrInfo = "Valor de registro não encontrado: " & Key & "\" & ValueName
+                    Return ""
+                End If
+                Return oValue.ToString
+            End Using
+        Catch ex As Exception
+            ErrInfo = ex.Message
+            Return ""
+        End Try
+
     End Function
 
     ''' <summary>
