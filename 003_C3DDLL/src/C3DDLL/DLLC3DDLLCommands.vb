@@ -376,6 +376,9 @@ Public Class DLLC3DDLLCommands
             ' InitCivil3D call.
             g_oAeccDoc = g_oCivilApp.ActiveDocument
             g_oAeccDb = CType(g_oCivilApp.ActiveDocument, Autodesk.AutoCAD.Interop.IAcadDocument).Database
+            ' The corridors of the Nota de Serviço dialog come from the roadway document.
+            g_oCivilRoadwayApp = mRoadApp
+            g_oRoadwayDocument = g_oCivilRoadwayApp.ActiveDocument
 
             InitCivil3D = True
 
@@ -442,6 +445,32 @@ Public Class DLLC3DDLLCommands
 
         If InitCivil3D() Then
             Autodesk.AutoCAD.ApplicationServices.Application.ShowModalDialog(New frmVerticalporEstaca)
+        Else
+            MsgBox("Erro ao iniciar DLL")
+        End If
+
+    End Sub
+
+    ''' <summary>
+    ''' Nota de Serviço drawing sheets: the shared dialog with the title-block fields.
+    ''' </summary>
+    Public Shared Sub executarNS()
+
+        If InitCivil3D() Then
+            Autodesk.AutoCAD.ApplicationServices.Application.ShowModalDialog(New frmNotaDeServico(True))
+        Else
+            MsgBox("Erro ao iniciar DLL")
+        End If
+
+    End Sub
+
+    ''' <summary>
+    ''' Nota de Serviço-Tabela: the shared dialog writing the Excel table.
+    ''' </summary>
+    Public Shared Sub executarNSCanal()
+
+        If InitCivil3D() Then
+            Autodesk.AutoCAD.ApplicationServices.Application.ShowModalDialog(New frmNotaDeServico(False))
         Else
             MsgBox("Erro ao iniciar DLL")
         End If

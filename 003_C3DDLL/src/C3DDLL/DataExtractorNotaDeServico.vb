@@ -201,7 +201,7 @@ Public Module DataExtractorNotaDeServico
         Dim oAcadDocument As Object = acApp.AcadApplication.ActiveDocument
 
         Dim oAcadApplication As Autodesk.AECC.Interop.UiLand.AeccApplication
-        oAcadApplication = DLLC3DDLLCommands.oApp.GetInterfaceObject("AeccXUiLand.AeccApplication.6.0")
+        oAcadApplication = DLLC3DDLLCommands.oApp.GetInterfaceObject("AeccXUiLand.AeccApplication.13.2")
 
         Dim oAeccDocument As Autodesk.AECC.Interop.UiLand.AeccDocument
         oAeccDocument = oAcadApplication.ActiveDocument
