@@ -1326,8 +1326,12 @@ Public Module DataExtractorAlinhamentoHorizontal
                     tabela.azimuteFinal = parcela.Arc.EndDirection
                     tabela.ac = parcela.Arc.Delta
                     ' For this group the circInicial fields span the group start to the arc start,
-                    ' and the circFinal fields span the arc end to the group end. norteInicial and
-                    ' the other plain start and end fields stay 0.
+                    ' and the circFinal fields span the arc end to the group end; the plain start
+                    ' and end fields, which the TS and SC rows print, hold the group's ends.
+                    tabela.norteInicial = parcela.StartNorthing
+                    tabela.esteInicial = parcela.StartEasting
+                    tabela.norteFinal = parcela.EndNorthing
+                    tabela.esteFinal = parcela.EndEasting
                     tabela.circInicialNorteInicial = parcela.StartNorthing
                     tabela.circInicialNorteFinal = parcela.Arc.StartNorthing
                     tabela.circInicialEsteInicial = parcela.StartEasting

@@ -892,12 +892,12 @@ Public Module ReportWriter
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 5), xlWorkSheet.Cells(lastrow, 5))
-                        .FormulaR1C1 = dado.circInicialNorteInicial.ToString
+                        .FormulaR1C1 = dado.norteInicial.ToString
                         .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 6), xlWorkSheet.Cells(lastrow, 6))
-                        .FormulaR1C1 = dado.circInicialEsteInicial.ToString
+                        .FormulaR1C1 = dado.esteInicial.ToString
                         .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
@@ -954,12 +954,12 @@ Public Module ReportWriter
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 5), xlWorkSheet.Cells(lastrow, 5))
-                        .FormulaR1C1 = dado.circFinalNorteFinal.ToString
+                        .FormulaR1C1 = dado.norteFinal.ToString
                         .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 6), xlWorkSheet.Cells(lastrow, 6))
-                        .FormulaR1C1 = dado.circFinalEsteFinal.ToString
+                        .FormulaR1C1 = dado.esteFinal.ToString
                         .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
@@ -1328,12 +1328,12 @@ Public Module ReportWriter
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 5), xlWorkSheet.Cells(lastrow, 5))
-                        .FormulaR1C1 = dado.circFinalNorteFinal.ToString
+                        .FormulaR1C1 = dado.circInicialNorteFinal.ToString
                         .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 6), xlWorkSheet.Cells(lastrow, 6))
-                        .FormulaR1C1 = dado.circFinalEsteFinal.ToString
+                        .FormulaR1C1 = dado.circInicialEsteFinal.ToString
                         .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With

@@ -333,9 +333,9 @@ Module Util
             End If
         Next
         If (continuar) Then
-            ' The length tamanho - a drops the last character, which is the closing brace left
-            ' from the ListViewSubItem text.
-            parte2 = Mid(valor, a, tamanho - a)
+            ' Takes the rest of the text; a closing brace left from ListViewSubItem text is where
+            ' Val stops.
+            parte2 = Mid(valor, a)
         End If
         ' Val reads only "." as a decimal point and stops at the first character it cannot parse.
         ' Without a "+", parte2 stays empty, which counts as 0.
