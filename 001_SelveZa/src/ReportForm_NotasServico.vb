@@ -185,6 +185,41 @@ ExitTag:
         Return (oCorridorInfo.mBaselines.Count > 0)
     End Function
 
+    Private Function buildBaselineInfo(ByRef oBaseline As IAeccBaseline, ByRef oBaselineInfo As CBaseline, ByRef samplelineGroupCount As Integer, ByRef samplelineCount As Integer, ByRef linkCodesGroupCount As Integer) As Boolean
+        oBaselineInfo.mObject = oBaseline
+
+        oBaselineInfo.mSampleLineGroups.Clear()
+        samplelineGroupCount = oBaseline.Alignment.SampleLineGroups.Count
+
+        Dim oSampleLineGroup As AeccSampleLineGroup
+        For Each oSampleLineGroup In oBaseline.Alignment.SampleLineGroups
+            ' Groups are keyed by name. A second group of the same name is ignored.
+            If Not oBaselineInfo.mSampleLineGroups.ContainsKey(oSampleLineGroup.Name) Then
+                Dim oSampleLineGroupInfo As New CSampleLineGroup
+                oSampleLineGroupInfo.mObject = oSampleLineGroup
+                oBaselineInfo.mSampleLineGroups.Add(oSampleLineGroup.Name, oSampleLineGroupInfo)
+
+                samplelineCount += oSampleLineGroup.SampleLines.Count
+            End If
+        Next
+
+        ' Every link code of the corridor. FilterLinkCode drops those no sample line reaches when
+        ' the baseline is first shown.
+        oBaselineInfo.mLinkCodesGroups.Clear()
+        oBaselineInfo.mIsLinkCodesFilterred = False
+        Dim sCodeName As String
+        For Each sCodeName In oBaseline.Corridor.GetLinkCodes()
+            If Not oBaselineInfo.mLinkCodesGroups.ContainsKey(sCodeName) Then
+                Dim oLinkCodes As New CLinkCodes
+                oLinkCodes.mCodeName = sCodeName
+                oBaselineInfo.mLinkCodesGroups.Add(sCodeName, oLinkCodes)
+            End If
+        Next
+        linkCodesGroupCount = oBaselineInfo.mLinkCodesGroups.Count
+
+        Return (oBaselineInfo.mSampleLineGroups.Count > 0)
+    End Function
+
     Private Sub Button_Delete_Click() Handles Button_Delete.click
         If ListView_Corridors.SelectedItems.Count >= 1 Then
             Dim oListItem As ListViewItem
