@@ -11,6 +11,16 @@ Namespace Scripting
             End Get
         End Property
 
+        Public Sub Add(ByVal Key As Object, ByVal Item As Object)
+            items.Add(Key, Item)
+        End Sub
+
+        Default Public ReadOnly Property Item(ByVal Key As Object) As Object
+            Get
+                Return items(Key)
+            End Get
+        End Property
+
         ''' <summary>The keys as a zero-based array, in the order they were added.</summary>
         Public Function Keys() As Object()
             Dim result(items.Count - 1) As Object
