@@ -144,7 +144,7 @@ Namespace Autodesk.AutoCAD.ApplicationServices
                     .Alignment = al}
                 For Each v As XElement In p.Elements("PVI")
                     Dim len As Double = If(v.Attribute("curve") Is Nothing, 0, Num(v, "curve"))
-                    Dim pvi As AeccProfilePVI = If(len > 0, New AeccProfileCurvePVI(Num(v, "station"), Num(v, "elevation"), len), New AeccProfilePVI(Num(v, "station"), Num(v, "elevation"), 0))
+                    Dim pvi As AeccProfilePVI = If(len > 0, New AeccProfilePVICurve(Num(v, "station"), Num(v, "elevation"), len), New AeccProfilePVI(Num(v, "station"), Num(v, "elevation"), 0))
                     pvi.Profile = pr
                     pvi.Index = pr.PVIList.Count
                     pr.PVIList.Add(pvi)

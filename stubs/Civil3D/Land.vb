@@ -56,8 +56,9 @@ Namespace Autodesk.AECC.Interop.Land
     End Enum
 
     Public Enum AeccSignType
-        aeccSignNegativeOnly = 0
-        aeccSignAlwaysPlus = 1
+        aeccSignNegative = 1
+        aeccSignPositiveNegative = 2
+        aeccSignBracketNegative = 3
     End Enum
 
     Public Enum AeccDirectionType
@@ -68,18 +69,23 @@ Namespace Autodesk.AECC.Interop.Land
 
     Public Enum AeccCapitalizationType
         aeccCapitalizationPreserve = 0
-        aeccCapitalizationUpper = 1
-        aeccCapitalizationLower = 2
+        aeccCapitalizationUpperCase = 1
+        aeccCapitalizationLowerCase = 2
     End Enum
 
-    Public Enum AeccDirectionMeasurementType
-        aeccDirectionMeasurementAngle = 0
-        aeccDirectionMeasurementDirection = 1
+    Public Enum AeccMeasurementType
+        aeccMeasurementAngle = 0
+        aeccMeasurementDirection = 1
     End Enum
 
     Public Enum AeccBearingQuadrantType
         aeccBearingQuadrantNumeric = 0
         aeccBearingQuadrantLetters = 1
+    End Enum
+
+    Public Enum AeccGradeSlopeFormatType
+        aeccGradeSlopeFormatPercent = 1
+        aeccGradeSlopeFormatDecimal = 2
     End Enum
 
     ' ---------------------------------------------------------------- document and database
@@ -509,6 +515,16 @@ Namespace Autodesk.AECC.Interop.Land
         End Property
     End Class
 
+    ' Declared by the alignment dialogs, not used.
+    Public Class AeccHorizontalBase
+    End Class
+    Public Class AeccHorizontalBaseLine
+    End Class
+    Public Class AeccVerticalBase
+    End Class
+    Public Class AeccVerticalBaseLine
+    End Class
+
     ' ---------------------------------------------------------------- profiles
 
     Public Class AeccProfiles
@@ -573,7 +589,7 @@ Namespace Autodesk.AECC.Interop.Land
         End Sub
     End Class
 
-    ''' <summary>A PVI; a PVI with a vertical curve is an AeccProfileCurvePVI.</summary>
+    ''' <summary>A PVI; a PVI with a vertical curve is an AeccProfilePVICurve.</summary>
     Partial Public Class AeccProfilePVI
         Friend Profile As AeccProfile
         Friend Index As Integer
@@ -605,7 +621,7 @@ Namespace Autodesk.AECC.Interop.Land
         End Property
     End Class
 
-    Partial Public Class AeccProfileCurvePVI
+    Partial Public Class AeccProfilePVICurve
         Inherits AeccProfilePVI
         Friend Sub New(ByVal station As Double, ByVal elevation As Double, ByVal curveLength As Double)
             MyBase.New(station, elevation, curveLength)
@@ -616,7 +632,7 @@ Namespace Autodesk.AECC.Interop.Land
                 Return CurveLength
             End Get
         End Property
-        Public ReadOnly Property StartStation As Double
+        Public ReadOnly Property BeginStation As Double
             Get
                 Return Station - CurveLength / 2
             End Get
@@ -626,9 +642,9 @@ Namespace Autodesk.AECC.Interop.Land
                 Return Station + CurveLength / 2
             End Get
         End Property
-        Public ReadOnly Property StartElevation As Double
+        Public ReadOnly Property BeginElevation As Double
             Get
-                Return Profile.ElevationAt(StartStation)
+                Return Profile.ElevationAt(BeginStation)
             End Get
         End Property
         Public ReadOnly Property EndElevation As Double

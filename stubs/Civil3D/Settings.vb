@@ -161,9 +161,9 @@ Namespace Autodesk.AECC.Interop.Land
         Friend Sub New(ByVal f As AeccSettingsFeature, ByVal kind As String)
             MyBase.New(f, kind)
         End Sub
-        Public ReadOnly Property Format As AeccSettingsProperty(Of Integer)
+        Public ReadOnly Property Format As AeccSettingsProperty(Of AeccGradeSlopeFormatType)
             Get
-                Return New AeccSettingsProperty(Of Integer)(F, Kind, "format")
+                Return New AeccSettingsProperty(Of AeccGradeSlopeFormatType)(F, Kind, "format")
             End Get
         End Property
     End Class
@@ -200,9 +200,9 @@ Namespace Autodesk.AECC.Interop.Land
                 Return New AeccSettingsProperty(Of AeccCapitalizationType)(F, Kind, "capitalization")
             End Get
         End Property
-        Public ReadOnly Property MeasurementType As AeccSettingsProperty(Of AeccDirectionMeasurementType)
+        Public ReadOnly Property MeasurementType As AeccSettingsProperty(Of AeccMeasurementType)
             Get
-                Return New AeccSettingsProperty(Of AeccDirectionMeasurementType)(F, Kind, "measurementType")
+                Return New AeccSettingsProperty(Of AeccMeasurementType)(F, Kind, "measurementType")
             End Get
         End Property
         Public ReadOnly Property BearingQuadrant As AeccSettingsProperty(Of AeccBearingQuadrantType)

@@ -10,6 +10,8 @@ Imports System.Globalization
 Imports System.Runtime.InteropServices
 Imports System.Runtime.InteropServices.Marshal
 Imports System.Windows.Forms
+' Runtime has an Exception of its own; the Catch clauses here mean System's.
+Imports Exception = System.Exception
 
 
 ''  Civil3D Object Enablers Interop
@@ -18,7 +20,7 @@ Imports Autodesk.AECC.Interop.Land
 Imports Autodesk.AECC.Interop.UiRoadway
 
 ' This line is not mandatory, but improves loading performances
-<Assembly: CommandClass(GetType(C3DDLL.C3DDLL.DLLC3DDLLCommands))> 
+<Assembly: CommandClass(GetType(Global.C3DDLL.C3DDLL.DLLC3DDLLCommands))> 
 
 Namespace C3DDLL
 ' The class in this file provides the code for the new C3DDLL commands.
