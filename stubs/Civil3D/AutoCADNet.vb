@@ -110,7 +110,9 @@ Namespace Autodesk.AutoCAD.ApplicationServices
         ''' <summary>What the tools added to the drawing since it was opened, one line each.</summary>
         Public ReadOnly Property Added As List(Of String)
             Get
-                Return Drawing.Added
+                Dim l As New List(Of String)(Drawing.Added)
+                If Drawing.ComDocument IsNot Nothing Then l.AddRange(Drawing.ComDocument.Listing())
+                Return l
             End Get
         End Property
     End Class

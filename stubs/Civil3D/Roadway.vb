@@ -1,8 +1,9 @@
 ' Stand-in for Civil 3D's roadway COM API (Autodesk.AECC.Interop.UiRoadway, .Roadway): the roadway
 ' application and document, the roadway database, corridors, baselines and applied assemblies.
-' Members calling Pending() are filled in with the Nota de Serviço jobs (helper ns).
+' Corridors are read from the drawing file; applied assemblies are computed (RoadwayModel.vb).
 Imports System.Collections
 Imports System.Runtime.InteropServices
+Imports System.Xml.Linq
 Imports Autodesk.AutoCAD.ApplicationServices
 Imports Autodesk.AECC.Interop.Land
 
@@ -32,7 +33,7 @@ Namespace Autodesk.AECC.Interop.UiRoadway
 
         Public Overridable ReadOnly Property Corridors As Autodesk.AECC.Interop.Roadway.AeccCorridors
             Get
-                Throw Autodesk.AECC.Interop.Roadway.Pending()
+                Return New Autodesk.AECC.Interop.Roadway.AeccCorridors With {.Items = Drawing.Corridors}
             End Get
         End Property
     End Class
@@ -40,13 +41,6 @@ Namespace Autodesk.AECC.Interop.UiRoadway
 End Namespace
 
 Namespace Autodesk.AECC.Interop.Roadway
-
-    Friend Module PendingRoadway
-        ''' <summary>For roadway members of the Nota de Serviço jobs not written yet.</summary>
-        Public Function Pending() As Exception
-            Return New NotImplementedException("corridors, baselines and applied assemblies: filled in with the Nota de Serviço jobs")
-        End Function
-    End Module
 
     Partial Public Class AeccRoadwayDatabase
         Inherits AeccDatabase
@@ -57,95 +51,127 @@ Namespace Autodesk.AECC.Interop.Roadway
 
     Partial Public Class AeccCorridors
         Implements IEnumerable
+        Friend Items As List(Of AeccCorridor)
         Public ReadOnly Property Count As Integer
             Get
-                Throw Pending()
+                Return Items.Count
             End Get
         End Property
         Default Public ReadOnly Property Item(ByVal index As Object) As AeccCorridor
             Get
-                Throw Pending()
+                If TypeOf index Is String Then Return Items.Find(Function(c) c.Name = CStr(index))
+                Return Items(CInt(index))
             End Get
         End Property
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Throw Pending()
+            Return Items.GetEnumerator()
         End Function
     End Class
 
     Partial Public Class AeccCorridor
         Public Property Name As String
         Public Property Description As String = ""
+        Friend ReadOnly BaselineList As New List(Of AeccBaseline)
         Public Overridable ReadOnly Property Baselines As AeccBaselines
             Get
-                Throw Pending()
+                Return New AeccBaselines With {.Items = BaselineList}
             End Get
         End Property
+        ''' <summary>The codes of the links of the corridor's assemblies, in the order they first occur.</summary>
         Public Overridable Function GetLinkCodes() As String()
-            Throw Pending()
+            Dim codes As New List(Of String)
+            For Each b As AeccBaseline In BaselineList
+                For Each l As XElement In b.Assembly.Links
+                    For Each c As String In Split(CStr(l.Attribute("codes")), ",")
+                        If Not codes.Contains(c) Then codes.Add(c)
+                    Next
+                Next
+            Next
+            Return codes.ToArray()
         End Function
     End Class
 
     Partial Public Class AeccBaselines
         Implements IEnumerable
+        Friend Items As List(Of AeccBaseline)
         Public ReadOnly Property Count As Integer
             Get
-                Throw Pending()
+                Return Items.Count
             End Get
         End Property
         Default Public ReadOnly Property Item(ByVal index As Object) As AeccBaseline
             Get
-                Throw Pending()
+                Return Items(CInt(index))
             End Get
         End Property
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Throw Pending()
+            Return Items.GetEnumerator()
         End Function
     End Class
 
     Partial Public Class AeccBaseline
         Public Property Alignment As AeccAlignment
         Public Property Profile As AeccProfile
+        Friend Assembly As AssemblyDefinition
+        ''' <summary>The baseline's assembly applied at the station, against the ground there.</summary>
         Public Overridable Function AppliedAssembly(ByVal Station As Double) As AeccAppliedAssembly
-            Throw Pending()
+            Dim links As List(Of AppliedLink) = Assembly.Apply(Profile.ElevationAt(Station), Alignment.Drawing.GroundAt(Alignment, Station))
+            Return New AeccAppliedAssembly With {.Station = Station, .Links = links}
         End Function
     End Class
 
     Partial Public Class AeccAppliedAssembly
+        Friend Station As Double
+        Friend Links As List(Of AppliedLink)
         Public Overridable Function GetLinksByCode(ByVal Code As String) As AeccCalculatedLinks
-            Throw Pending()
+            Dim l As New AeccCalculatedLinks
+            For Each a As AppliedLink In Links
+                If Array.IndexOf(a.Codes, Code) >= 0 Then l.Items.Add(New AeccCalculatedLink With {.Station = Station, .Link = a})
+            Next
+            Return l
         End Function
     End Class
 
     Partial Public Class AeccCalculatedLinks
         Implements IEnumerable
+        Friend ReadOnly Items As New List(Of AeccCalculatedLink)
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Throw Pending()
+            Return Items.GetEnumerator()
         End Function
     End Class
 
     Partial Public Class AeccCalculatedLink
+        Friend Station As Double
+        Friend Link As AppliedLink
+        ''' <summary>The link's start and end points.</summary>
         Public Overridable ReadOnly Property CalculatedPoints As AeccCalculatedPoints
             Get
-                Throw Pending()
+                Dim p As New AeccCalculatedPoints
+                p.Items.Add(New AeccCalculatedPoint With {.Station = Station, .Point = Link.StartPoint})
+                p.Items.Add(New AeccCalculatedPoint With {.Station = Station, .Point = Link.EndPoint})
+                Return p
             End Get
         End Property
     End Class
 
     Partial Public Class AeccCalculatedPoints
         Implements IEnumerable
+        Friend ReadOnly Items As New List(Of AeccCalculatedPoint)
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Throw Pending()
+            Return Items.GetEnumerator()
         End Function
     End Class
 
     Partial Public Class AeccCalculatedPoint
+        Friend Station As Double
+        Friend Point As AppliedPoint
         ''' <summary>Station, offset and elevation relative to the baseline.</summary>
         Public Overridable Function GetStationOffsetElevationToBaseline() As Object
-            Throw Pending()
+            Return New Double() {Station, Point.Offset, Point.Elevation}
         End Function
         Public Overridable ReadOnly Property CorridorCodes As List(Of String)
             Get
-                Throw Pending()
+                Return New List(Of String)(Point.Codes)
             End Get
         End Property
     End Class
