@@ -1017,12 +1017,15 @@ Public Module DataExtractorAlinhamentoHorizontal
                 dadosfinais(linha, 9) = Util.formataEstacaExibeAlinhHorizontal(oAlignment, Val(matrizTodasEstruturas(linhaElemento, 0))).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara)
                 dadosfinaisRowSpan(linha, 9) = 2
                 If (Not matrizTodasEstruturas(linhaElemento, 6) Is Nothing) Or (Not matrizTodasEstruturas(linhaElemento, 9) Is Nothing) Then
-                    ' Rows holding an EC or CE read columns 1 and 2 in reverse, so the Y row takes
-                    ' column 2. The TE branch stores easting in column 1 and northing in column 2.
-                    ' Change these two places together or start coordinates land on the wrong
+                    ' Rows holding an EC start at a TE and read columns 1 and 2 in reverse, so the
+                    ' Y row takes column 2. The TE branch stores easting in column 1 and northing
+                    ' in column 2. A row with a CE but no EC starts at a PC and keeps the order set
+                    ' above. Change these places together or start coordinates land on the wrong
                     ' rows.
+                    If Not matrizTodasEstruturas(linhaElemento, 6) Is Nothing Then
                     dadosfinais(linha, 5) = CDbl(matrizTodasEstruturas(linhaElemento, 2))
                     dadosfinais(linha + 1, 5) = CDbl(matrizTodasEstruturas(linhaElemento, 1))
+                    End If
 
                     dadosfinais(linha, 6) = CDbl(matrizTodasEstruturas(linhaElemento, 7))
                     dadosfinais(linha + 1, 6) = CDbl(matrizTodasEstruturas(linhaElemento, 8))

@@ -173,7 +173,7 @@ Public Module ReportWriter
             Dim caminho As String = System.Reflection.Assembly.GetExecutingAssembly.Location
             ' Keeps the assembly's folder; "/logotipo.jpg" is appended with a forward slash, which
             ' Windows file APIs accept like "\".
-            caminho = caminho.Substring(0, caminho.LastIndexOf("\"))
+            caminho = caminho.Substring(0, caminho.LastIndexOf(IO.Path.DirectorySeparatorChar))
             Dim logoPicExists As String = caminho & "/logotipo.jpg"
             If File.Exists(logoPicExists) Then
                 Dim shapes As Excel.Pictures
