@@ -16,10 +16,13 @@ Namespace Autodesk.AECC.Interop.Land
 
     Public Enum AeccStationType
         aeccGeometryPoint = 0
+        aeccEquation = 1
+        aeccStationTypeAll = 2
     End Enum
 
     Public Enum AeccAlignmentReturnValue
         aeccPointOnAlignment = 0
+        eOk = 0
         aeccPointNotOnAlignment = 1
     End Enum
 
@@ -28,12 +31,18 @@ Namespace Autodesk.AECC.Interop.Land
         aeccProfileExistingGround = 1
         aeccProfileFinishedGrade = 2
         aeccProfileProfFG = 2
+        aeccProfileSurfaceExisting = 1
+        aeccProfileFG = 2
+        aeccProfileTypeExistingGround = 1
+        aeccProfileTypeFinishedGrade = 2
     End Enum
 
     ''' <summary>Length units of the distance, coordinate and elevation settings.</summary>
     Public Enum AeccCoordinateUnitType
         aeccCoordinateUnitMeter = 1
         aeccCoordinateUnitFoot = 3
+        aeccDistUnitTypeMeters = 1
+        aeccDistUnitTypeFeet = 3
     End Enum
 
     Public Enum AeccAngleUnitType
