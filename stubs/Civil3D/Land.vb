@@ -18,6 +18,7 @@ Namespace Autodesk.AECC.Interop.Land
         aeccGeometryPoint = 0
         aeccEquation = 1
         aeccStationTypeAll = 2
+        aeccStationCurrent = 3
     End Enum
 
     Public Enum AeccAlignmentReturnValue
