@@ -560,7 +560,7 @@ Class NSTabela_ExtractData
         Try
             Dim last2PD As Slope_PointData = Nothing
 
-            Using pdvalues As Generic.SortedDictionary(Of Double, Slope_PointData).ValueCollection.Enumerator = datas.Values.GetEnumerator()
+            Using pdvalues As IEnumerator(Of Slope_PointData) = datas.Values.GetEnumerator()
 
                 Do While pdvalues.MoveNext()
                     Dim pd As Slope_PointData = pdvalues.Current
@@ -594,7 +594,7 @@ Class NSTabela_ExtractData
             Dim last2PD As Slope_PointData = Nothing
             Dim lastPD As Slope_PointData = Nothing
 
-            Using pdvalues As Generic.SortedDictionary(Of Double, Slope_PointData).ValueCollection.Enumerator = datas.Values.GetEnumerator()
+            Using pdvalues As IEnumerator(Of Slope_PointData) = datas.Values.GetEnumerator()
 
                 Do While pdvalues.MoveNext()
                     Dim pd As Slope_PointData = pdvalues.Current

@@ -56,8 +56,7 @@ Public Class ReportWriter
     End Sub
 
     Public Sub RenderBr()
-        m_Html.RenderBeginTag(HtmlTextWriterTag.Br)
-        m_Html.RenderEndTag()
+        m_Html.WriteBreak()
     End Sub
 
     ''' <summary>
