@@ -69,6 +69,13 @@ Public Module DrawingHost
     ''' <summary>Loads the plug-in and calls Initialize on its IExtensionApplication classes.</summary>
     Public Function LoadPlugin(ByVal plugin As String) As Assembly
         Dim asm As Assembly = Assembly.LoadFrom(IO.Path.GetFullPath(plugin))
+        ' Libraries the plug-in brings along are found beside it.
+        Dim dir As String = IO.Path.GetDirectoryName(asm.Location)
+        AddHandler AppDomain.CurrentDomain.AssemblyResolve,
+            Function(sender As Object, e As ResolveEventArgs) As Assembly
+                Dim f As String = IO.Path.Combine(dir, New AssemblyName(e.Name).Name & ".dll")
+                Return If(IO.File.Exists(f), Assembly.LoadFrom(f), Nothing)
+            End Function
         For Each t As Type In asm.GetTypes()
             If GetType(Autodesk.AutoCAD.Runtime.IExtensionApplication).IsAssignableFrom(t) AndAlso Not t.IsAbstract Then
                 CType(Activator.CreateInstance(t), Autodesk.AutoCAD.Runtime.IExtensionApplication).Initialize()
@@ -79,7 +86,7 @@ Public Module DrawingHost
 
     ''' <summary>
     ''' As the toolbox does with a macroname: a Public Shared method "Method" or "Class.Method" without
-    ''' parameters; else a method whose CommandMethod name is the tool, as typed at the command line.
+    ''' parameters, of any class of the plug-in; else a method whose CommandMethod name is the tool, as typed at the command line.
     ''' </summary>
     Public Sub RunTool(ByVal asm As Assembly, ByVal tool As String)
         Dim cls As String = Nothing, name As String = tool
@@ -87,7 +94,7 @@ Public Module DrawingHost
             cls = tool.Substring(0, tool.LastIndexOf("."c))
             name = tool.Substring(tool.LastIndexOf("."c) + 1)
         End If
-        For Each t As Type In asm.GetExportedTypes()
+        For Each t As Type In asm.GetTypes()
             If cls IsNot Nothing AndAlso t.Name <> cls AndAlso t.FullName <> cls Then Continue For
             Dim m As MethodInfo = t.GetMethod(name, BindingFlags.Public Or BindingFlags.Static, Nothing, Type.EmptyTypes, Nothing)
             If m IsNot Nothing Then

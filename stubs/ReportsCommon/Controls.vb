@@ -202,8 +202,7 @@ Public Enum ReportFileType
 End Enum
 
 ''' <summary>
-''' The save-path box and its browse button. The path starts as the drawing's name with .html in
-''' the user's documents folder.
+''' The save-path box and its browse button. The path starts as the drawing's, with .html.
 ''' </summary>
 Public Class CtrlSaveReportFile
 
@@ -211,7 +210,7 @@ Public Class CtrlSaveReportFile
 
     Public Sub New(ByVal textBox As TextBox, ByVal browseButton As Button)
         m_TextBox = textBox
-        m_TextBox.Text = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), Path.GetFileNameWithoutExtension(ReportApplication.AeccXDocument.Name) & ".html")
+        m_TextBox.Text = Path.ChangeExtension(ReportApplication.AeccXDocument.FullName, ".html")
         AddHandler browseButton.Click, AddressOf Browse
     End Sub
 
