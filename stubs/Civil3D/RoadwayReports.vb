@@ -1,6 +1,6 @@
 ' Stand-in for Civil 3D's COM API (Autodesk.AECC.Interop.Land, .Roadway): the interface names the
 ' Notas de Serviço report reads its objects through (IAeccCorridor, IAeccBaseline, ...), the geometry
-' point types it compares, the section settings, and the members of corridors, sample lines and
+' point types it compares, and the members of corridors, sample lines and
 ' sections that only that report calls.
 Imports System.Collections
 Imports Autodesk.AECC.Interop.Land
@@ -79,15 +79,6 @@ Namespace Autodesk.AECC.Interop.Land
         Private ReadOnly Property IAeccSettingsDistance_Sign As AeccSettingsProperty(Of AeccSignType) Implements IAeccSettingsDistance.Sign
             Get
                 Return Sign
-            End Get
-        End Property
-    End Class
-
-    ''' <summary>The section settings (feature "Section" of the drawing file's settings).</summary>
-    Partial Public Class AeccSettingsRoot
-        Public ReadOnly Property SectionSettings As AeccSettingsFeature
-            Get
-                Return New AeccSettingsFeature(_drawing, "Section")
             End Get
         End Property
     End Class
