@@ -10,7 +10,7 @@
 '       <Spiral length=".." radius=".." turn=".." curvature="in|out"/>
 '       <SCS spiralIn=".." radius=".." arc=".." spiralOut=".." turn=".."/>
 '       <SC spiral=".." radius=".." arc=".." turn=".."/>   <CS radius=".." arc=".." spiral=".." turn=".."/>
-'       <Profile name=".." type="FinishedGrade|ExistingGround"><PVI station=".." elevation=".." curve="length"/>...</Profile>
+'       <Profile name=".." type="FinishedGrade|ExistingGround"><PVI station=".." elevation=".." curve="length" curveIn="length before the PVI, asymmetric"/>...</Profile>
 '     </Alignment>
 '     <Site name=".."><Alignment .../></Site>
 '   </Drawing>
@@ -145,6 +145,7 @@ Namespace Autodesk.AutoCAD.ApplicationServices
                 For Each v As XElement In p.Elements("PVI")
                     Dim len As Double = If(v.Attribute("curve") Is Nothing, 0, Num(v, "curve"))
                     Dim pvi As AeccProfilePVI = If(len > 0, New AeccProfilePVICurve(Num(v, "station"), Num(v, "elevation"), len), New AeccProfilePVI(Num(v, "station"), Num(v, "elevation"), 0))
+                    If v.Attribute("curveIn") IsNot Nothing Then pvi.CurveIn = Num(v, "curveIn")
                     pvi.Profile = pr
                     pvi.Index = pr.PVIList.Count
                     pr.PVIList.Add(pvi)

@@ -544,7 +544,7 @@ Namespace Autodesk.AECC.Interop.Land
         End Sub
     End Class
 
-    ''' <summary>A profile along an alignment: PVIs joined by grades, with symmetric parabolic vertical curves.</summary>
+    ''' <summary>A profile along an alignment: PVIs joined by grades, with parabolic vertical curves (symmetric, or asymmetric as two parabolas meeting under the PVI).</summary>
     Partial Public Class AeccProfile
         Public Property Name As String
         Public Property Description As String = ""
@@ -576,11 +576,18 @@ Namespace Autodesk.AECC.Interop.Land
             End If
             For i As Integer = 1 To PVIList.Count - 2
                 Dim v As AeccProfilePVI = PVIList(i)
-                If v.CurveLength > 0 AndAlso Station >= v.Station - v.CurveLength / 2 AndAlso Station <= v.Station + v.CurveLength / 2 Then
-                    Dim x As Double = Station - (v.Station - v.CurveLength / 2)
+                Dim L1 As Double = v.CurveIn, L2 As Double = v.CurveLength - v.CurveIn
+                If v.CurveLength > 0 AndAlso Station >= v.Station - L1 AndAlso Station <= v.Station + L2 Then
                     Dim g1 As Double = v.GradeIn, g2 As Double = v.GradeOut
-                    Dim yBVC As Double = v.Elevation - g1 * v.CurveLength / 2
-                    Return yBVC + g1 * x + (g2 - g1) * x * x / (2 * v.CurveLength)
+                    ' Grade where the two parabolas meet, under the PVI; (g1 + g2) / 2 when L1 = L2.
+                    Dim gm As Double = (g1 * L1 + g2 * L2) / v.CurveLength
+                    Dim yBVC As Double = v.Elevation - g1 * L1
+                    If Station <= v.Station Then
+                        Dim x As Double = Station - (v.Station - L1)
+                        Return yBVC + g1 * x + (gm - g1) * x * x / (2 * L1)
+                    End If
+                    Dim x2 As Double = Station - v.Station
+                    Return yBVC + (g1 + gm) / 2 * L1 + gm * x2 + (g2 - gm) * x2 * x2 / (2 * L2)
                 End If
             Next
             For i As Integer = 0 To PVIList.Count - 2
@@ -606,11 +613,14 @@ Namespace Autodesk.AECC.Interop.Land
         Public ReadOnly Property Station As Double
         Public ReadOnly Property Elevation As Double
         Friend ReadOnly CurveLength As Double
+        ''' <summary>Length of the curve before the PVI (L1); half the curve unless the drawing gives it.</summary>
+        Friend CurveIn As Double
 
         Friend Sub New(ByVal station As Double, ByVal elevation As Double, ByVal curveLength As Double)
             Me.Station = station
             Me.Elevation = elevation
             Me.CurveLength = curveLength
+            Me.CurveIn = curveLength / 2
         End Sub
 
         ''' <summary>Grade (rise over run) of the tangent arriving at this PVI; 0 at the first.</summary>
@@ -644,12 +654,12 @@ Namespace Autodesk.AECC.Interop.Land
         End Property
         Public ReadOnly Property BeginStation As Double
             Get
-                Return Station - CurveLength / 2
+                Return Station - CurveIn
             End Get
         End Property
         Public ReadOnly Property EndStation As Double
             Get
-                Return Station + CurveLength / 2
+                Return Station + CurveLength - CurveIn
             End Get
         End Property
         Public ReadOnly Property BeginElevation As Double
