@@ -55,7 +55,8 @@ Public Class AlinhamentoVerticalTests
     ''' Alinhamento Vertical: the dialog lists the finished-grade profile only; the table gives each
     ''' PVI, and for each vertical curve its PCV, PIV and PTV with the grades around it, L1 and L2,
     ''' the ordinate at the PIV (L1 L2 A / 2L) and K1, K2 (both L / A on the symmetric curve; L1 L /
-    ''' (L2 A) and L2 L / (L1 A) on the asymmetric one).
+    ''' (L2 A) and L2 L / (L1 A) on the asymmetric one). The last PVI, at 40+10.4, is in the range
+    ''' the dialog reads back from its text "40+10".
     ''' </summary>
     <Fact>
     Public Sub ReportGivesEachCurveFromThePVIs()
@@ -79,7 +80,7 @@ Public Class AlinhamentoVerticalTests
         AssertRow(sheet, 13, "PIV", "25+0.000", 98, Nothing)
         AssertRow(sheet, 14, "PTV", "29+0.000", 98.8, 1)
         AssertCurve(sheet, 12, 2, 40, 80, 0.4, 20, 80)
-        AssertRow(sheet, 15, "PIV", "40+0.000", 101, 1)
+        AssertRow(sheet, 15, "PIV", "40+10.400", 101.104, 1)
         Assert.Null(sheet.GetRow(15))
     End Sub
 
@@ -92,8 +93,8 @@ Public Class AlinhamentoVerticalTests
         Dim sheet As ISheet = Nothing
         Assert.Empty(Run(Sub(f)
                              Jobs.Find(Of ListView)(f, "ListView").Items(0).Selected = True
-                             Jobs.Find(Of TextBox)(f, "StartStaEdit").Text = "15+0.00"
-                             Jobs.Find(Of TextBox)(f, "EndStaEdit").Text = "30+0.00"
+                             Jobs.Find(Of TextBox)(f, "StartStaEdit").Text = "15+0"
+                             Jobs.Find(Of TextBox)(f, "EndStaEdit").Text = "30+0"
                          End Sub, sheet))
         AssertRow(sheet, 8, "PCV", "23+0.000", 98.8, -2)
         AssertRow(sheet, 9, "PIV", "25+0.000", 98, Nothing)

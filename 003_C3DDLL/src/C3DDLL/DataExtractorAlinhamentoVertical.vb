@@ -42,6 +42,9 @@ Public Module DataExtractorAlinhamentoVertical
         matrizDadosFinaisRowSpan = New Integer(nPVIs * 3, 9) {}
         linhaDadosFinais = 0
         Dim numeroCurva As Integer = 0
+        ' The range is read back from station text at the alignment's station precision, so a PVI
+        ' is compared at that precision; the profile's own ends stay in the default range.
+        Dim nCasas As Integer = DLLC3DDLLCommands.g_oAeccDb.Settings.AlignmentSettings.AmbientSettings.StationSettings.Precision.Value
 
         For i = 0 To nPVIs - 1
             Dim i1 As Double = 0
@@ -50,7 +53,7 @@ Public Module DataExtractorAlinhamentoVertical
             If i < nPVIs - 1 Then i2 = (cotas(i + 1) - cotas(i)) / (estacas(i + 1) - estacas(i))
             If Not curvas(i) Is Nothing Then numeroCurva = numeroCurva + 1
 
-            If estacas(i) >= stationStart And estacas(i) <= stationEnd Then
+            If Math.Round(estacas(i), nCasas) >= stationStart And Math.Round(estacas(i), nCasas) <= stationEnd Then
                 If curvas(i) Is Nothing Then
                     EscreveLinha(oProfile, "PIV", estacas(i), cotas(i), If(i < nPVIs - 1, i2, i1) * 100)
                 Else
