@@ -827,7 +827,7 @@ Public Module DataExtractorNotaDeServico
                         Text1.AttachmentPoint = AcAttachmentPoint.acAttachmentPointMiddleCenter
                     Next
 
-                    idySampleLinesSLL = (matrizPontoCota(idx, 199) * 2) + 2 + (matrizPontoCota(idx, 199) * 2)
+                    idySampleLinesSLL = (matrizPontoCota(idx, 198) * 2) + 2 + (matrizPontoCota(idx, 199) * 2)
 
                     idxMatriz = 1
                     For cont2 = ((matrizPontoCota(idx, 198) * 2) + 2) To (idySampleLinesSLL) - 1

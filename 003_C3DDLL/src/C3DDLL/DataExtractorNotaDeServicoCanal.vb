@@ -78,9 +78,9 @@ Partial Module DataExtractorNotaDeServico
 
     ''' <summary>
     ''' Fills matrizPontoCota with one row per sample line of the group, in group order, for
-    ''' montaLayout: the left points' (offset, elevation) pairs from column 0, the right points'
-    ''' pairs two columns after them, each side from the axis outward; 198 and 199 count the left
-    ''' and right pairs. 190 to 193 are the corners of the sample line's section view, 194 and 195
+    ''' montaLayout: the (offset, elevation) pairs of the points left of the axis from column 0, of
+    ''' those right of it two columns after them, each side from the axis outward (the axis point's
+    ''' elevation is column 200); 198 and 199 count the left and right pairs. 190 to 193 are the corners of the sample line's section view, 194 and 195
     ''' the largest and smallest point offsets, 196 and 197 the lowest and highest point
     ''' elevations, 201 and 202 the view's top and bottom elevations, 203 and 204 its right and left
     ''' offsets, 200 the profile elevation at the station and 205 the ground elevation at the axis.
@@ -103,8 +103,11 @@ Partial Module DataExtractorNotaDeServico
             Dim elevMin As Double = oBaseline.Profile.ElevationAt(oSampleLine.Station)
             Dim elevMax As Double = elevMin
 
+            Dim pares(nRightIndex) As Integer
             For lado As Integer = nLeftIndex To nRightIndex
                 For Each ponto As Object In entry(lado)
+                    If ponto(nOffsetIndex) = 0 Then Continue For
+                    pares(lado) = pares(lado) + 1
                     matrizPontoCota(idx, coluna) = ponto(nOffsetIndex)
                     matrizPontoCota(idx, coluna + 1) = ponto(nElevIndex)
                     coluna = coluna + 2
@@ -115,8 +118,8 @@ Partial Module DataExtractorNotaDeServico
                 Next
                 If lado = nLeftIndex Then coluna = coluna + 2
             Next
-            matrizPontoCota(idx, 198) = UBound(entry(nLeftIndex)) + 1
-            matrizPontoCota(idx, 199) = UBound(entry(nRightIndex)) + 1
+            matrizPontoCota(idx, 198) = pares(nLeftIndex)
+            matrizPontoCota(idx, 199) = pares(nRightIndex)
             colunaMatrizEsquerda = Math.Max(colunaMatrizEsquerda, CInt(matrizPontoCota(idx, 198)) * 2)
             colunaMatrizDireita = Math.Max(colunaMatrizDireita, CInt(matrizPontoCota(idx, 199)) * 2)
 
