@@ -105,4 +105,25 @@ Public Class NotaDeServicoTests
         Assert.Contains("Model space: Text ""33"" at (1074.339, 510.191), height 0.5, ARIAL", added)
     End Sub
 
+    ''' <summary>
+    ''' The viewport scale follows the width between the outermost points: at 9+00 the right fill
+    ''' runs down a ground falling almost as steeply as the slope, so the daylight lies far out and
+    ''' the section, over 50 m wide, is drawn at 1:500.
+    ''' </summary>
+    <Fact>
+    Public Sub WideSectionIsDrawnAtOneToFiveHundred()
+        Dim shown As List(Of String) = Jobs.Run(Of frmNotaDeServico)(Jobs.Drawing("NotaDeServico.xml"), "executarNS",
+            Sub(f)
+                Jobs.Find(Of TextBox)(f, "StartStaEdit").Text = "9+00.000"
+                Jobs.Find(Of TextBox)(f, "EndStaEdit").Text = "9+00.000"
+                Jobs.Find(Of TextBox)(f, "PrefixoEdit").Text = "NS"
+                Jobs.Find(Of Button)(f, "ExecuteButton").PerformClick()
+            End Sub)
+        Assert.Empty(shown)
+        Dim added As List(Of String) = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Added
+        Assert.Equal(1, added.FindAll(Function(l) l.StartsWith("Layout ")).Count)
+        Assert.Contains(added, Function(l) l.StartsWith("    Viewport 270 x 140.5 at (148.500, 122.750), custom scale 2,"))
+        Assert.Contains("    Text ""1:500"" at (267.500, 14.000), height 2, ARIAL", added)
+    End Sub
+
 End Class
