@@ -19,11 +19,7 @@ Public Module Jobs
             AddHandler tick.Tick,
                 Sub()
                     For Each f As Form In Application.OpenForms
-                        If f.Modal AndAlso f.GetType().Name.Contains("MessageBox") AndAlso f.Visible Then
-                            ' Mono's message box keeps its text in this field.
-                            Dim field As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
-                            texts.Add(If(field Is Nothing, f.Text, CStr(field.GetValue(f))))
-                            f.Close()
+                        If MessageBoxes.Answer(f, texts) Then
                             Exit For
                         ElseIf TypeOf f Is TForm AndAlso f.Visible AndAlso Not driven Then
                             driven = True
