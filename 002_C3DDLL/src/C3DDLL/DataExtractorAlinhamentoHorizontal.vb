@@ -644,6 +644,10 @@ Namespace C3DDLL
                         ' The direction is stored already formatted as text, in the fixed format
                         ' of FormatDirSettings2.
                         matrizAzimute(linhaAZM, 2) = FormatDirSettings2(tan.Direction)
+                        ' The PI at the tangent's end, which the merge hands to the row that starts
+                        ' there (columns 15 and 16).
+                        matrizAzimute(linhaAZM, 3) = tan.PINorthing
+                        matrizAzimute(linhaAZM, 4) = tan.PIEasting
 
                         linhaAZM = linhaAZM + 1
 
@@ -1234,11 +1238,15 @@ Namespace C3DDLL
                     dadosfinaisRowSpan(linha, 9) = 2
 
                     ' Rows inside a curve also show the EC and CE coordinates and stations; a
-                    ' missing one shows "." rather than an empty cell.
+                    ' missing one shows "." rather than an empty cell. A row with an EC starts at a
+                    ' TE, stored easting first, so its start is read in reverse; a row with a CE but
+                    ' no EC starts at a PC and keeps the order set above.
                     If matrizTodasEstruturas(contaz, 6) IsNot Nothing Or matrizTodasEstruturas(contaz, 9) IsNot Nothing Then
 
+                        If matrizTodasEstruturas(contaz, 6) IsNot Nothing Then
                         dadosfinais(linha, 5) = CDbl(matrizTodasEstruturas(contaz, 2))
                         dadosfinais(linha + 1, 5) = CDbl(matrizTodasEstruturas(contaz, 1))
+                        End If
                         dadosfinais(linha, 6) = CDbl(matrizTodasEstruturas(contaz, 7))
                         dadosfinais(linha + 1, 6) = CDbl(matrizTodasEstruturas(contaz, 8))
 

@@ -165,7 +165,7 @@ Partial Public Module ReportWriter
          ' INSER LOGOTIPO
          Dim assy As Reflection.Assembly = Reflection.Assembly.GetExecutingAssembly
          Dim folder As String = assy.Location
-         folder = folder.Substring(0, folder.LastIndexOf("\"))
+         folder = folder.Substring(0, folder.LastIndexOf(IO.Path.DirectorySeparatorChar))
          Dim sImagem As String = folder & "/logotipo.jpg"
          ' Without logotipo.jpg next to the assembly, the report is written with no logo.
          If IO.File.Exists(sImagem) = True Then
