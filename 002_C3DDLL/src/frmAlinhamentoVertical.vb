@@ -633,7 +633,7 @@ Public Class frmAlinhamentoVertical
         ' Separa as partes da estaca
         If bOk Then
             ' Only the text after the '+' is kept for the offset.
-            valor_c = Mid(valor, nFim, nLenTotal - nFim)
+            valor_c = Mid(valor, nFim, nLenTotal - nFim + 1)
         End If
 
         ' Calcula o resultado

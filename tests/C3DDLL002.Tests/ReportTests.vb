@@ -1,0 +1,120 @@
+Imports System.IO
+Imports NPOI.HSSF.UserModel
+Imports NPOI.SS.UserModel
+Imports Autodesk.AECC.Interop.Land
+Imports C3DDLL
+Imports Xunit
+
+''' <summary>
+''' The jobs whose 002 code differs from 003's, run on the sample drawing (stubs/Drawings/Sample.xml):
+''' the macro, its dialog driven from the test, the report read back and checked against the drawing.
+''' </summary>
+Public Class ReportTests
+
+    ''' <summary>The sheet's cell at a row and column numbered from 1, as Excel does.</summary>
+    Private Shared Function Cell(ByVal sheet As ISheet, ByVal row As Integer, ByVal col As Integer) As ICell
+        Return sheet.GetRow(row - 1).GetCell(col - 1)
+    End Function
+
+    ''' <summary>Runs the macro with only the list row named <paramref name="name"/> checked and reads its report.</summary>
+    Private Shared Function RunJob(Of T As Form)(ByVal macro As String, ByVal report As String, ByVal name As String, Optional ByVal startStation As String = Nothing) As ISheet
+        Dim dwg As String = Jobs.Drawing("Sample.xml")
+        report = Path.Combine(Path.GetDirectoryName(dwg), report)
+        File.Delete(report)
+        Assert.Empty(Jobs.Run(Of T)(dwg, macro,
+            Sub(f)
+                For Each item As ListViewItem In Jobs.Find(Of ListView)(f, "ListView").Items
+                    item.Checked = item.SubItems(1).Text = name
+                    If item.Checked AndAlso startStation IsNot Nothing Then
+                        item.Selected = True
+                        Jobs.Find(Of TextBox)(f, "StartStaEdit").Text = startStation
+                    End If
+                Next
+                Jobs.Find(Of Button)(f, "ExecuteButton").PerformClick()
+            End Sub))
+        Using s As New FileStream(report, FileMode.Open, FileAccess.Read)
+            Return New HSSFWorkbook(s).GetSheetAt(0)
+        End Using
+    End Function
+
+    Private Shared Function Alignment(ByVal name As String) As AeccAlignment
+        Dim doc = New Autodesk.AECC.Interop.UiLand.AeccApplicationClass().ActiveDocument
+        If name = "Acesso" Then Return doc.Database.Sites.Item(0).Alignments.Item(0)
+        Return doc.AlignmentsSiteless.Item(0)
+    End Function
+
+    ''' <summary>
+    ''' Curvas Horizontais - Dados (VIA_PERMANENTE): 002's curve table, two rows per curve. The
+    ''' circular curve (R 300, L 120) has no transition; the spiral-curve-spiral group (spirals 40,
+    ''' R 250, arc 80, to the left) has its clothoid values on both rows and deflects by its arc and
+    ''' both spirals.
+    ''' </summary>
+    <Fact>
+    Public Sub DadosTableHoldsEachCurveAndItsTransitions()
+        Dim sheet As ISheet = RunJob(Of frmAlinhamentoHorizontalComplementar)("VIA_PERMANENTE", "RelAlinhamentoHorizontalComplementar.xls", "Eixo Principal")
+        Assert.Equal("Alinhamento: Eixo Principal", Cell(sheet, 4, 1).StringCellValue)
+        Assert.Equal({"Lc", "Ang. Espiral", "Xc", "Yc", "TI", "Tc", "Ts", "R", "Ac", "T", "D"},
+                     Enumerable.Range(3, 11).Select(Function(c) Cell(sheet, 7, c).StringCellValue.Trim()))
+        ' Curve 1: deflection = Ac = 120 / 300 rad, T = R tan(Ac / 2).
+        Assert.Equal({"1", "22°55'05.92""", "", "300", "22°55'05.92""", "120"},
+                     {Cell(sheet, 8, 1).ToString(), Cell(sheet, 8, 2).ToString(), Cell(sheet, 8, 3).ToString(), Cell(sheet, 8, 10).ToString(), Cell(sheet, 8, 11).ToString(), Cell(sheet, 8, 13).ToString()})
+        Assert.Equal(300 * Math.Tan(0.2), Cell(sheet, 8, 12).NumericCellValue, 6)
+        ' Curve 2: spiral angle 40 / (2 * 250) rad; X, Y of the clothoid's end; TI = X - Y / tan,
+        ' Tc = Y / sin; Ac = 80 / 250 rad; deflection = Ac + 2 spiral angles.
+        Dim th As Double = 0.08
+        Dim x As Double = 40 * (1 - th ^ 2 / 10 + th ^ 4 / 216)
+        Dim y As Double = 40 * (th / 3 - th ^ 3 / 42)
+        Assert.Equal("2", Cell(sheet, 10, 1).ToString())
+        Assert.Equal("27°30'07.11""", Cell(sheet, 10, 2).StringCellValue)
+        For Each r As Integer In {10, 11}
+            Assert.Equal(40, Cell(sheet, r, 3).NumericCellValue, 6)
+            Assert.Equal("4°35'01.18""", Cell(sheet, r, 4).StringCellValue)
+            Assert.Equal(x, Cell(sheet, r, 5).NumericCellValue, 5)
+            Assert.Equal(y, Cell(sheet, r, 6).NumericCellValue, 5)
+            Assert.Equal(x - y / Math.Tan(th), Cell(sheet, r, 7).NumericCellValue, 4)
+            Assert.Equal(y / Math.Sin(th), Cell(sheet, r, 8).NumericCellValue, 4)
+        Next
+        Assert.Equal({"250", "18°20'04.74""", "80"}, {Cell(sheet, 10, 10).ToString(), Cell(sheet, 10, 11).ToString(), Cell(sheet, 10, 13).ToString()})
+        Assert.Equal(250 * Math.Tan(0.16), Cell(sheet, 10, 12).NumericCellValue, 6)
+    End Sub
+
+    ''' <summary>
+    ''' Curvas Horizontais - Coordenadas on the alignment whose curves are a spiral-curve and a
+    ''' curve-spiral group: each curve's PI is where the tangents before and after it meet, and the
+    ''' curve-spiral row starts at its PC with the northing on the Y row.
+    ''' </summary>
+    <Fact>
+    Public Sub CoordenadasPrintsEachCurvesOwnPI()
+        Dim sheet As ISheet = RunJob(Of frmAlinhamentoHorizontal)("executarAlinhamentoHorizontal", "RelAlinhamentoHorizontal.xls", "Acesso")
+        Dim a As AeccAlignment = Alignment("Acesso")
+        Assert.Equal("Alinhamento: Acesso", Cell(sheet, 4, 1).StringCellValue)
+        For Each c As Integer In {1, 2}
+            Dim t1 As AeccAlignmentTangent = a.Entities.Item(2 * c - 2), t2 As AeccAlignmentTangent = a.Entities.Item(2 * c)
+            ' t1's line: start + u (sin, cos) of its direction; t2's line likewise; solve for u.
+            Dim d1E As Double = Math.Sin(t1.Direction), d1N As Double = Math.Cos(t1.Direction)
+            Dim d2E As Double = Math.Sin(t2.Direction), d2N As Double = Math.Cos(t2.Direction)
+            Dim u As Double = ((t2.StartEasting - t1.StartEasting) * d2N - (t2.StartNorthing - t1.StartNorthing) * d2E) / (d1E * d2N - d1N * d2E)
+            Assert.Equal(c, Cell(sheet, 8 + 2 * c, 1).NumericCellValue)
+            Assert.Equal(t1.StartNorthing + u * d1N, Cell(sheet, 8 + 2 * c, 3).NumericCellValue, 6)
+            Assert.Equal(t1.StartEasting + u * d1E, Cell(sheet, 9 + 2 * c, 3).NumericCellValue, 6)
+        Next
+        Dim cs As AeccAlignmentCSGroup = a.Entities.Item(3)
+        Assert.Equal(cs.StartNorthing, Cell(sheet, 12, 6).NumericCellValue, 6)
+        Assert.Equal(cs.StartEasting, Cell(sheet, 13, 6).NumericCellValue, 6)
+    End Sub
+
+    ''' <summary>
+    ''' Alinhamento Vertical with the start station typed as 12+10.01, just past the first curve's
+    ''' PIV (12+10, station 250): the table starts at the second curve, the full station text read.
+    ''' </summary>
+    <Fact>
+    Public Sub AlinhamentoVerticalStartsAtTheTypedStation()
+        Dim sheet As ISheet = RunJob(Of frmAlinhamentoVertical)("executarAlinhamentoVertical", "RelAlinhamentoVertical.xls", "Greide", "12+10.01")
+        Assert.Equal("Greide", Cell(sheet, 4, 1).StringCellValue)
+        Assert.Equal({"2", "PCV", "22+0.000"}, {Cell(sheet, 8, 1).ToString(), Cell(sheet, 8, 2).ToString(), Cell(sheet, 8, 3).ToString()})
+        ' 80 before the PIV (26+0, 98.2) on the grade from 104.5 at 250 down to it.
+        Assert.Equal(104.5 - 6.3 * 190 / 270, Cell(sheet, 8, 4).NumericCellValue, 6)
+        Assert.Equal({"PIV", "26+0.000"}, {Cell(sheet, 9, 2).ToString(), Cell(sheet, 9, 3).ToString()})
+    End Sub
+
+End Class
