@@ -27,15 +27,18 @@ Namespace Autodesk.AECC.Interop.Land
         aeccPointNotOnAlignment = 1
     End Enum
 
-    ''' <summary>Kinds of profile; names meaning the same kind share a value.</summary>
+    ''' <summary>
+    ''' Kinds of profile; names meaning the same kind share a value. 003's Vertical por Estaca lists
+    ''' the ground profiles as CType(2, AeccProfileType), which 002 names aeccProfileSurfaceExisting.
+    ''' </summary>
     Public Enum AeccProfileType
-        aeccProfileExistingGround = 1
-        aeccProfileFinishedGrade = 2
-        aeccProfileProfFG = 2
-        aeccProfileSurfaceExisting = 1
-        aeccProfileFG = 2
-        aeccProfileTypeExistingGround = 1
-        aeccProfileTypeFinishedGrade = 2
+        aeccProfileExistingGround = 2
+        aeccProfileFinishedGrade = 1
+        aeccProfileProfFG = 1
+        aeccProfileSurfaceExisting = 2
+        aeccProfileFG = 1
+        aeccProfileTypeExistingGround = 2
+        aeccProfileTypeFinishedGrade = 1
     End Enum
 
     ''' <summary>Length units of the distance, coordinate and elevation settings.</summary>
