@@ -465,8 +465,9 @@ Public Module DataExtractorHorizontalPorEstaca
         If inserePC = "PT" Or inserePC = "ET" Then
             iniciaPorPC = True
         End If
-        ' The end row is written at F, the first unused row of the final table.
-        If fimAlinhamentoEstaca > matrizTodosPontos(F, 0) Then
+        ' The end row is written at F, the first unused row of the final table, when the end lies
+        ' past the last sorted row.
+        If fimAlinhamentoEstaca > matrizTodosPontos(loop1 - 1, 0) Then
             matrizDadosFinais(F, 0) = formataEstacaExibeHorizontalPorEstaca(oAlignment, Val(fimAlinhamentoEstaca)).Replace(rplDe, rplPara) & " " & inserePC
             matrizDadosFinais(F, 1) = Convert.ToDouble(fimAlinhamentoNorte)
             matrizDadosFinais(F, 2) = Convert.ToDouble(fimAlinhamentoEste)

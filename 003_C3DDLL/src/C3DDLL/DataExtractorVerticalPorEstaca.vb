@@ -188,11 +188,10 @@ Public Module DataExtractorVerticalPorEstaca
 
 
         Dim varContador As Double
-        ' The quotient goes through a string and then Double.Parse. Assigning it to Integer rounds
-        ' to nearest rather than truncating. Example with an increment of 20: a quotient of 61.2
-        ' gives 61 and sampling starts at 1240; 61.7 gives 62 and sampling starts at 1260.
+        ' The quotient goes through a string and then Double.Parse, and Int truncates it. Example
+        ' with an increment of 20: a quotient of 61.2 or 61.7 gives 61 and sampling starts at 1240.
         varContador = Double.Parse(Util.pegaInteiro(oProfile.StartingStation) / oProfile.Alignment.StationIndexIncrement)
-        Dim varPIC As Integer = varContador
+        Dim varPIC As Integer = Int(varContador)
 
         Dim varINC As Double
         varINC = Double.Parse((varPIC + 1) * oProfile.Alignment.StationIndexIncrement)
@@ -577,8 +576,8 @@ Public Module DataExtractorVerticalPorEstaca
         End If
 
         ' The end row uses GetStationStringWithEquations for its label, not the Util formatter
-        ' used for the other rows.
-        If fimAlinhamentoEstaca > matrizTodosPontos(linhaDadosTemp, 0) Then
+        ' used for the other rows. It is written only when the end lies past the last sorted row.
+        If fimAlinhamentoEstaca > matrizTodosPontos(contadorDois - 1, 0) Then
             matrizDadosFinais(linhaDadosTemp, 0) = oProfile.Alignment.GetStationStringWithEquations(Val(fimAlinhamentoEstaca)).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara) & " " & auxFechador
             matrizDadosFinais(linhaDadosTemp, 1) = CDbl(fimAlinhamentoElevacao)
             linhaDadosTemp = linhaDadosTemp + 1
