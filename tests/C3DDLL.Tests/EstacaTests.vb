@@ -133,6 +133,25 @@ Public Class EstacaTests
         Assert.Equal(expected.ConvertAll(Function(t) Label(t.Item1, t.Item2)), rows.ConvertAll(Function(r) CStr(r(0))))
     End Sub
 
+    ''' <summary>
+    ''' On Drawings/Grupos.xml a spiral-curve group's PT comes before the curve-spiral group's PC: the
+    ''' alignment still starts and ends on tangents, so its start and end rows carry no tag.
+    ''' </summary>
+    <Fact>
+    Public Sub HorizontalSpiralCurveGroupPTDoesNotOpenTheStart()
+        Dim dwg As String = Jobs.Drawing("Grupos.xml")
+        Dim report As String = Path.Combine(Path.GetDirectoryName(dwg), "RelHorizontalporEstaca.xls")
+        File.Delete(report)
+        Assert.Empty(Jobs.Run(Of frmHorizontalporEstaca)(dwg, "executarhorizontalestaca",
+            Sub(f) Jobs.Find(Of Button)(f, "ExecuteButton").PerformClick()))
+
+        Dim rows As List(Of Object()) = ReadTable(report, 2)
+        Assert.Equal("0+0.000 ", CStr(rows(0)(0)))
+        Assert.Equal("24+5.000 ", CStr(rows(rows.Count - 1)(0)))
+        Assert.Equal({"5+0.000 TE", "6+10.000 EC", "9+10.000 PT", "15+10.000 PC", "18+0.000 CE", "19+15.000 ET"},
+                     rows.ConvertAll(Function(r) CStr(r(0))).FindAll(Function(l) Not l.EndsWith(" ")))
+    End Sub
+
     ''' <summary>Elevation the ground profile's PVIs give: +2 % from 30, a curve from 190 to 270, -2 % after.</summary>
     Private Shared Function Ground(ByVal station As Double) As Double
         If station <= 190 Then Return 100 + 0.02 * (station - 30)

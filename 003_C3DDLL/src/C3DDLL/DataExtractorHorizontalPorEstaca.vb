@@ -241,10 +241,11 @@ Public Module DataExtractorHorizontalPorEstaca
                 Dim t As String = oAlignment.GetStationStringWithEquations(oAlignmentStation.Station)
 
 
-                ' A PT counted before any PC means the curve was already open at the first row. If
+                ' A PT counted before any PC, and not ending an arc entered from a spiral (EC),
+                ' means the curve was already open at the first row. If
                 ' the alignment start is lower, rounded to 3 decimals, the start row will carry
                 ' the PC tag. Otherwise row 0 is relabelled PC. This happens only on the first PT.
-                If controlePT > controlePC Then
+                If controlePT > controlePC + controleEC - controleCE Then
                     If controlePT = 1 Then
                         If CDbl(Format(Convert.ToDouble(inicioAlinhamentoEstaca), "0.000")) < CDbl(Format(Convert.ToDouble(matrizTodosPontos(0, 0)), "0.000")) Then
                             inicioAlinhamentoInsere = "PC"

@@ -319,12 +319,13 @@ Public Module DataExtractorVerticalPorEstaca
 
                     controlePT = controlePT + 1
 
-                    ' A PT counted before any PC in range means the curve began before the profile
+                    ' A PT counted before any PC in range, and not ending an arc entered from a
+                    ' spiral (EC), means the curve began before the profile
                     ' start. Only the first such PT acts. If the alignment start lies before row
                     ' 0, the PC label is kept for the start row; otherwise row 0 itself is tagged
                     ' PC. controlePC is raised so the counts balance again. Rounding to 3 decimals
                     ' keeps float noise from deciding the comparison.
-                    If controlePT > controlePC Then
+                    If controlePT > controlePC + controleEC - controleCE Then
                         If controlePT = 1 Then
 
 
