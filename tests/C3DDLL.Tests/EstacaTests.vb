@@ -6,7 +6,7 @@ Imports C3DDLL.C3DDLL
 Imports Xunit
 
 ''' <summary>
-''' Horizontal por Estaca and Vertical por Estaca on Drawings/Estaca.xml: an alignment from 1+10 (30) to
+''' Horizontal por Estaca and Vertical por Estaca on Drawings/Estaca.xml: an alignment from 0+10 (10) to
 ''' 30+0 (600), increment 20, with a PC at 155, PT 255, TE 355, EC 395, CE 455, ET 495.
 ''' </summary>
 Public Class EstacaTests
@@ -65,11 +65,11 @@ Public Class EstacaTests
     Private Shared Sub AssertPoint(ByVal row As Object(), ByVal station As Double, ByVal scs As AeccAlignmentSCSGroup)
         Dim n, e As Double
         If station <= 155 Then
-            n = 5000 + station - 30 : e = 1000
+            n = 5000 + station - 10 : e = 1000
         ElseIf station <= 255 Then
             ' Centre 200 m east of the PC; turned by (station - 155) / 200 radians.
             Dim t As Double = (station - 155) / 200
-            n = 5125 + 200 * Math.Sin(t) : e = 1200 - 200 * Math.Cos(t)
+            n = 5145 + 200 * Math.Sin(t) : e = 1200 - 200 * Math.Cos(t)
         ElseIf station >= 495 Then
             n = scs.EndNorthing + (station - 495) * Math.Cos(scs.EndDirection)
             e = scs.EndEasting + (station - 495) * Math.Sin(scs.EndDirection)
@@ -81,7 +81,7 @@ Public Class EstacaTests
     End Sub
 
     ''' <summary>
-    ''' The whole alignment: the start row (1+10), every station of 20 from 2+0, each geometry point with
+    ''' The whole alignment: the start row (0+10), every station of 20 from 1+0, each geometry point with
     ''' its tag, and the end 30+0, on the increment, once; coordinates as the geometry gives them.
     ''' </summary>
     <Fact>
@@ -93,10 +93,10 @@ Public Class EstacaTests
                     listed.Add(item.SubItems(1).Text & " " & item.SubItems(3).Text & " " & item.SubItems(4).Text)
                 Next
             End Sub)
-        Assert.Equal({"Eixo 1+10.000 30+0.000"}, listed)
+        Assert.Equal({"Eixo 0+10.000 30+0.000"}, listed)
 
-        Dim expected As List(Of Tuple(Of Double, String)) = Stations(40, 600)
-        expected.Insert(0, Tuple.Create(30.0, ""))
+        Dim expected As List(Of Tuple(Of Double, String)) = Stations(20, 600)
+        expected.Insert(0, Tuple.Create(10.0, ""))
         Assert.Equal(expected.ConvertAll(Function(t) Label(t.Item1, t.Item2)), rows.ConvertAll(Function(r) CStr(r(0))))
 
         Dim scs As AeccAlignmentSCSGroup = New Autodesk.AECC.Interop.UiLand.AeccApplicationClass().ActiveDocument.AlignmentsSiteless.Item(0).Entities.Item(3)
@@ -128,7 +128,7 @@ Public Class EstacaTests
             End Sub)
 
         Dim expected As List(Of Tuple(Of Double, String)) = Stations(100, 300)
-        expected.Insert(0, Tuple.Create(30.0, ""))
+        expected.Insert(0, Tuple.Create(10.0, ""))
         expected.Add(Tuple.Create(600.0, ""))
         Assert.Equal(expected.ConvertAll(Function(t) Label(t.Item1, t.Item2)), rows.ConvertAll(Function(r) CStr(r(0))))
     End Sub
@@ -161,9 +161,9 @@ Public Class EstacaTests
     End Function
 
     ''' <summary>
-    ''' Vertical por Estaca lists the ground profile only; on a profile starting at 30, off the increment,
-    ''' its table holds the start, every station of 20 from 40 (none skipped) to the end 600 once, and the
-    ''' alignment's geometry points, each with the elevation the PVIs give.
+    ''' Vertical por Estaca lists the ground profile only; on a profile from 30, off the increment, to 580,
+    ''' short of the alignment's end, its table holds the profile's start, every station of 20 from 40 (none
+    ''' skipped) to its end 580 once, and the alignment's geometry points, each with the elevation the PVIs give.
     ''' </summary>
     <Fact>
     Public Sub VerticalListsTheGroundProfileAtEveryStation()
@@ -181,7 +181,7 @@ Public Class EstacaTests
         Assert.Equal({"Terreno Eixo"}, listed)
 
         Dim rows As List(Of Object()) = ReadTable(report, 1)
-        Dim expected As List(Of Tuple(Of Double, String)) = Stations(40, 600)
+        Dim expected As List(Of Tuple(Of Double, String)) = Stations(40, 580)
         expected.Insert(0, Tuple.Create(30.0, ""))
         Assert.Equal(expected.ConvertAll(Function(t) Label(t.Item1, t.Item2)), rows.ConvertAll(Function(r) CStr(r(0))))
         For i As Integer = 0 To rows.Count - 1

@@ -172,14 +172,14 @@ Public Module DataExtractorVerticalPorEstaca
         ' The start values are stored only when this call returns 0. Otherwise the module fields
         ' keep the values from the previous run.
         If oProfile.Alignment.PointLocationEx(CDbl(auxStationStart), 0, 0, varPY, varPX, varPZ) = 0 Then
-            inicioAlinhamentoEstaca = oProfile.Alignment.StartingStation
+            inicioAlinhamentoEstaca = oProfile.StartingStation
             inicioAlinhamentoElevacao = oProfile.ElevationAt(CDbl(auxStationStart))
         End If
 
         auxStationStart = Format(CDbl(oProfile.EndingStation), "#0.00")
         Dim auxStationStartss As String = auxStationStart
         If oProfile.Alignment.PointLocationEx(oProfile.EndingStation, 0, 0, varPY, varPX, varPZ) = 0 Then
-            fimAlinhamentoEstaca = oProfile.Alignment.EndingStation
+            fimAlinhamentoEstaca = oProfile.EndingStation
             fimAlinhamentoElevacao = oProfile.ElevationAt(CDbl(oProfile.EndingStation))
         End If
 
@@ -321,7 +321,7 @@ Public Module DataExtractorVerticalPorEstaca
 
                     ' A PT counted before any PC in range, and not ending an arc entered from a
                     ' spiral (EC), means the curve began before the profile
-                    ' start. Only the first such PT acts. If the alignment start lies before row
+                    ' start. Only the first such PT acts. If the profile start lies before row
                     ' 0, the PC label is kept for the start row; otherwise row 0 itself is tagged
                     ' PC. controlePC is raised so the counts balance again. Rounding to 3 decimals
                     ' keeps float noise from deciding the comparison.
@@ -504,7 +504,7 @@ Public Module DataExtractorVerticalPorEstaca
         End If
 
 
-        ' The start row is written only when the alignment start lies before the first sorted row
+        ' The start row is written only when the profile start lies before the first sorted row
         ' and inside stationStart to stationEnd.
         If Convert.ToDouble(inicioAlinhamentoEstaca) < CDbl(matrizTodosPontos(0, 0)) Then
             If CDbl(inicioAlinhamentoEstaca) >= stationStart And CDbl(inicioAlinhamentoEstaca) <= stationEnd Then
