@@ -17,8 +17,8 @@ Public Class ReportTests
     End Function
 
     ''' <summary>Runs the macro with only the list row named <paramref name="name"/> checked and reads its report.</summary>
-    Private Shared Function RunJob(Of T As Form)(ByVal macro As String, ByVal report As String, ByVal name As String, Optional ByVal startStation As String = Nothing) As ISheet
-        Dim dwg As String = Jobs.Drawing("Sample.xml")
+    Private Shared Function RunJob(Of T As Form)(ByVal macro As String, ByVal report As String, ByVal name As String, Optional ByVal startStation As String = Nothing, Optional ByVal drawing As String = "Sample.xml") As ISheet
+        Dim dwg As String = Jobs.Drawing(drawing)
         report = Path.Combine(Path.GetDirectoryName(dwg), report)
         File.Delete(report)
         Assert.Empty(Jobs.Run(Of T)(dwg, macro,
@@ -115,6 +115,45 @@ Public Class ReportTests
         ' 80 before the PIV (26+0, 98.2) on the grade from 104.5 at 250 down to it.
         Assert.Equal(104.5 - 6.3 * 190 / 270, Cell(sheet, 8, 4).NumericCellValue, 6)
         Assert.Equal({"PIV", "26+0.000"}, {Cell(sheet, 9, 2).ToString(), Cell(sheet, 9, 3).ToString()})
+    End Sub
+
+    Private Shared Function Column(ByVal sheet As ISheet, ByVal col As Integer) As List(Of String)
+        Dim l As New List(Of String)
+        For r As Integer = 7 To sheet.LastRowNum + 1
+            If sheet.GetRow(r - 1) IsNot Nothing Then l.Add(Cell(sheet, r, col).ToString().Trim())
+        Next
+        Return l
+    End Function
+
+    ''' <summary>
+    ''' Horizontal por Estaca on Estaca.xml (start 1+10, end 30+0 on the increment): the start, every
+    ''' station of 20 and each geometry point under 002's point type names, the end listed once.
+    ''' </summary>
+    <Fact>
+    Public Sub HorizontalPorEstacaListsEachStationOnce()
+        Dim sheet As ISheet = RunJob(Of frmHorizontalporEstaca)("executarhorizontalestaca", "RelHorizontalporEstaca.xls", "Eixo", Nothing, "Estaca.xml")
+        Dim stations As List(Of String) = Column(sheet, 1)
+        Assert.Equal({"1+10.000", "2+0.000", "3+0.000"}, stations.GetRange(0, 3))
+        Assert.Equal({"7+15.000 PC", "12+15.000 PT", "17+15.000 TE", "19+15.000 EC", "22+15.000 CE", "24+15.000 ET"},
+                     stations.Where(Function(s) s.Contains(" ")))
+        Assert.Equal("30+0.000", stations.Last())
+        Assert.Single(stations, "30+0.000")
+    End Sub
+
+    ''' <summary>
+    ''' Vertical por Estaca on Estaca.xml: 002 lists the existing-ground profile; from its start at
+    ''' 1+10 every station of 20 follows (the first at 2+0, 40 m) up to the end 30+0, listed once,
+    ''' with the profile's elevation (+2 % from 100 at 30; 96.6 at 600).
+    ''' </summary>
+    <Fact>
+    Public Sub VerticalPorEstacaListsTheGroundProfile()
+        Dim sheet As ISheet = RunJob(Of frmVerticalporEstaca)("executarVerticalEstaca", "RelVerticalporEstaca.xls", "Terreno", Nothing, "Estaca.xml")
+        Assert.Equal("Terreno", Cell(sheet, 4, 1).StringCellValue)
+        Dim stations As List(Of String) = Column(sheet, 1)
+        Assert.Equal({"1+10.000", "2+0.000", "3+0.000"}, stations.GetRange(0, 3))
+        Assert.Equal(100.2, Cell(sheet, 8, 2).NumericCellValue, 6)
+        Assert.Single(stations.Where(Function(s) s.StartsWith("30+")))
+        Assert.Equal(96.6, Cell(sheet, 6 + stations.Count, 2).NumericCellValue, 6)
     End Sub
 
 End Class

@@ -532,7 +532,8 @@ Public Module DataExtractorHorizontalPorEstaca
             inserePT = True
         End If
 
-        If fimAlinhamentoEstaca > matrizTodosPontos(linhaDadosFinaisPI, 0) Then
+        ' The end row is written when the end lies past the last sorted row.
+        If fimAlinhamentoEstaca > matrizTodosPontos(i - 1, 0) Then
             matrizDadosFinais(linhaDadosFinaisPI, 0) = _
                         formataEstacaExibeHorizontalPorEstaca(oAlignment, _
                                                               Val(fimAlinhamentoEstaca)).Replace(rplDe, rplPara) + " " + marcaPTETFinal

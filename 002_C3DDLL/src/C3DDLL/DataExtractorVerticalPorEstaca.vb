@@ -195,10 +195,10 @@ Public Module DataExtractorVerticalPorEstaca
 
         On Error Resume Next
 
-        ' Assigning the quotient to an Integer rounds to nearest, with ties to even. With
-        ' increment 20 and a quotient of 6.17, nIndex is 6 and the first station is 140.
+        ' Int truncates the quotient. With increment 20 and a quotient of 6.17 or 6.7, nIndex is 6
+        ' and the first station is 140.
         dIndex = Double.Parse(Util.pegaInteiro(oProfile.StartingStation) / oProfile.Alignment.StationIndexIncrement)
-        nIndex = dIndex
+        nIndex = Int(dIndex)
 
 
         dEstacaInicioPerfil = Double.Parse((nIndex + 1) * oProfile.Alignment.StationIndexIncrement)
@@ -528,8 +528,9 @@ Public Module DataExtractorVerticalPorEstaca
             BalizadorST = "EC"
         End If
         ' This label uses GetStationStringWithEquations, so its format can differ from the rows
-        ' written with formataEstacaExibeVerticalPorEstaca.
-        If fimAlinhamentoEstaca > matrizTodosPontos(balizadorStaDadosF, 0) Then
+        ' written with formataEstacaExibeVerticalPorEstaca. It is written only when the end lies
+        ' past the last sorted row.
+        If fimAlinhamentoEstaca > matrizTodosPontos(i - 1, 0) Then
             matrizDadosFinais(balizadorStaDadosF, 0) = oProfile.Alignment.GetStationStringWithEquations(Val(fimAlinhamentoEstaca)).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara) &
                                                        " " & BalizadorST
             matrizDadosFinais(balizadorStaDadosF, 1) = CDbl(fimAlinhamentoElevacao)
