@@ -126,14 +126,14 @@ Public Class ReportTests
     End Function
 
     ''' <summary>
-    ''' Horizontal por Estaca on Estaca.xml (start 1+10, end 30+0 on the increment): the start, every
+    ''' Horizontal por Estaca on Estaca.xml (start 0+10, end 30+0 on the increment): the start, every
     ''' station of 20 and each geometry point under 002's point type names, the end listed once.
     ''' </summary>
     <Fact>
     Public Sub HorizontalPorEstacaListsEachStationOnce()
         Dim sheet As ISheet = RunJob(Of frmHorizontalporEstaca)("executarhorizontalestaca", "RelHorizontalporEstaca.xls", "Eixo", Nothing, "Estaca.xml")
         Dim stations As List(Of String) = Column(sheet, 1)
-        Assert.Equal({"1+10.000", "2+0.000", "3+0.000"}, stations.GetRange(0, 3))
+        Assert.Equal({"0+10.000", "1+0.000", "2+0.000"}, stations.GetRange(0, 3))
         Assert.Equal({"7+15.000 PC", "12+15.000 PT", "17+15.000 TE", "19+15.000 EC", "22+15.000 CE", "24+15.000 ET"},
                      stations.Where(Function(s) s.Contains(" ")))
         Assert.Equal("30+0.000", stations.Last())
@@ -142,8 +142,8 @@ Public Class ReportTests
 
     ''' <summary>
     ''' Vertical por Estaca on Estaca.xml: 002 lists the existing-ground profile; from its start at
-    ''' 1+10 every station of 20 follows (the first at 2+0, 40 m) up to the end 30+0, listed once,
-    ''' with the profile's elevation (+2 % from 100 at 30; 96.6 at 600).
+    ''' 1+10 every station of 20 follows (the first at 2+0, 40 m) up to its end 29+0, listed once,
+    ''' with the profile's elevation (+2 % from 100 at 30; 97 at 580).
     ''' </summary>
     <Fact>
     Public Sub VerticalPorEstacaListsTheGroundProfile()
@@ -152,8 +152,8 @@ Public Class ReportTests
         Dim stations As List(Of String) = Column(sheet, 1)
         Assert.Equal({"1+10.000", "2+0.000", "3+0.000"}, stations.GetRange(0, 3))
         Assert.Equal(100.2, Cell(sheet, 8, 2).NumericCellValue, 6)
-        Assert.Single(stations.Where(Function(s) s.StartsWith("30+")))
-        Assert.Equal(96.6, Cell(sheet, 6 + stations.Count, 2).NumericCellValue, 6)
+        Assert.Single(stations.Where(Function(s) s.StartsWith("29+")))
+        Assert.Equal(97, Cell(sheet, 6 + stations.Count, 2).NumericCellValue, 6)
     End Sub
 
 End Class

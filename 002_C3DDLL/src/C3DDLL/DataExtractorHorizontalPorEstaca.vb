@@ -275,10 +275,10 @@ Public Module DataExtractorHorizontalPorEstaca
                 dMyStationPT = oAlignment.GetStationStringWithEquations(sta.Station)
                 dMyStationPT = ""
 
-                ' A PT with no PC before it means the alignment starts inside a curve. Only the
-                ' first such PT marks the start as PC, and controlePC is raised so the counts
-                ' match again.
-                If controlePT > controlePC Then 'SE MAIS PT DO QUE PC, INCLUI PC DE INICIO
+                ' A PT with no PC before it, and not ending an arc entered from a spiral (EC),
+                ' means the alignment starts inside a curve. Only the first such PT marks the
+                ' start as PC, and controlePC is raised so the counts match again.
+                If controlePT > controlePC + controleEC - controleCE Then 'SE MAIS PT DO QUE PC, INCLUI PC DE INICIO
                     If controlePT = 1 Then 'SE FOR PRIMEIRO PONTO SOBRANDO SÓ PT
                         ' matrizTodosPontos(0, 0) is still unsorted here. It is the first regular
                         ' step, or the first key point when no step fell in range. Stations are

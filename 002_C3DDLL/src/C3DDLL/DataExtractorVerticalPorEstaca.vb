@@ -177,14 +177,14 @@ Public Module DataExtractorVerticalPorEstaca
         ' The start values are set only when the location query returns 0. Otherwise the
         ' module-level values from an earlier run remain.
         If oProfile.Alignment.PointLocationEx(lastStation_, 0.0, 0.0, Easting_, Northing_, Directions_) = 0 Then
-            ' Stores the alignment's starting station but the elevation at the profile's start.
-            inicioAlinhamentoEstaca = oProfile.Alignment.StartingStation
+            ' Stores the profile's starting station and its elevation there.
+            inicioAlinhamentoEstaca = oProfile.StartingStation
             inicioAlinhamentoElevacao = oProfile.ElevationAt(lastStation_)
         End If
         lastStation_ = Format(CDbl(oProfile.EndingStation), "#0.00")
         estacaString = lastStation_
         If oProfile.Alignment.PointLocationEx(oProfile.EndingStation, 0.0, 0.0, Easting_, Northing_, Directions_) = 0 Then
-            fimAlinhamentoEstaca = oProfile.Alignment.EndingStation
+            fimAlinhamentoEstaca = oProfile.EndingStation
             fimAlinhamentoElevacao = oProfile.ElevationAt(oProfile.EndingStation)
         End If
 
@@ -313,11 +313,12 @@ Public Module DataExtractorVerticalPorEstaca
                         linhaTodosPontos = linhaTodosPontos + 1
                         controlePT = controlePT + 1
 
-                        ' A PT with no earlier PC means the first curve began before the profile.
-                        ' Either the alignment start is tagged PC, when it comes before row 0, or
+                        ' A PT with no earlier PC, and not ending an arc entered from a spiral
+                        ' (EC), means the first curve began before the profile.
+                        ' Either the profile start is tagged PC, when it comes before row 0, or
                         ' row 0 is relabelled PC. Row 0 here is the first row written, before
                         ' sorting. Both stations are compared at three decimals.
-                        If controlePT > controlePC Then
+                        If controlePT > controlePC + controleEC - controleCE Then
                             If controlePT = 1 Then
                                 If CDbl(Format(Convert.ToDouble(inicioAlinhamentoEstaca), "0.000")) < CDbl(Format(Convert.ToDouble(matrizTodosPontos(0, 0)), "0.000")) Then
                                     inicioAlinhamentoInsere = "PC"
@@ -474,7 +475,7 @@ Public Module DataExtractorVerticalPorEstaca
             pularPI = False
         End If
 
-        ' The start row is added only when the alignment start comes before the first sorted
+        ' The start row is added only when the profile start comes before the first sorted
         ' station and lies within stationStart..stationEnd.
         If Convert.ToDouble(inicioAlinhamentoEstaca) < CDbl(matrizTodosPontos(0, 0)) Then
             If CDbl(inicioAlinhamentoEstaca) >= stationStart And CDbl(inicioAlinhamentoEstaca) <= stationEnd Then
