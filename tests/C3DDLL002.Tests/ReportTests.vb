@@ -156,4 +156,60 @@ Public Class ReportTests
         Assert.Equal(97, Cell(sheet, 6 + stations.Count, 2).NumericCellValue, 6)
     End Sub
 
+    ''' <summary>
+    ''' Nota de Serviço-Tabela (002's writer) at 6+00 of the sample's corridor: the points by offset,
+    ''' lanes of 3.5 m at -2 % and shoulders of 1.5 m at -4 % from the axis at 102.16, the left
+    ''' daylight where the 1:1 cut meets the ground (-5.411, 102.441), the right where the 1.5:1 fill
+    ''' does (6.766, 100.853).
+    ''' </summary>
+    <Fact>
+    Public Sub NotaDeServicoTabelaHoldsTheStationsPoints()
+        Dim dwg As String = Jobs.Drawing("Sample.xml")
+        Dim report As String = Path.Combine(Path.GetDirectoryName(dwg), "RelNotaDeServicoCanal.xls")
+        File.Delete(report)
+        Assert.Empty(Jobs.Run(Of frmNotaDeServico)(dwg, "executarNSCanal",
+            Sub(f)
+                Jobs.Find(Of TextBox)(f, "StartStaEdit").Text = "6+00.000"
+                Jobs.Find(Of TextBox)(f, "EndStaEdit").Text = "6+00.000"
+                Jobs.Find(Of Button)(f, "ExecuteButton").PerformClick()
+            End Sub))
+        Using s As New FileStream(report, FileMode.Open, FileAccess.Read)
+            Dim sheet As ISheet = New HSSFWorkbook(s).GetSheetAt(0)
+            Dim row = Function(r As Integer) sheet.GetRow(r - 1).Cells.Select(Function(c) c.ToString()).Where(Function(t) t <> "")
+            Assert.Equal({"Estaca:", "6+00.00"}, row(4))
+            Assert.Equal({"Pto.", "OFFSET", "2", "1", "EIXO", "1", "2", "OFFSET"}, row(5))
+            Assert.Equal({"Dist", "-5,411", "-5", "-3,5", "0", "3,5", "5", "6,766"}, row(6))
+            Assert.Equal({"Cota", "102,441", "102,03", "102,09", "102,16", "102,09", "102,03", "100,853"}, row(7))
+            Assert.Single(Enumerable.Range(1, sheet.LastRowNum + 1).Where(Function(r) sheet.GetRow(r - 1) IsNot Nothing AndAlso row(r).Contains("Estaca:")))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Nota de Serviço (002's layouts) at 6+00: one layout named with the prefix and the sample
+    ''' line, its title block, the viewport on the section, the point tables of both sides, the
+    ''' station and the axis elevations (profile 102.160, ground 101.600).
+    ''' </summary>
+    <Fact>
+    Public Sub NotaDeServicoBuildsTheSampleLinesLayout()
+        Assert.Empty(Jobs.Run(Of frmNotaDeServico)(Jobs.Drawing("Sample.xml"), "executarNS",
+            Sub(f)
+                Jobs.Find(Of TextBox)(f, "StartStaEdit").Text = "6+00.000"
+                Jobs.Find(Of TextBox)(f, "EndStaEdit").Text = "6+00.000"
+                Jobs.Find(Of TextBox)(f, "PrefixoEdit").Text = "NS"
+                Jobs.Find(Of Button)(f, "ExecuteButton").PerformClick()
+            End Sub))
+        Dim added As List(Of String) = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Added
+        Dim layouts As List(Of String) = added.FindAll(Function(l) l.StartsWith("Layout "))
+        Assert.Single(layouts)
+        Assert.StartsWith("Layout NS_SL-120 ", layouts(0))
+        Dim sheet As List(Of String) = added.GetRange(added.IndexOf(layouts(0)) + 1, 10)
+        Assert.Equal("    Block CARIMBO_NS at (8.500, 4.500), scale 1, rotation 0", sheet(0))
+        Assert.StartsWith("    Viewport 270 x 140.5 at (148.500, 122.750), custom scale 5,", sheet(1))
+        Assert.Equal({"    Table 3 x 3 at (51.000, 49.000), columns 9 wide: 1 | 2 | 33 / 3.500 | 5.000 | 5.411 / 102.090 | 102.030 | 102.441",
+                      "    Text ""6+00.00"" at (48.500, 23.000), height 1.5, ARIAL",
+                      "    Text ""102.160"" at (63.794, 16.316), height 1.5, ARIAL",
+                      "    Text ""101.600"" at (63.794, 13.000), height 1.5, ARIAL"}, sheet.GetRange(2, 4))
+        Assert.Equal("    Table 3 x 3 at (51.000, 38.000), columns 9 wide: 1 | 2 | 33 / 3.500 | 5.000 | 6.766 / 102.090 | 102.030 | 100.853", sheet(9))
+    End Sub
+
 End Class
