@@ -182,7 +182,7 @@ Public Class frmHorizontalporEstaca
     ''' </summary>
     Private Function GetRoundedStationVal(ByVal rawVal As Double, ByVal oAlignment As AeccAlignment) As Double
         Dim roundedVal As Double
-        roundedVal = General.GetRawStation(Util.formataEstacaExibeHorizontalPorEstaca(oAlignment, rawVal))
+        roundedVal = Util.valorEstaca(Util.formataEstacaExibeHorizontalPorEstaca(oAlignment, rawVal), oAlignment)
         GetRoundedStationVal = roundedVal
     End Function
 
@@ -221,7 +221,7 @@ Public Class frmHorizontalporEstaca
             ' exceptions are caught here.
             Dim dVal As Double
             Try
-                dVal = General.GetRawStation(EndStaEdit.Text)
+                dVal = Util.valorEstaca(EndStaEdit.Text, g_oAlignment)
             Catch eA As Autodesk.AutoCAD.Runtime.Exception
                 MsgBox("Please input right format for station.")
                 dVal = g_EndStation
@@ -279,7 +279,7 @@ Public Class frmHorizontalporEstaca
             End If
             Dim dVal As Double
             Try
-                dVal = General.GetRawStation(StartStaEdit.Text)
+                dVal = Util.valorEstaca(StartStaEdit.Text, g_oAlignment)
             Catch eA As Autodesk.AutoCAD.Runtime.Exception
                 MsgBox("Please input right format for station.")
                 dVal = g_StartStation
@@ -451,8 +451,8 @@ Public Class frmHorizontalporEstaca
         StartStaEdit.Text = ListView.SelectedItems.Item(0).SubItems(nStationStartIndex).Text
         EndStaEdit.Text = ListView.SelectedItems.Item(0).SubItems(nStationEndIndex).Text
 
-        g_StartStation = General.GetRawStation(StartStaEdit.Text)
-        g_EndStation = General.GetRawStation(EndStaEdit.Text)
+        g_StartStation = Util.valorEstaca(StartStaEdit.Text, g_alignArr(ListView.SelectedItems.Item(0).Index))
+        g_EndStation = Util.valorEstaca(EndStaEdit.Text, g_alignArr(ListView.SelectedItems.Item(0).Index))
         ' Set last so the LostFocus handlers see the alignment that matches the stations just
         ' loaded.
         g_oAlignment = g_alignArr(ListView.SelectedItems.Item(0).Index)

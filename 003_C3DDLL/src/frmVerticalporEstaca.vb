@@ -245,7 +245,7 @@ Public Class frmVerticalporEstaca
     Private Function GetRoundedStationVal(ByVal rawVal As Double, ByVal oAlignment As AeccAlignment) As Double
         ' Get the display value and then convert back to raw to round it off
 
-        GetRoundedStationVal = General.GetRawStation(Util.formataEstacaExibeVerticalPorEstaca(oAlignment, rawVal))
+        GetRoundedStationVal = Util.valorEstaca(Util.formataEstacaExibeVerticalPorEstaca(oAlignment, rawVal), oAlignment)
 
     End Function
     Private Sub HelpButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles HelpButton.Click
@@ -295,7 +295,7 @@ Public Class frmVerticalporEstaca
             End If
 
             Try
-                d = General.GetRawStation((EndStaEdit.Text))
+                d = Util.valorEstaca(EndStaEdit.Text, g_oProfile.Alignment)
             Catch ex As Autodesk.AutoCAD.Runtime.Exception
                 MsgBox("Please input right format for station.")
                 d = g_EndStation
@@ -336,7 +336,7 @@ Public Class frmVerticalporEstaca
         Try
     
             ' Only beeps. e.Handled is left False, so the character is still inserted, and the
-            ' real validation is the GetRawStation parse in LostFocus.
+            ' real validation is the valorEstaca parse in LostFocus.
             If Not e.KeyChar = ChrW(8) And (e.KeyChar < "0"c Or e.KeyChar > "9"c) And Not e.KeyChar = "."c And e.KeyChar <> "+" And _
                 e.KeyChar <> "-" Then
                 Beep()
@@ -364,7 +364,7 @@ Public Class frmVerticalporEstaca
                 End If
 
                 Try
-                    d = General.GetRawStation(StartStaEdit.Text)
+                    d = Util.valorEstaca(StartStaEdit.Text, g_oProfile.Alignment)
                 Catch ex As Autodesk.AutoCAD.Runtime.Exception
                     MsgBox("Please input right format for station.")
                     d = g_StartStation
@@ -586,8 +586,8 @@ Public Class frmVerticalporEstaca
         EndStaEdit.Enabled = True
         StartStaEdit.Text = ListView.SelectedItems(0).SubItems(nStationStartIndex).Text
         EndStaEdit.Text = ListView.SelectedItems(0).SubItems(nStationEndIndex).Text
-        g_StartStation = General.GetRawStation(StartStaEdit.Text)
-        g_EndStation = General.GetRawStation(EndStaEdit.Text)
+        g_StartStation = Util.valorEstaca(StartStaEdit.Text, g_profileArr(ListView.SelectedItems(0).Index).Alignment)
+        g_EndStation = Util.valorEstaca(EndStaEdit.Text, g_profileArr(ListView.SelectedItems(0).Index).Alignment)
 
         ' g_oProfile is assigned last. The station boxes use it to validate the next LostFocus.
         g_oProfile = g_profileArr(ListView.SelectedItems(0).Index)

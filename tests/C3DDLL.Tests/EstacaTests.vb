@@ -115,16 +115,22 @@ Public Class EstacaTests
     End Sub
 
     ''' <summary>
-    ''' A range from 5+0 to 15+0 chosen in the dialog: stations of 20 only inside it; the start, the
+    ''' A range from 5+0 to 15+0 typed in the dialog: stations of 20 only inside it; the start, the
     ''' geometry points and the end stay.
     ''' </summary>
     <Fact>
     Public Sub HorizontalRangeKeepsOnlyItsStations()
         Dim rows As List(Of Object()) = RunHorizontal(
             Sub(f)
-                Jobs.Find(Of ListView)(f, "ListView").Items(0).Selected = True
-                Jobs.Find(Of TextBox)(f, "StartStaEdit").Text = "5+0.000"
-                Jobs.Find(Of TextBox)(f, "EndStaEdit").Text = "15+0.000"
+                Dim list As ListView = Jobs.Find(Of ListView)(f, "ListView")
+                list.Items(0).Selected = True
+                ' Typed as a user does: each box checks and rewrites its station when it loses focus.
+                For Each typed As String() In {New String() {"StartStaEdit", "5+0.000"}, New String() {"EndStaEdit", "15+0.000"}}
+                    Dim box As TextBox = Jobs.Find(Of TextBox)(f, typed(0))
+                    box.Focus()
+                    box.Text = typed(1)
+                    list.Focus()
+                Next
             End Sub)
 
         Dim expected As List(Of Tuple(Of Double, String)) = Stations(100, 300)
