@@ -157,7 +157,7 @@ Public Class frmHorizontalporEstaca
             item1.SubItems.Add(oAlign.Description)
             ' Siteless rows format stations with Util.formataEstacaExibeHorizontalPorEstaca. Site
             ' rows use GetStationStringWithEquations. Both texts are later parsed by
-            ' Util.valorEstaca and General.GetRawStation.
+            ' Util.valorEstaca.
             item1.SubItems.Add(Util.formataEstacaExibeHorizontalPorEstaca(oAlign, oAlign.StartingStation))
             item1.SubItems.Add(Util.formataEstacaExibeHorizontalPorEstaca(oAlign, oAlign.EndingStation))
             item1.SubItems.Add(oAlign.StationIndexIncrement)
@@ -236,7 +236,7 @@ Public Class frmHorizontalporEstaca
 
         Dim sStaVal As String = Util.formataEstacaExibeHorizontalPorEstaca(oAlignment, rawVal)
 
-        Return General.GetRawStation(sStaVal)
+        Return Util.valorEstaca(sStaVal, oAlignment)
 
     End Function
 
@@ -281,7 +281,7 @@ Public Class frmHorizontalporEstaca
 
             Try
 
-                newVal = General.GetRawStation(EndStaEdit.Text)
+                newVal = Util.valorEstaca(EndStaEdit.Text, g_oAlignment)
 
             Catch eExcept As Autodesk.AutoCAD.Runtime.Exception
 
@@ -353,7 +353,7 @@ Public Class frmHorizontalporEstaca
 
 
             Try
-                newVal = General.GetRawStation(StartStaEdit.Text)
+                newVal = Util.valorEstaca(StartStaEdit.Text, g_oAlignment)
             Catch eExcept As Autodesk.AutoCAD.Runtime.Exception
                 MsgBox("Please input right format for station.")
                 newVal = g_StartStation
@@ -535,8 +535,8 @@ Public Class frmHorizontalporEstaca
         EndStaEdit.Text = ListView.SelectedItems.Item(0).SubItems(nStationEndIndex).Text
         ' These are read after the edits are filled, so the range checks in LostFocus start from
         ' the row's current text.
-        g_StartStation = General.GetRawStation(StartStaEdit.Text)
-        g_EndStation = General.GetRawStation(EndStaEdit.Text)
+        g_StartStation = Util.valorEstaca(StartStaEdit.Text, g_alignArr(ListView.SelectedItems.Item(0).Index))
+        g_EndStation = Util.valorEstaca(EndStaEdit.Text, g_alignArr(ListView.SelectedItems.Item(0).Index))
         g_oAlignment = g_alignArr(ListView.SelectedItems.Item(0).Index)
 
     End Sub

@@ -230,7 +230,7 @@ Public Class frmVerticalporEstaca
 
     Private Function GetRoundedStationVal(ByVal rawVal As Double, ByVal oAlignment As AeccAlignment) As Double
 
-        GetRoundedStationVal = General.GetRawStation(Util.formataEstacaExibeVerticalPorEstaca(oAlignment, rawVal))
+        GetRoundedStationVal = Util.valorEstaca(Util.formataEstacaExibeVerticalPorEstaca(oAlignment, rawVal), oAlignment)
 
     End Function
 
@@ -284,7 +284,7 @@ Public Class frmVerticalporEstaca
             End If
 
             Try
-                dEndSta = General.GetRawStation(EndStaEdit.Text)
+                dEndSta = Util.valorEstaca(EndStaEdit.Text, g_oProfile.Alignment)
             Catch ex As Autodesk.AutoCAD.Runtime.Exception
                 MsgBox("Please input right format for station.")
                 dEndSta = g_EndStation
@@ -356,7 +356,7 @@ Public Class frmVerticalporEstaca
                 End If
 
                 Try
-                    dStartSta = General.GetRawStation(StartStaEdit.Text)
+                    dStartSta = Util.valorEstaca(StartStaEdit.Text, g_oProfile.Alignment)
                 Catch ex As Autodesk.AutoCAD.Runtime.Exception
                     MsgBox("Please input right format for station.")
                     dStartSta = g_StartStation
@@ -562,8 +562,8 @@ Public Class frmVerticalporEstaca
         StartStaEdit.Text = ListView.SelectedItems(CInt(0)).SubItems(CInt(3)).Text
         EndStaEdit.Text = ListView.SelectedItems(CInt(0)).SubItems(CInt(4)).Text
 
-        g_StartStation = General.GetRawStation(StartStaEdit.Text)
-        g_EndStation = General.GetRawStation(EndStaEdit.Text)
+        g_StartStation = Util.valorEstaca(StartStaEdit.Text, g_profileArr(CInt(ListView.SelectedItems(CInt(0)).Index)).Alignment)
+        g_EndStation = Util.valorEstaca(EndStaEdit.Text, g_profileArr(CInt(ListView.SelectedItems(CInt(0)).Index)).Alignment)
 
         ' The profile is looked up through the item index; see the g_profileArr ordering in
         ' FillGrid.

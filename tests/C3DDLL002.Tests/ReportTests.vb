@@ -212,4 +212,32 @@ Public Class ReportTests
         Assert.Equal("    Table 3 x 3 at (51.000, 38.000), columns 9 wide: 1 | 2 | 33 / 3.500 | 5.000 | 6.766 / 102.090 | 102.030 | 100.853", sheet(9))
     End Sub
 
+    ''' <summary>
+    ''' Horizontal por Estaca with 5+0 and 15+0 typed as a user does (each box rewrites its station
+    ''' when it loses focus): stations of 20 only inside the range; the start, every geometry point
+    ''' and the end stay.
+    ''' </summary>
+    <Fact>
+    Public Sub HorizontalPorEstacaKeepsTheTypedRange()
+        Dim dwg As String = Jobs.Drawing("Estaca.xml")
+        Dim report As String = Path.Combine(Path.GetDirectoryName(dwg), "RelHorizontalporEstaca.xls")
+        File.Delete(report)
+        Assert.Empty(Jobs.Run(Of frmHorizontalporEstaca)(dwg, "executarhorizontalestaca",
+            Sub(f)
+                Dim list As ListView = Jobs.Find(Of ListView)(f, "ListView")
+                list.Items(0).Selected = True
+                For Each typed As String() In {New String() {"StartStaEdit", "5+0.000"}, New String() {"EndStaEdit", "15+0.000"}}
+                    Dim box As TextBox = Jobs.Find(Of TextBox)(f, typed(0))
+                    box.Focus()
+                    box.Text = typed(1)
+                    list.Focus()
+                Next
+                Jobs.Find(Of Button)(f, "ExecuteButton").PerformClick()
+            End Sub))
+        Using s As New FileStream(report, FileMode.Open, FileAccess.Read)
+            Assert.Equal({"0+10.000", "5+0.000", "6+0.000", "7+0.000", "7+15.000 PC", "8+0.000", "9+0.000", "10+0.000", "11+0.000", "12+0.000",
+                          "12+15.000 PT", "13+0.000", "14+0.000", "15+0.000", "17+15.000 TE", "19+15.000 EC", "22+15.000 CE", "24+15.000 ET", "30+0.000"}, Column(New HSSFWorkbook(s).GetSheetAt(0), 1))
+        End Using
+    End Sub
+
 End Class
