@@ -179,7 +179,7 @@ Public Class frmAlinhamentoHorizontal
     ''' because the raw value has more decimals.
     ''' </summary>
     Private Function GetRoundedStationVal(rawVal As Double, oAlignment As AeccAlignment) As Double
-        Return General.GetRawStation(formataEstacaExibeAlinhHorizontal(oAlignment, rawVal))
+        Return Util.valorEstaca(formataEstacaExibeAlinhHorizontal(oAlignment, rawVal), oAlignment)
     End Function
 
     Private Sub HelpButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles HelpButton.Click
@@ -214,7 +214,7 @@ Public Class frmAlinhamentoHorizontal
                 Exit Sub
             End If
             Try
-                endSta = General.GetRawStation(EndStaEdit.Text)
+                endSta = Util.valorEstaca(EndStaEdit.Text, g_oAlignment)
             Catch ex As Autodesk.AutoCAD.Runtime.Exception
                 MsgBox("Please input right format for station.")
                 endSta = g_EndStation
@@ -266,7 +266,7 @@ Public Class frmAlinhamentoHorizontal
                 Exit Sub
             End If
             Try
-                startSta = General.GetRawStation(StartStaEdit.Text)
+                startSta = Util.valorEstaca(StartStaEdit.Text, g_oAlignment)
             Catch ex As Autodesk.AutoCAD.Runtime.Exception
                 MsgBox("Please input right format for station.")
                 startSta = g_StartStation
@@ -386,8 +386,8 @@ Public Class frmAlinhamentoHorizontal
                     If oAlignment Is Nothing = False Then
                         ' The stations are parsed again from the row text, so each ticked row uses
                         ' whatever was last shown in its cells.
-                        dStartStation = General.GetRawStation(oProjectItem.SubItems(nStationStartIndex).Text)
-                        dEndStation = General.GetRawStation(oProjectItem.SubItems(nStationEndIndex).Text)
+                        dStartStation = Util.valorEstaca(oProjectItem.SubItems(nStationStartIndex).Text, oAlignment)
+                        dEndStation = Util.valorEstaca(oProjectItem.SubItems(nStationEndIndex).Text, oAlignment)
 
                         ' Each append call returns the next lStartSta as numeric text for the
                         ' following alignment. Any non-numeric return is treated as a message and
@@ -432,8 +432,8 @@ Public Class frmAlinhamentoHorizontal
         ' stations are parsed only after the boxes are filled.
         StartStaEdit.Text = ListView.SelectedItems(0).SubItems(nStationStartIndex).Text
         EndStaEdit.Text = ListView.SelectedItems(0).SubItems(nStationEndIndex).Text
-        g_StartStation = General.GetRawStation(StartStaEdit.Text)
-        g_EndStation = General.GetRawStation(EndStaEdit.Text)
+        g_StartStation = Util.valorEstaca(StartStaEdit.Text, g_alignArr(ListView.SelectedItems(0).Index))
+        g_EndStation = Util.valorEstaca(EndStaEdit.Text, g_alignArr(ListView.SelectedItems(0).Index))
         g_oAlignment = g_alignArr(ListView.SelectedItems(0).Index)
     End Sub
 

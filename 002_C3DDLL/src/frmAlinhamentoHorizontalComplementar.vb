@@ -223,7 +223,7 @@ Public Class frmAlinhamentoHorizontalComplementar
     ''' failing the range check because of rounding.
     ''' </summary>
     Private Function GetRoundedStationVal(ByVal rawVal As Double, ByVal oAlignment As AeccAlignment) As Double
-        GetRoundedStationVal = General.GetRawStation(Util.formataEstacaExibeAlinhHorizontal(oAlignment, rawVal))
+        GetRoundedStationVal = Util.valorEstaca(Util.formataEstacaExibeAlinhHorizontal(oAlignment, rawVal), oAlignment)
     End Function
 
     Private Sub HelpButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles HelpButton.Click
@@ -243,7 +243,7 @@ Public Class frmAlinhamentoHorizontalComplementar
     Private Sub EndStaEdit_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles EndStaEdit.KeyPress
         Try
             ' Only beeps. It does not set e.Handled, so the key is still entered; bad text is
-            ' caught when GetRawStation parses it on LostFocus.
+            ' caught when valorEstaca parses it on LostFocus.
             If (e.KeyChar <> Chr(8)) And ((e.KeyChar < "0"c) Or (e.KeyChar > "9"c)) And (e.KeyChar <> "."c) And (e.KeyChar <> "+") And (e.KeyChar <> "-") Then
                 Beep()
             End If
@@ -268,7 +268,7 @@ Public Class frmAlinhamentoHorizontalComplementar
             End If
 
             Try
-                station = General.GetRawStation(EndStaEdit.Text)
+                station = Util.valorEstaca(EndStaEdit.Text, g_oAlignment)
             Catch exStation As Autodesk.AutoCAD.Runtime.Exception
 
                 MsgBox("Please input right format for station.")
@@ -325,7 +325,7 @@ Public Class frmAlinhamentoHorizontalComplementar
             End If
 
             Try
-                station = General.GetRawStation(StartStaEdit.Text)
+                station = Util.valorEstaca(StartStaEdit.Text, g_oAlignment)
             Catch exStation As Autodesk.AutoCAD.Runtime.Exception
 
                 MsgBox("Please input right format for station.")
@@ -510,8 +510,8 @@ Public Class frmAlinhamentoHorizontalComplementar
         StartStaEdit.Text = ListView.SelectedItems.Item(0).SubItems(nStationStartIndex).Text
         EndStaEdit.Text = ListView.SelectedItems.Item(0).SubItems(nStationEndIndex).Text
 
-        g_StartStation = General.GetRawStation(StartStaEdit.Text)
-        g_EndStation = General.GetRawStation(EndStaEdit.Text)
+        g_StartStation = Util.valorEstaca(StartStaEdit.Text, g_alignArr(ListView.SelectedItems.Item(0).Index))
+        g_EndStation = Util.valorEstaca(EndStaEdit.Text, g_alignArr(ListView.SelectedItems.Item(0).Index))
 
         g_oAlignment = g_alignArr(ListView.SelectedItems.Item(0).Index)
 

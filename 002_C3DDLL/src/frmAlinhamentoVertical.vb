@@ -231,7 +231,7 @@ Public Class frmAlinhamentoVertical
         rawString = oAlignment.GetStationStringWithEquations(rawVal)
         validString = rawString
         'Round the string back into double
-        GetRoundedStationVal = General.GetRawStation(validString)
+        GetRoundedStationVal = Util.valorEstaca(validString, oAlignment)
 
     End Function
 
@@ -285,7 +285,7 @@ Public Class frmAlinhamentoVertical
                 StartStaEdit.Text = ""
             Else
                 Try
-                    tmpStation = General.GetRawStation(EndStaEdit.Text)
+                    tmpStation = valorEstacaV(EndStaEdit.Text, g_oProfile)
 
                 Catch ex As Autodesk.AutoCAD.Runtime.Exception
                     MsgBox("Please input right format for station.")
@@ -362,7 +362,7 @@ Public Class frmAlinhamentoVertical
                 StartStaEdit.Text = ""
             Else
                 Try
-                    tmpStation = General.GetRawStation(StartStaEdit.Text)
+                    tmpStation = valorEstacaV(StartStaEdit.Text, g_oProfile)
 
                 Catch ex As Autodesk.AutoCAD.Runtime.Exception
                     MsgBox("Please input right format for station.")
@@ -542,8 +542,8 @@ Public Class frmAlinhamentoVertical
         EndStaEdit.Text = ListView.SelectedItems(0).SubItems(4).Text
 
         ' These become the cross-limits checked in both LostFocus handlers.
-        g_StartStation = General.GetRawStation(StartStaEdit.Text)
-        g_EndStation = General.GetRawStation(EndStaEdit.Text)
+        g_StartStation = valorEstacaV(StartStaEdit.Text, g_profileArr(ListView.SelectedItems(0).Index))
+        g_EndStation = valorEstacaV(EndStaEdit.Text, g_profileArr(ListView.SelectedItems(0).Index))
 
         g_oProfile = g_profileArr(ListView.SelectedItems(0).Index)
 

@@ -26,8 +26,12 @@ Public Class ReportTests
                 For Each item As ListViewItem In Jobs.Find(Of ListView)(f, "ListView").Items
                     item.Checked = item.SubItems(1).Text = name
                     If item.Checked AndAlso startStation IsNot Nothing Then
+                        ' Typed as a user does: the box checks and rewrites it when it loses focus.
                         item.Selected = True
-                        Jobs.Find(Of TextBox)(f, "StartStaEdit").Text = startStation
+                        Dim box As TextBox = Jobs.Find(Of TextBox)(f, "StartStaEdit")
+                        box.Focus()
+                        box.Text = startStation
+                        item.ListView.Focus()
                     End If
                 Next
                 Jobs.Find(Of Button)(f, "ExecuteButton").PerformClick()
@@ -105,7 +109,8 @@ Public Class ReportTests
 
     ''' <summary>
     ''' Alinhamento Vertical with the start station typed as 12+10.01, just past the first curve's
-    ''' PIV (12+10, station 250): the table starts at the second curve, the full station text read.
+    ''' PIV (12+10, station 250): the table starts at the second curve, the station text read as the
+    ''' list shows it, to its last digit.
     ''' </summary>
     <Fact>
     Public Sub AlinhamentoVerticalStartsAtTheTypedStation()
