@@ -728,7 +728,7 @@ Module DataExtractorNotaDeServico
                 Next
 
                 'TERRENO
-                final_Contador20 = matrizPontoCota(linhaMatriz, 199) * 2 + 2 + matrizPontoCota(linhaMatriz, 199) * 2
+                final_Contador20 = matrizPontoCota(linhaMatriz, 198) * 2 + 2 + matrizPontoCota(linhaMatriz, 199) * 2
                 numeroPonto = 1
 
                 For coluna_tabelaExcel = matrizPontoCota(linhaMatriz, 198) * 2 + 2 To final_Contador20 - 1
