@@ -6,8 +6,9 @@ Imports C3DDLL
 Imports Xunit
 
 ''' <summary>
-''' The jobs whose 002 code differs from 003's, run on the sample drawing (stubs/Drawings/Sample.xml):
-''' the macro, its dialog driven from the test, the report read back and checked against the drawing.
+''' The jobs whose 002 code differs from 003's, run on a copy of the sample drawing
+''' (Drawings/Sample.xml) and on Drawings/Estaca.xml: the macro, its dialog driven from the test,
+''' the report read back and checked against the drawing.
 ''' </summary>
 Public Class ReportTests
 
