@@ -9,7 +9,15 @@ passed=0; failed=0; status=0
 for dll in tests/*/bin/*/*Tests.dll; do
   [ -f "$dll" ] || continue
   xml="$(dirname "$dll")/results.xml"; rm -f "$xml"
-  xvfb-run -a mono "$runner" "$dll" -noshadow -parallel none -xml "$xml" || status=1
+  # libgdiplus lays text out with pango, which now and then corrupts its heap and aborts Mono
+  # (a native crash, not a test result); such a run is bounded in time and tried once more.
+  for try in 1 2; do
+    rm -f "$xml"; log="$(dirname "$dll")/runner.log"
+    timeout -k 10 300 xvfb-run -a mono "$runner" "$dll" -noshadow -parallel none -xml "$xml" 2>&1 | tee "$log"
+    code=${PIPESTATUS[0]}
+    grep -q "Native Crash Reporting" "$log" || break
+  done
+  [ "$code" -eq 0 ] || status=1
   if [ -f "$xml" ]; then
     p=$(grep -o ' passed="[0-9]*"' "$xml" | head -1 | tr -dc 0-9); f=$(grep -o ' failed="[0-9]*"' "$xml" | head -1 | tr -dc 0-9)
     passed=$((passed + p)); failed=$((failed + f))
