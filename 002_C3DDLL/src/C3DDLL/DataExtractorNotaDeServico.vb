@@ -158,7 +158,7 @@ Module DataExtractorNotaDeServico
 
         Dim documentos = AcadUtils.Application.AcadApplication.ActiveDocument
         Dim oApp2 As Autodesk.AECC.Interop.UiLand.AeccApplication
-        oApp2 = DLLC3DDLLCommands.oApp.GetInterfaceObject("AeccXUiLand.AeccApplication.6.0")
+        oApp2 = DLLC3DDLLCommands.oApp.GetInterfaceObject("AeccXUiLand.AeccApplication.13.2")
         Dim oDoc As Autodesk.AECC.Interop.UiLand.AeccDocument
         oDoc = oApp2.ActiveDocument
         ' Cleared at the start so entries from an earlier run do not remain.
