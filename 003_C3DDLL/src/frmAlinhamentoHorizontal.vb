@@ -208,7 +208,7 @@ Partial Public Class frmAlinhamentoHorizontal
     ''' precision the user sees in the boxes.
     ''' </summary>
     Private Function GetRoundedStationVal(ByVal rawVal As Double, ByVal oAlignment As Autodesk.AECC.Interop.Land.AeccAlignment) As Double
-        GetRoundedStationVal = General.GetRawStation(Util.formataEstacaExibeAlinhHorizontal(oAlignment, rawVal))
+        GetRoundedStationVal = Util.valorEstaca(Util.formataEstacaExibeAlinhHorizontal(oAlignment, rawVal), oAlignment)
     End Function
     Private Sub HelpButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles HelpButton.Click
         Try
@@ -244,7 +244,7 @@ Partial Public Class frmAlinhamentoHorizontal
             Else
 
                 Try
-                    rawVal = General.GetRawStation(Me.EndStaEdit.Text)
+                    rawVal = Util.valorEstaca(Me.EndStaEdit.Text, g_oAlignment)
                 Catch e1 As Autodesk.AutoCAD.Runtime.Exception
                     MsgBox("Please input right format for station.")
                     rawVal = g_EndStation
@@ -293,7 +293,7 @@ Partial Public Class frmAlinhamentoHorizontal
                 StartStaEdit.Text = ""
             Else
                 Try
-                    rawVal = General.GetRawStation(Me.StartStaEdit.Text)
+                    rawVal = Util.valorEstaca(Me.StartStaEdit.Text, g_oAlignment)
                 Catch e1 As Autodesk.AutoCAD.Runtime.Exception
                     MsgBox("Please input right format for station.")
                     rawVal = g_StartStation
@@ -405,8 +405,8 @@ Partial Public Class frmAlinhamentoHorizontal
 
                         ' Uses the row's own station columns, so rows that were never selected
                         ' keep their full alignment range.
-                        nIndexSta = General.GetRawStation(lvItem.SubItems().Item(nStationStartIndex).Text)
-                        nEndSta = General.GetRawStation(lvItem.SubItems().Item(nStationEndIndex).Text)
+                        nIndexSta = Util.valorEstaca(lvItem.SubItems().Item(nStationStartIndex).Text, oAlignment)
+                        nEndSta = Util.valorEstaca(lvItem.SubItems().Item(nStationEndIndex).Text, oAlignment)
                         ret = ReportWriter.AppendReportAlinhamentoHorizontal(oAlignment, nIndexSta, nEndSta, g_reportFileName, nRowIndex)
                         If IsNumeric(ret) Then
                             nRowIndex = Convert.ToInt32(ret)
@@ -445,8 +445,8 @@ Partial Public Class frmAlinhamentoHorizontal
         EndStaEdit.Enabled = True
         StartStaEdit.Text = ListView.SelectedItems.Item(0).SubItems().Item(nStationStartIndex).Text
         EndStaEdit.Text = ListView.SelectedItems.Item(0).SubItems().Item(nStationEndIndex).Text
-        g_StartStation = General.GetRawStation(StartStaEdit.Text)
-        g_EndStation = General.GetRawStation(EndStaEdit.Text)
+        g_StartStation = Util.valorEstaca(StartStaEdit.Text, g_alignArr(ListView.SelectedItems.Item(0).Index))
+        g_EndStation = Util.valorEstaca(EndStaEdit.Text, g_alignArr(ListView.SelectedItems.Item(0).Index))
         g_oAlignment = g_alignArr(ListView.SelectedItems.Item(0).Index)
     End Sub
     Private Sub FileSelectionButton_Click_(ByVal sender As Object, ByVal e As System.EventArgs) Handles FileSelectionButton.Click

@@ -212,7 +212,7 @@ Partial Public Class frmAlinhamentoHorizontalComplementar
 
     Private Function GetRoundedStationVal(ByVal rawVal As Double, ByVal oAlignment As AeccAlignment) As Double
         'Purpose:
-        ' This function formats the station value and calls General.GetRawStation to convert the string back.
+        ' This function formats the station value and calls Util.valorEstaca to convert the string back.
         'Input Parameters:
         '   rawVal - the raw station value.
         '   oAlignment - the selected alignment
@@ -224,7 +224,7 @@ Partial Public Class frmAlinhamentoHorizontalComplementar
         ' Formatting and parsing back gives the station at the precision shown in the edit boxes.
         ' The range checks then compare like with like, and a station typed exactly as displayed
         ' is not rejected for hidden decimals.
-        retVal = General.GetRawStation(Util.formataEstacaExibeAlinhHorizontal(oAlignment, rawVal))
+        retVal = Util.valorEstaca(Util.formataEstacaExibeAlinhHorizontal(oAlignment, rawVal), oAlignment)
 
 
         GetRoundedStationVal = retVal
@@ -281,7 +281,7 @@ Partial Public Class frmAlinhamentoHorizontalComplementar
             Try
                 ' A parse failure raised as an AutoCAD runtime exception keeps the previous end
                 ' station.
-                StationVal = General.GetRawStation(EndStaEdit.Text)
+                StationVal = Util.valorEstaca(EndStaEdit.Text, g_oAlignment)
             Catch ae As Autodesk.AutoCAD.Runtime.Exception
                 MsgBox("Please input right format for station.")
                 StationVal = g_EndStation
@@ -352,7 +352,7 @@ Partial Public Class frmAlinhamentoHorizontalComplementar
             Try
                 ' A parse failure raised as an AutoCAD runtime exception keeps the previous start
                 ' station.
-                StationVal = General.GetRawStation(StartStaEdit.Text)
+                StationVal = Util.valorEstaca(StartStaEdit.Text, g_oAlignment)
             Catch ae As Autodesk.AutoCAD.Runtime.Exception
                 MsgBox("Please input right format for station.")
                 StationVal = g_StartStation
@@ -534,8 +534,8 @@ Partial Public Class frmAlinhamentoHorizontalComplementar
         StartStaEdit.Text = ListView.SelectedItems.Item(0).SubItems(nStationStartIndex).Text
         EndStaEdit.Text = ListView.SelectedItems.Item(0).SubItems(nStationEndIndex).Text
 
-        g_StartStation = General.GetRawStation(StartStaEdit.Text)
-        g_EndStation = General.GetRawStation(EndStaEdit.Text)
+        g_StartStation = Util.valorEstaca(StartStaEdit.Text, g_alignArr(ListView.SelectedItems.Item(0).Index))
+        g_EndStation = Util.valorEstaca(EndStaEdit.Text, g_alignArr(ListView.SelectedItems.Item(0).Index))
 
         g_oAlignment = g_alignArr(ListView.SelectedItems.Item(0).Index)
 

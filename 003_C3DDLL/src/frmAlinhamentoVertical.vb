@@ -190,7 +190,7 @@ Public Class frmAlinhamentoVertical
         Dim stationStr As String
 
         stationStr = oAlignment.GetStationStringWithEquations(rawVal)
-        GetRoundedStationVal = GetRawStation(stationStr)
+        GetRoundedStationVal = Util.valorEstaca(stationStr, oAlignment)
 
     End Function
 
@@ -233,7 +233,7 @@ Public Class frmAlinhamentoVertical
             End If
 
             Try
-                stationVal = GetRawStation(EndStaEdit.Text)
+                stationVal = valorEstacaV(EndStaEdit.Text, g_oProfile)
             Catch formatEx As Autodesk.AutoCAD.Runtime.Exception
                 MsgBox("Please input right format for station.")
                 stationVal = g_EndStation
@@ -292,7 +292,7 @@ Public Class frmAlinhamentoVertical
             End If
 
             Try
-                stationVal = GetRawStation(StartStaEdit.Text)
+                stationVal = valorEstacaV(StartStaEdit.Text, g_oProfile)
             Catch formatEx As Autodesk.AutoCAD.Runtime.Exception
                 MsgBox("Please input right format for station.")
                 stationVal = g_StartStation
@@ -458,8 +458,8 @@ Public Class frmAlinhamentoVertical
         StartStaEdit.Text = ListView.SelectedItems(0).SubItems(3).Text
         EndStaEdit.Text = ListView.SelectedItems(0).SubItems(4).Text
 
-        g_StartStation = GetRawStation(StartStaEdit.Text)
-        g_EndStation = GetRawStation(EndStaEdit.Text)
+        g_StartStation = valorEstacaV(StartStaEdit.Text, g_profileArr(ListView.SelectedItems(0).Index))
+        g_EndStation = valorEstacaV(EndStaEdit.Text, g_profileArr(ListView.SelectedItems(0).Index))
 
 
         ' Set last, after g_StartStation and g_EndStation, which the LostFocus range checks

@@ -85,16 +85,22 @@ Public Class AlinhamentoVerticalTests
     End Sub
 
     ''' <summary>
-    ''' Estacas edited to 15+0 .. 30+0: only the PVI at 25+0 is in range; its curve keeps its
+    ''' Estacas typed as 15+0 .. 30+0: only the PVI at 25+0 is in range; its curve keeps its
     ''' number and the grades of the whole profile.
     ''' </summary>
     <Fact>
     Public Sub StationRangeKeepsThePVIsInsideIt()
         Dim sheet As ISheet = Nothing
         Assert.Empty(Run(Sub(f)
-                             Jobs.Find(Of ListView)(f, "ListView").Items(0).Selected = True
-                             Jobs.Find(Of TextBox)(f, "StartStaEdit").Text = "15+0"
-                             Jobs.Find(Of TextBox)(f, "EndStaEdit").Text = "30+0"
+                             Dim list As ListView = Jobs.Find(Of ListView)(f, "ListView")
+                             list.Items(0).Selected = True
+                             ' Typed as a user does: each box checks and rewrites its station when it loses focus.
+                             For Each typed As String() In {New String() {"StartStaEdit", "15+0"}, New String() {"EndStaEdit", "30+0"}}
+                                 Dim box As TextBox = Jobs.Find(Of TextBox)(f, typed(0))
+                                 box.Focus()
+                                 box.Text = typed(1)
+                                 list.Focus()
+                             Next
                          End Sub, sheet))
         AssertRow(sheet, 8, "PCV", "23+0.000", 98.8, -2)
         AssertRow(sheet, 9, "PIV", "25+0.000", 98, Nothing)

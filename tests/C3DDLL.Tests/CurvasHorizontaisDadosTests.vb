@@ -21,16 +21,30 @@ Public Class CurvasHorizontaisDadosTests
         Assert.Equal(easting, Cell(sheet, row, 6).NumericCellValue, 6)
     End Sub
 
-    ''' <summary>Runs VIA_PERMANENTE on Curvas.xml with only the alignment at listIndex checked.</summary>
-    Private Shared Function Run(ByVal listIndex As Integer) As ISheet
+    ''' <summary>
+    ''' Runs VIA_PERMANENTE on Curvas.xml with only the alignment at listIndex checked; a start
+    ''' station, if given, is typed as a user does and its row must keep it as typed.
+    ''' </summary>
+    Private Shared Function Run(ByVal listIndex As Integer, Optional ByVal startStation As String = Nothing) As ISheet
         Dim dwg As String = Jobs.Drawing("Curvas.xml")
         Dim report As String = Path.Combine(Path.GetDirectoryName(dwg), "RelAlinhamentoHorizontalComplementar.xls")
         File.Delete(report)
+        Dim rowStart As String = Nothing
         Assert.Empty(Jobs.Run(Of frmAlinhamentoHorizontalComplementar)(dwg, "VIA_PERMANENTE",
             Sub(f)
-                Jobs.Find(Of ListView)(f, "ListView").Items(1 - listIndex).Checked = False
+                Dim list As ListView = Jobs.Find(Of ListView)(f, "ListView")
+                list.Items(1 - listIndex).Checked = False
+                If startStation IsNot Nothing Then
+                    list.Items(listIndex).Selected = True
+                    Dim box As TextBox = Jobs.Find(Of TextBox)(f, "StartStaEdit")
+                    box.Focus()
+                    box.Text = startStation
+                    list.Focus()
+                    rowStart = list.Items(listIndex).SubItems(3).Text
+                End If
                 Jobs.Find(Of Button)(f, "ExecuteButton").PerformClick()
             End Sub))
+        Assert.Equal(startStation, rowStart)
         Using s As New FileStream(report, FileMode.Open, FileAccess.Read)
             Return New HSSFWorkbook(s).GetSheetAt(0)
         End Using
@@ -40,11 +54,12 @@ Public Class CurvasHorizontaisDadosTests
     ''' Curvas Horizontais - Dados through the typed command: one block per entity of the alignment
     ''' (tangent, quarter circle of radius 100 to the right, tangent, spiral-curve-spiral group,
     ''' tangent) with the entity's values: the tangent's length and azimuth, the arc's radius,
-    ''' centre and PI, the group's stations and its TS and ST points.
+    ''' centre and PI, the group's stations and its TS and ST points; a start station typed as the
+    ''' list shows it (10+0.000) is taken as it reads.
     ''' </summary>
     <Fact>
     Public Sub BlocksHoldTheValuesOfEachEntity()
-        Dim sheet As ISheet = Run(0)
+        Dim sheet As ISheet = Run(0, "10+0.000")
         Dim scs As AeccAlignmentSCSGroup = New Autodesk.AECC.Interop.UiLand.AeccApplicationClass().ActiveDocument.AlignmentsSiteless.Item(0).Entities.Item(3)
 
         Assert.Equal({"TANGENTE", "CURVA CIRCULAR", "TANGENTE", "ESPIRAL", "TANGENTE"},

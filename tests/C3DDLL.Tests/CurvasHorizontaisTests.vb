@@ -21,6 +21,7 @@ Public Class CurvasHorizontaisTests
     ''' Curvas Horizontais - Coordenadas: the dialog lists the siteless alignment and the one in the
     ''' site; with only the first checked, Criar Relatório writes RelAlinhamentoHorizontal.xls beside
     ''' the drawing with its table: start, the circular curve, the spiral-curve-spiral group, end.
+    ''' Its stations typed as the list shows them (10+0.000 .. 21+7.080) are taken as they read.
     ''' </summary>
     <Fact>
     Public Sub ReportHoldsTheCoordinatesAndStationsOfTheGeometry()
@@ -35,10 +36,19 @@ Public Class CurvasHorizontaisTests
                     listed.Add(item.SubItems(1).Text)
                 Next
                 list.Items(1).Checked = False
+                ' Typed as a user does: each box checks and rewrites its station when it loses focus.
+                list.Items(0).Selected = True
+                For Each typed As String() In {New String() {"StartStaEdit", "10+0.000"}, New String() {"EndStaEdit", "21+7.080"}}
+                    Dim box As TextBox = Jobs.Find(Of TextBox)(f, typed(0))
+                    box.Focus()
+                    box.Text = typed(1)
+                    list.Focus()
+                Next
+                listed.Add(list.Items(0).SubItems(3).Text & " .. " & list.Items(0).SubItems(4).Text)
                 Jobs.Find(Of Button)(f, "ExecuteButton").PerformClick()
             End Sub)
         Assert.Empty(shown)
-        Assert.Equal({"Eixo", "Ramo"}, listed)
+        Assert.Equal({"Eixo", "Ramo", "10+0.000 .. 21+7.080"}, listed)
 
         Dim scs As AeccAlignmentSCSGroup = New Autodesk.AECC.Interop.UiLand.AeccApplicationClass().ActiveDocument.AlignmentsSiteless.Item(0).Entities.Item(3)
         Using s As New FileStream(report, FileMode.Open, FileAccess.Read)
