@@ -8,12 +8,6 @@ Namespace My.Resources
 
         Private Shared resourceMan As Global.System.Resources.ResourceManager
 
-        Private Shared resourceCulture As Global.System.Globalization.CultureInfo
-
-        Friend Sub New()
-            MyBase.New()
-        End Sub
-
         <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)> _
         Friend Shared ReadOnly Property ResourceManager() As Global.System.Resources.ResourceManager
             Get
@@ -25,22 +19,12 @@ Namespace My.Resources
             End Get
         End Property
 
-        <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)> _
-        Friend Shared Property Culture() As Global.System.Globalization.CultureInfo
-            Get
-                Return resourceCulture
-            End Get
-            Set(ByVal value As Global.System.Globalization.CultureInfo)
-                resourceCulture = value
-            End Set
-        End Property
-
         '''<summary>
         '''  O desenho {0} não contém corredores.
         '''</summary>
         Friend Shared ReadOnly Property Msg_No_Corridors_In_Drawing() As String
             Get
-                Return ResourceManager.GetString("Msg_No_Corridors_In_Drawing", resourceCulture)
+                Return ResourceManager.GetString("Msg_No_Corridors_In_Drawing")
             End Get
         End Property
 
@@ -49,7 +33,7 @@ Namespace My.Resources
         '''</summary>
         Friend Shared ReadOnly Property NSTabela_Html_At() As String
             Get
-                Return ResourceManager.GetString("NSTabela_Html_At", resourceCulture)
+                Return ResourceManager.GetString("NSTabela_Html_At")
             End Get
         End Property
 
@@ -58,7 +42,7 @@ Namespace My.Resources
         '''</summary>
         Friend Shared ReadOnly Property NSTabela_Html_C() As String
             Get
-                Return ResourceManager.GetString("NSTabela_Html_C", resourceCulture)
+                Return ResourceManager.GetString("NSTabela_Html_C")
             End Get
         End Property
 
@@ -67,7 +51,7 @@ Namespace My.Resources
         '''</summary>
         Friend Shared ReadOnly Property NSTabela_Html_F() As String
             Get
-                Return ResourceManager.GetString("NSTabela_Html_F", resourceCulture)
+                Return ResourceManager.GetString("NSTabela_Html_F")
             End Get
         End Property
 
@@ -76,7 +60,7 @@ Namespace My.Resources
         '''</summary>
         Friend Shared ReadOnly Property NotasServico_Html_Title() As String
             Get
-                Return ResourceManager.GetString("NotasServico_Html_Title", resourceCulture)
+                Return ResourceManager.GetString("NotasServico_Html_Title")
             End Get
         End Property
 
@@ -85,7 +69,7 @@ Namespace My.Resources
         '''</summary>
         Friend Shared ReadOnly Property NotasServico_Msg_Added() As String
             Get
-                Return ResourceManager.GetString("NotasServico_Msg_Added", resourceCulture)
+                Return ResourceManager.GetString("NotasServico_Msg_Added")
             End Get
         End Property
 
@@ -94,7 +78,7 @@ Namespace My.Resources
         '''</summary>
         Friend Shared ReadOnly Property NotasServico_Msg_NoAlignment() As String
             Get
-                Return ResourceManager.GetString("NotasServico_Msg_NoAlignment", resourceCulture)
+                Return ResourceManager.GetString("NotasServico_Msg_NoAlignment")
             End Get
         End Property
 
@@ -103,7 +87,7 @@ Namespace My.Resources
         '''</summary>
         Friend Shared ReadOnly Property NotasServico_Msg_NoComponent() As String
             Get
-                Return ResourceManager.GetString("NotasServico_Msg_NoComponent", resourceCulture)
+                Return ResourceManager.GetString("NotasServico_Msg_NoComponent")
             End Get
         End Property
 
@@ -112,7 +96,7 @@ Namespace My.Resources
         '''</summary>
         Friend Shared ReadOnly Property NotasServico_Msg_NoLine() As String
             Get
-                Return ResourceManager.GetString("NotasServico_Msg_NoLine", resourceCulture)
+                Return ResourceManager.GetString("NotasServico_Msg_NoLine")
             End Get
         End Property
 
@@ -121,7 +105,7 @@ Namespace My.Resources
         '''</summary>
         Friend Shared ReadOnly Property NotasServico_Msg_NoLineGrp() As String
             Get
-                Return ResourceManager.GetString("NotasServico_Msg_NoLineGrp", resourceCulture)
+                Return ResourceManager.GetString("NotasServico_Msg_NoLineGrp")
             End Get
         End Property
 
@@ -130,7 +114,7 @@ Namespace My.Resources
         '''</summary>
         Friend Shared ReadOnly Property NotasServico_Msg_NoSampleLine() As String
             Get
-                Return ResourceManager.GetString("NotasServico_Msg_NoSampleLine", resourceCulture)
+                Return ResourceManager.GetString("NotasServico_Msg_NoSampleLine")
             End Get
         End Property
 
@@ -139,7 +123,7 @@ Namespace My.Resources
         '''</summary>
         Friend Shared ReadOnly Property NotasServico_Msg_SelectCorridor() As String
             Get
-                Return ResourceManager.GetString("NotasServico_Msg_SelectCorridor", resourceCulture)
+                Return ResourceManager.GetString("NotasServico_Msg_SelectCorridor")
             End Get
         End Property
 
@@ -148,7 +132,7 @@ Namespace My.Resources
         '''</summary>
         Friend Shared ReadOnly Property NotasServico_Msg_SelectReject() As String
             Get
-                Return ResourceManager.GetString("NotasServico_Msg_SelectReject", resourceCulture)
+                Return ResourceManager.GetString("NotasServico_Msg_SelectReject")
             End Get
         End Property
     End Class

@@ -222,16 +222,11 @@ Namespace Microsoft.Office.Interop.Excel
         End Property
 
         ''' <summary>
-        ''' Setting writes the value into every cell of the range (a merged area keeps it in its
-        ''' top-left cell only): text that reads as a number in the current culture becomes a
-        ''' number, "" empties the cell. Getting reads the top-left cell.
+        ''' Writes the value into every cell of the range (a merged area keeps it in its top-left
+        ''' cell only): text that reads as a number in the current culture becomes a number, ""
+        ''' empties the cell.
         ''' </summary>
-        Public Property FormulaR1C1 As Object
-            Get
-                Dim c As ICell = ws.Cell(Row1, Col1)
-                If c.CellType = CellType.Numeric Then Return c.NumericCellValue
-                Return c.ToString()
-            End Get
+        Public WriteOnly Property FormulaR1C1 As Object
             Set(ByVal value As Object)
                 Dim text As String = If(value Is Nothing, "", value.ToString())
                 Dim number As Double

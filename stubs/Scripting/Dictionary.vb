@@ -2,7 +2,7 @@
 ' Servico extractor and report writer call. Keys keep the order they were added in.
 Namespace Scripting
 
-    Partial Public Class Dictionary
+    Public Class Dictionary
         Private ReadOnly items As New System.Collections.Specialized.OrderedDictionary
 
         Public ReadOnly Property Count As Integer

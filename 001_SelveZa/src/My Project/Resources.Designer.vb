@@ -9,8 +9,6 @@ Namespace My.Resources
 
         Private resourceMan As Global.System.Resources.ResourceManager
 
-        Private resourceCulture As Global.System.Globalization.CultureInfo
-
         <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)> _
         Friend ReadOnly Property ResourceManager() As Global.System.Resources.ResourceManager
             Get
@@ -22,34 +20,21 @@ Namespace My.Resources
             End Get
         End Property
 
-        <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)> _
-        Friend Property Culture() As Global.System.Globalization.CultureInfo
-            Get
-                Return resourceCulture
-            End Get
-            Set(ByVal value As Global.System.Globalization.CultureInfo)
-                resourceCulture = value
-            End Set
-        End Property
-
         Friend ReadOnly Property AddButton() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("AddButton", resourceCulture)
-                Return CType(obj, System.Drawing.Bitmap)
+                Return CType(ResourceManager.GetObject("AddButton"), System.Drawing.Bitmap)
             End Get
         End Property
 
         Friend ReadOnly Property Delete() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("Delete", resourceCulture)
-                Return CType(obj, System.Drawing.Bitmap)
+                Return CType(ResourceManager.GetObject("Delete"), System.Drawing.Bitmap)
             End Get
         End Property
 
         Friend ReadOnly Property PickEntityBmp() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("PickEntityBmp", resourceCulture)
-                Return CType(obj, System.Drawing.Bitmap)
+                Return CType(ResourceManager.GetObject("PickEntityBmp"), System.Drawing.Bitmap)
             End Get
         End Property
     End Module
