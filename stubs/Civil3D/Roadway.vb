@@ -33,7 +33,7 @@ Namespace Autodesk.AECC.Interop.UiRoadway
 
         Public Overridable ReadOnly Property Corridors As Autodesk.AECC.Interop.Roadway.AeccCorridors
             Get
-                Return New Autodesk.AECC.Interop.Roadway.AeccCorridors With {.Items = Drawing.Corridors}
+                Return New Autodesk.AECC.Interop.Roadway.AeccCorridors(Drawing.Corridors)
             End Get
         End Property
     End Class
@@ -50,31 +50,19 @@ Namespace Autodesk.AECC.Interop.Roadway
     End Class
 
     Partial Public Class AeccCorridors
-        Implements IEnumerable
-        Friend Items As List(Of AeccCorridor)
-        Public ReadOnly Property Count As Integer
-            Get
-                Return Items.Count
-            End Get
-        End Property
-        Default Public ReadOnly Property Item(ByVal index As Object) As AeccCorridor
-            Get
-                If TypeOf index Is String Then Return Items.Find(Function(c) c.Name = CStr(index))
-                Return Items(CInt(index))
-            End Get
-        End Property
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return Items.GetEnumerator()
-        End Function
+        Inherits AeccCollection(Of AeccCorridor)
+        Friend Sub New(ByVal items As IList(Of AeccCorridor))
+            MyBase.New(items)
+        End Sub
     End Class
 
     Partial Public Class AeccCorridor
-        Public Property Name As String
+        Public Property Name As String Implements IAeccCorridor.Name
         Public Property Description As String = ""
         Friend ReadOnly BaselineList As New List(Of AeccBaseline)
-        Public Overridable ReadOnly Property Baselines As AeccBaselines
+        Public Overridable ReadOnly Property Baselines As AeccBaselines Implements IAeccCorridor.Baselines
             Get
-                Return New AeccBaselines With {.Items = BaselineList}
+                Return New AeccBaselines(BaselineList)
             End Get
         End Property
         ''' <summary>The codes of the links of the corridor's assemblies, in the order they first occur.</summary>
@@ -92,29 +80,18 @@ Namespace Autodesk.AECC.Interop.Roadway
     End Class
 
     Partial Public Class AeccBaselines
-        Implements IEnumerable
-        Friend Items As List(Of AeccBaseline)
-        Public ReadOnly Property Count As Integer
-            Get
-                Return Items.Count
-            End Get
-        End Property
-        Default Public ReadOnly Property Item(ByVal index As Object) As AeccBaseline
-            Get
-                Return Items(CInt(index))
-            End Get
-        End Property
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return Items.GetEnumerator()
-        End Function
+        Inherits AeccCollection(Of AeccBaseline)
+        Friend Sub New(ByVal items As IList(Of AeccBaseline))
+            MyBase.New(items)
+        End Sub
     End Class
 
     Partial Public Class AeccBaseline
-        Public Property Alignment As AeccAlignment
-        Public Property Profile As AeccProfile
+        Public Property Alignment As AeccAlignment Implements IAeccBaseline.Alignment
+        Public Property Profile As AeccProfile Implements IAeccBaseline.Profile
         Friend Assembly As AssemblyDefinition
         ''' <summary>The baseline's assembly applied at the station, against the ground there.</summary>
-        Public Overridable Function AppliedAssembly(ByVal Station As Double) As AeccAppliedAssembly
+        Public Overridable Function AppliedAssembly(ByVal Station As Double) As AeccAppliedAssembly Implements IAeccBaseline.AppliedAssembly
             Dim links As List(Of AppliedLink) = Assembly.Apply(Profile.ElevationAt(Station), Alignment.Drawing.GroundAt(Alignment, Station))
             Return New AeccAppliedAssembly With {.Station = Station, .Links = links}
         End Function
@@ -124,7 +101,7 @@ Namespace Autodesk.AECC.Interop.Roadway
         Friend Station As Double
         Friend Links As List(Of AppliedLink)
         Public Overridable Function GetLinksByCode(ByVal Code As String) As AeccCalculatedLinks
-            Dim l As New AeccCalculatedLinks
+            Dim l As New AeccCalculatedLinks(New List(Of AeccCalculatedLink))
             For Each a As AppliedLink In Links
                 If Array.IndexOf(a.Codes, Code) >= 0 Then l.Items.Add(New AeccCalculatedLink With {.Station = Station, .Link = a})
             Next
@@ -133,11 +110,10 @@ Namespace Autodesk.AECC.Interop.Roadway
     End Class
 
     Partial Public Class AeccCalculatedLinks
-        Implements IEnumerable
-        Friend ReadOnly Items As New List(Of AeccCalculatedLink)
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return Items.GetEnumerator()
-        End Function
+        Inherits AeccCollection(Of AeccCalculatedLink)
+        Friend Sub New(ByVal items As IList(Of AeccCalculatedLink))
+            MyBase.New(items)
+        End Sub
     End Class
 
     Partial Public Class AeccCalculatedLink
@@ -146,7 +122,7 @@ Namespace Autodesk.AECC.Interop.Roadway
         ''' <summary>The link's start and end points.</summary>
         Public Overridable ReadOnly Property CalculatedPoints As AeccCalculatedPoints
             Get
-                Dim p As New AeccCalculatedPoints
+                Dim p As New AeccCalculatedPoints(New List(Of AeccCalculatedPoint))
                 p.Items.Add(New AeccCalculatedPoint With {.Station = Station, .Point = Link.StartPoint})
                 p.Items.Add(New AeccCalculatedPoint With {.Station = Station, .Point = Link.EndPoint})
                 Return p
@@ -155,11 +131,10 @@ Namespace Autodesk.AECC.Interop.Roadway
     End Class
 
     Partial Public Class AeccCalculatedPoints
-        Implements IEnumerable
-        Friend ReadOnly Items As New List(Of AeccCalculatedPoint)
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return Items.GetEnumerator()
-        End Function
+        Inherits AeccCollection(Of AeccCalculatedPoint)
+        Friend Sub New(ByVal items As IList(Of AeccCalculatedPoint))
+            MyBase.New(items)
+        End Sub
     End Class
 
     Partial Public Class AeccCalculatedPoint

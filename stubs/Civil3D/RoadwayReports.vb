@@ -34,18 +34,6 @@ Namespace Autodesk.AECC.Interop.Land
 
     Partial Public Class AeccSampleLineGroup
         Implements IAeccSampleLineGroup
-
-        Private ReadOnly Property IAeccSampleLineGroup_SampleLines As AeccSampleLines Implements IAeccSampleLineGroup.SampleLines
-            Get
-                Return SampleLines
-            End Get
-        End Property
-
-        Private ReadOnly Property IAeccSampleLineGroup_Parent As AeccAlignment Implements IAeccSampleLineGroup.Parent
-            Get
-                Return Parent
-            End Get
-        End Property
     End Class
 
     Public Interface IAeccSettingsDistance
@@ -88,14 +76,6 @@ Namespace Autodesk.AECC.Interop.Land
         aeccSectionDataLinear = 1
         aeccSectionDataLevel = 2
     End Enum
-
-    Partial Public Class AeccSampleLineGroups
-        Public ReadOnly Property Count As Integer
-            Get
-                Return Items.Count
-            End Get
-        End Property
-    End Class
 
     Partial Public Class AeccSections
         Implements IEnumerable
@@ -165,18 +145,6 @@ Namespace Autodesk.AECC.Interop.Roadway
 
     Partial Public Class AeccCorridor
         Implements IAeccCorridor
-
-        Private ReadOnly Property IAeccCorridor_Name As String Implements IAeccCorridor.Name
-            Get
-                Return Name
-            End Get
-        End Property
-
-        Private ReadOnly Property IAeccCorridor_Baselines As AeccBaselines Implements IAeccCorridor.Baselines
-            Get
-                Return Baselines
-            End Get
-        End Property
     End Class
 
     Public Interface IAeccBaseline
@@ -188,28 +156,6 @@ Namespace Autodesk.AECC.Interop.Roadway
 
     Partial Public Class AeccBaseline
         Implements IAeccBaseline
-
-        Private ReadOnly Property IAeccBaseline_Alignment As AeccAlignment Implements IAeccBaseline.Alignment
-            Get
-                Return Alignment
-            End Get
-        End Property
-
-        Private ReadOnly Property IAeccBaseline_Profile As AeccProfile Implements IAeccBaseline.Profile
-            Get
-                Return Profile
-            End Get
-        End Property
-
-        Private ReadOnly Property IAeccBaseline_Corridor As AeccCorridor Implements IAeccBaseline.Corridor
-            Get
-                Return Corridor
-            End Get
-        End Property
-
-        Private Function IAeccBaseline_AppliedAssembly(ByVal Station As Double) As AeccAppliedAssembly Implements IAeccBaseline.AppliedAssembly
-            Return AppliedAssembly(Station)
-        End Function
     End Class
 
     Partial Public Class AeccCorridor
@@ -223,7 +169,7 @@ Namespace Autodesk.AECC.Interop.Roadway
 
     Partial Public Class AeccBaseline
         ''' <summary>The corridor the baseline belongs to.</summary>
-        Public ReadOnly Property Corridor As AeccCorridor
+        Public ReadOnly Property Corridor As AeccCorridor Implements IAeccBaseline.Corridor
             Get
                 Return Alignment.Drawing.Corridors.Find(Function(c) c.BaselineList.Contains(Me))
             End Get
@@ -233,20 +179,12 @@ Namespace Autodesk.AECC.Interop.Roadway
     Partial Public Class AeccAppliedAssembly
         ''' <summary>Every link of the assembly at the station.</summary>
         Public Function GetLinks() As AeccCalculatedLinks
-            Dim l As New AeccCalculatedLinks
+            Dim l As New AeccCalculatedLinks(New List(Of AeccCalculatedLink))
             For Each a As Autodesk.AutoCAD.ApplicationServices.AppliedLink In Links
                 l.Items.Add(New AeccCalculatedLink With {.Station = Station, .Link = a})
             Next
             Return l
         End Function
-    End Class
-
-    Partial Public Class AeccCalculatedLinks
-        Public ReadOnly Property Count As Integer
-            Get
-                Return Items.Count
-            End Get
-        End Property
     End Class
 
 End Namespace

@@ -10,54 +10,35 @@ Namespace Autodesk.AECC.Interop.Land
         Friend ReadOnly SampleLineGroupList As New List(Of AeccSampleLineGroup)
         Public Overridable ReadOnly Property SampleLineGroups As AeccSampleLineGroups
             Get
-                Return New AeccSampleLineGroups With {.Items = SampleLineGroupList}
+                Return New AeccSampleLineGroups(SampleLineGroupList)
             End Get
         End Property
     End Class
 
     Partial Public Class AeccSampleLineGroups
-        Implements IEnumerable
-        Friend Items As List(Of AeccSampleLineGroup)
-        Default Public ReadOnly Property Item(ByVal index As Object) As AeccSampleLineGroup
-            Get
-                If TypeOf index Is String Then Return Items.Find(Function(g) g.Name = CStr(index))
-                Return Items(CInt(index))
-            End Get
-        End Property
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return Items.GetEnumerator()
-        End Function
+        Inherits AeccCollection(Of AeccSampleLineGroup)
+        Friend Sub New(ByVal items As IList(Of AeccSampleLineGroup))
+            MyBase.New(items)
+        End Sub
     End Class
 
     Partial Public Class AeccSampleLineGroup
         Public Property Name As String
         ''' <summary>The alignment the group samples.</summary>
-        Public Property Parent As AeccAlignment
+        Public Property Parent As AeccAlignment Implements IAeccSampleLineGroup.Parent
         Friend ReadOnly SampleLineList As New List(Of AeccSampleLine)
-        Public Overridable ReadOnly Property SampleLines As AeccSampleLines
+        Public Overridable ReadOnly Property SampleLines As AeccSampleLines Implements IAeccSampleLineGroup.SampleLines
             Get
-                Return New AeccSampleLines With {.Items = SampleLineList}
+                Return New AeccSampleLines(SampleLineList)
             End Get
         End Property
     End Class
 
     Partial Public Class AeccSampleLines
-        Implements IEnumerable
-        Friend Items As List(Of AeccSampleLine)
-        Public ReadOnly Property Count As Integer
-            Get
-                Return Items.Count
-            End Get
-        End Property
-        Default Public ReadOnly Property Item(ByVal index As Object) As AeccSampleLine
-            Get
-                If TypeOf index Is String Then Return Items.Find(Function(l) l.Name = CStr(index))
-                Return Items(CInt(index))
-            End Get
-        End Property
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return Items.GetEnumerator()
-        End Function
+        Inherits AeccCollection(Of AeccSampleLine)
+        Friend Sub New(ByVal items As IList(Of AeccSampleLine))
+            MyBase.New(items)
+        End Sub
     End Class
 
     Partial Public Class AeccSampleLine
@@ -72,7 +53,7 @@ Namespace Autodesk.AECC.Interop.Land
         ''' <summary>The section view drawn for the sample line, when the drawing file places one.</summary>
         Public Overridable ReadOnly Property SectionViews As AeccSectionViews
             Get
-                Dim v As New AeccSectionViews
+                Dim v As New AeccSectionViews(New List(Of AeccSectionView))
                 If ViewElement IsNot Nothing Then v.Items.Add(New AeccSectionView With {.Line = Me})
                 Return v
             End Get
@@ -96,17 +77,10 @@ Namespace Autodesk.AECC.Interop.Land
     End Class
 
     Partial Public Class AeccSectionViews
-        Friend ReadOnly Items As New List(Of AeccSectionView)
-        Public ReadOnly Property Count As Integer
-            Get
-                Return Items.Count
-            End Get
-        End Property
-        Default Public ReadOnly Property Item(ByVal index As Object) As AeccSectionView
-            Get
-                Return Items(CInt(index))
-            End Get
-        End Property
+        Inherits AeccCollection(Of AeccSectionView)
+        Friend Sub New(ByVal items As IList(Of AeccSectionView))
+            MyBase.New(items)
+        End Sub
     End Class
 
     ''' <summary>
