@@ -404,11 +404,6 @@ Namespace Autodesk.AECC.Interop.Land
                 Return 1 / Math.Abs(Segs(0).K0)
             End Get
         End Property
-        Public ReadOnly Property Clockwise As Boolean
-            Get
-                Return Segs(0).K0 > 0
-            End Get
-        End Property
         Public ReadOnly Property CenterEasting As Double
             Get
                 Return Segs(0).Center.E
@@ -438,16 +433,6 @@ Namespace Autodesk.AECC.Interop.Land
         Public ReadOnly Property A As Double
             Get
                 Return Math.Sqrt(Length / Math.Max(Math.Abs(Segs(0).K0), Math.Abs(Segs(0).K1)))
-            End Get
-        End Property
-        Public ReadOnly Property RadiusIn As Double
-            Get
-                Return If(Segs(0).K0 = 0, Double.PositiveInfinity, 1 / Math.Abs(Segs(0).K0))
-            End Get
-        End Property
-        Public ReadOnly Property RadiusOut As Double
-            Get
-                Return If(Segs(0).K1 = 0, Double.PositiveInfinity, 1 / Math.Abs(Segs(0).K1))
             End Get
         End Property
         ''' <summary>The spiral's PI: where the tangents at its two ends meet.</summary>
@@ -663,16 +648,6 @@ Namespace Autodesk.AECC.Interop.Land
         Public ReadOnly Property EndStation As Double
             Get
                 Return Station + CurveLength - CurveIn
-            End Get
-        End Property
-        Public ReadOnly Property BeginElevation As Double
-            Get
-                Return Profile.ElevationAt(BeginStation)
-            End Get
-        End Property
-        Public ReadOnly Property EndElevation As Double
-            Get
-                Return Profile.ElevationAt(EndStation)
             End Get
         End Property
     End Class
