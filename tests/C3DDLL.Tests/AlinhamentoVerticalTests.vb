@@ -1,14 +1,8 @@
-Imports System.IO
-Imports NPOI.HSSF.UserModel
 Imports NPOI.SS.UserModel
 Imports C3DDLL.C3DDLL
 Imports Xunit
 
 Public Class AlinhamentoVerticalTests
-
-    Private Shared Function Cell(ByVal sheet As ISheet, ByVal row As Integer, ByVal col As Integer) As ICell
-        Return sheet.GetRow(row - 1).GetCell(col - 1)
-    End Function
 
     ''' <summary>Ponto, Estaca, Cota and Declividade (%, blank on a curve's PIV) of a table row.</summary>
     Private Shared Sub AssertRow(ByVal sheet As ISheet, ByVal row As Integer, ByVal ponto As String, ByVal estaca As String, ByVal cota As Double, ByVal declividade As Double?)
@@ -36,19 +30,8 @@ Public Class AlinhamentoVerticalTests
         Next
     End Sub
 
-    Private Shared Function Run(ByVal drive As Action(Of frmAlinhamentoVertical), ByRef sheet As ISheet) As List(Of String)
-        Dim dwg As String = Jobs.Drawing("Vertical.xml")
-        Dim report As String = Path.Combine(Path.GetDirectoryName(dwg), "RelAlinhamentoVertical.xls")
-        File.Delete(report)
-        Dim shown As List(Of String) = Jobs.Run(Of frmAlinhamentoVertical)(dwg, "executarAlinhamentoVertical",
-            Sub(f)
-                drive(f)
-                Jobs.Find(Of Button)(f, "ExecuteButton").PerformClick()
-            End Sub)
-        Using s As New FileStream(report, FileMode.Open, FileAccess.Read)
-            sheet = New HSSFWorkbook(s).GetSheetAt(0)
-        End Using
-        Return shown
+    Private Shared Function Run(ByVal drive As Action(Of frmAlinhamentoVertical)) As ISheet
+        Return Jobs.Report(Of frmAlinhamentoVertical)("Vertical.xml", "executarAlinhamentoVertical", "RelAlinhamentoVertical.xls", drive)
     End Function
 
     ''' <summary>
@@ -61,12 +44,11 @@ Public Class AlinhamentoVerticalTests
     <Fact>
     Public Sub ReportGivesEachCurveFromThePVIs()
         Dim listed As New List(Of String)
-        Dim sheet As ISheet = Nothing
-        Assert.Empty(Run(Sub(f)
-                             For Each item As ListViewItem In Jobs.Find(Of ListView)(f, "ListView").Items
-                                 listed.Add(item.SubItems(1).Text)
-                             Next
-                         End Sub, sheet))
+        Dim sheet As ISheet = Run(Sub(f)
+                                      For Each item As ListViewItem In Jobs.Find(Of ListView)(f, "ListView").Items
+                                          listed.Add(item.SubItems(1).Text)
+                                      Next
+                                  End Sub)
         Assert.Equal({"Greide"}, listed)
 
         Assert.Equal("Greide", Cell(sheet, 4, 1).StringCellValue)
@@ -90,18 +72,12 @@ Public Class AlinhamentoVerticalTests
     ''' </summary>
     <Fact>
     Public Sub StationRangeKeepsThePVIsInsideIt()
-        Dim sheet As ISheet = Nothing
-        Assert.Empty(Run(Sub(f)
-                             Dim list As ListView = Jobs.Find(Of ListView)(f, "ListView")
-                             list.Items(0).Selected = True
-                             ' Typed as a user does: each box checks and rewrites its station when it loses focus.
-                             For Each typed As String() In {New String() {"StartStaEdit", "15+0"}, New String() {"EndStaEdit", "30+0"}}
-                                 Dim box As TextBox = Jobs.Find(Of TextBox)(f, typed(0))
-                                 box.Focus()
-                                 box.Text = typed(1)
-                                 list.Focus()
-                             Next
-                         End Sub, sheet))
+        Dim sheet As ISheet = Run(Sub(f)
+                                      Dim list As ListView = Jobs.Find(Of ListView)(f, "ListView")
+                                      list.Items(0).Selected = True
+                                      Jobs.TypeStation(f, list, "StartStaEdit", "15+0")
+                                      Jobs.TypeStation(f, list, "EndStaEdit", "30+0")
+                                  End Sub)
         AssertRow(sheet, 8, "PCV", "23+0.000", 98.8, -2)
         AssertRow(sheet, 9, "PIV", "25+0.000", 98, Nothing)
         AssertRow(sheet, 10, "PTV", "29+0.000", 98.8, 1)

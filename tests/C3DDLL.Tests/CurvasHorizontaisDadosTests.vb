@@ -1,15 +1,9 @@
-Imports System.IO
-Imports NPOI.HSSF.UserModel
 Imports NPOI.SS.UserModel
 Imports Autodesk.AECC.Interop.Land
 Imports C3DDLL.C3DDLL
 Imports Xunit
 
 Public Class CurvasHorizontaisDadosTests
-
-    Private Shared Function Cell(ByVal sheet As ISheet, ByVal row As Integer, ByVal col As Integer) As ICell
-        Return sheet.GetRow(row - 1).GetCell(col - 1)
-    End Function
 
     ''' <summary>A row's label and value (columns 1-2), then its point: label, station, northing, easting.</summary>
     Private Shared Sub AssertRow(ByVal sheet As ISheet, ByVal row As Integer, ByVal param As String, ByVal value As Double, ByVal ponto As String, ByVal estaca As String, ByVal northing As Double, ByVal easting As Double)
@@ -26,28 +20,19 @@ Public Class CurvasHorizontaisDadosTests
     ''' station, if given, is typed as a user does and its row must keep it as typed.
     ''' </summary>
     Private Shared Function Run(ByVal listIndex As Integer, Optional ByVal startStation As String = Nothing) As ISheet
-        Dim dwg As String = Jobs.Drawing("Curvas.xml")
-        Dim report As String = Path.Combine(Path.GetDirectoryName(dwg), "RelAlinhamentoHorizontalComplementar.xls")
-        File.Delete(report)
         Dim rowStart As String = Nothing
-        Assert.Empty(Jobs.Run(Of frmAlinhamentoHorizontalComplementar)(dwg, "VIA_PERMANENTE",
+        Dim sheet As ISheet = Jobs.Report(Of frmAlinhamentoHorizontalComplementar)("Curvas.xml", "VIA_PERMANENTE", "RelAlinhamentoHorizontalComplementar.xls",
             Sub(f)
                 Dim list As ListView = Jobs.Find(Of ListView)(f, "ListView")
                 list.Items(1 - listIndex).Checked = False
                 If startStation IsNot Nothing Then
                     list.Items(listIndex).Selected = True
-                    Dim box As TextBox = Jobs.Find(Of TextBox)(f, "StartStaEdit")
-                    box.Focus()
-                    box.Text = startStation
-                    list.Focus()
+                    Jobs.TypeStation(f, list, "StartStaEdit", startStation)
                     rowStart = list.Items(listIndex).SubItems(3).Text
                 End If
-                Jobs.Find(Of Button)(f, "ExecuteButton").PerformClick()
-            End Sub))
+            End Sub)
         Assert.Equal(startStation, rowStart)
-        Using s As New FileStream(report, FileMode.Open, FileAccess.Read)
-            Return New HSSFWorkbook(s).GetSheetAt(0)
-        End Using
+        Return sheet
     End Function
 
     ''' <summary>

@@ -1,5 +1,3 @@
-Imports System.IO
-Imports NPOI.HSSF.UserModel
 Imports NPOI.SS.UserModel
 Imports Autodesk.AECC.Interop.Land
 Imports C3DDLL.C3DDLL
@@ -12,22 +10,19 @@ Imports Xunit
 Public Class EstacaTests
 
     ''' <summary>The table's rows (label, then the numbers of the next columns) below the header at row 6.</summary>
-    Private Shared Function ReadTable(ByVal report As String, ByVal columns As Integer) As List(Of Object())
+    Private Shared Function ReadTable(ByVal sheet As ISheet, ByVal columns As Integer) As List(Of Object())
         Dim l As New List(Of Object())
-        Using s As New FileStream(report, FileMode.Open, FileAccess.Read)
-            Dim sheet As ISheet = New HSSFWorkbook(s).GetSheetAt(0)
-            Dim r As Integer = 6
-            While sheet.GetRow(r) IsNot Nothing AndAlso sheet.GetRow(r).GetCell(0) IsNot Nothing
-                Dim row As IRow = sheet.GetRow(r)
-                Dim values(columns) As Object
-                values(0) = row.GetCell(0).StringCellValue
-                For c As Integer = 1 To columns
-                    values(c) = row.GetCell(c).NumericCellValue
-                Next
-                l.Add(values)
-                r += 1
-            End While
-        End Using
+        Dim r As Integer = 6
+        While sheet.GetRow(r) IsNot Nothing AndAlso sheet.GetRow(r).GetCell(0) IsNot Nothing
+            Dim row As IRow = sheet.GetRow(r)
+            Dim values(columns) As Object
+            values(0) = row.GetCell(0).StringCellValue
+            For c As Integer = 1 To columns
+                values(c) = row.GetCell(c).NumericCellValue
+            Next
+            l.Add(values)
+            r += 1
+        End While
         Return l
     End Function
 
@@ -49,16 +44,8 @@ Public Class EstacaTests
         Return l
     End Function
 
-    Private Shared Function RunHorizontal(ByVal drive As Action(Of frmHorizontalporEstaca)) As List(Of Object())
-        Dim dwg As String = Jobs.Drawing("Estaca.xml")
-        Dim report As String = Path.Combine(Path.GetDirectoryName(dwg), "RelHorizontalporEstaca.xls")
-        File.Delete(report)
-        Assert.Empty(Jobs.Run(Of frmHorizontalporEstaca)(dwg, "executarhorizontalestaca",
-            Sub(f)
-                drive(f)
-                Jobs.Find(Of Button)(f, "ExecuteButton").PerformClick()
-            End Sub))
-        Return ReadTable(report, 2)
+    Private Shared Function RunHorizontal(ByVal drive As Action(Of frmHorizontalporEstaca), Optional ByVal drawing As String = "Estaca.xml") As List(Of Object())
+        Return ReadTable(Jobs.Report(drawing, "executarhorizontalestaca", "RelHorizontalporEstaca.xls", drive), 2)
     End Function
 
     ''' <summary>Northing and easting the geometry gives on the first tangent, the arc and the last tangent.</summary>
@@ -124,13 +111,8 @@ Public Class EstacaTests
             Sub(f)
                 Dim list As ListView = Jobs.Find(Of ListView)(f, "ListView")
                 list.Items(0).Selected = True
-                ' Typed as a user does: each box checks and rewrites its station when it loses focus.
-                For Each typed As String() In {New String() {"StartStaEdit", "5+0.000"}, New String() {"EndStaEdit", "15+0.000"}}
-                    Dim box As TextBox = Jobs.Find(Of TextBox)(f, typed(0))
-                    box.Focus()
-                    box.Text = typed(1)
-                    list.Focus()
-                Next
+                Jobs.TypeStation(f, list, "StartStaEdit", "5+0.000")
+                Jobs.TypeStation(f, list, "EndStaEdit", "15+0.000")
             End Sub)
 
         Dim expected As List(Of Tuple(Of Double, String)) = Stations(100, 300)
@@ -145,13 +127,8 @@ Public Class EstacaTests
     ''' </summary>
     <Fact>
     Public Sub HorizontalSpiralCurveGroupPTDoesNotOpenTheStart()
-        Dim dwg As String = Jobs.Drawing("Grupos.xml")
-        Dim report As String = Path.Combine(Path.GetDirectoryName(dwg), "RelHorizontalporEstaca.xls")
-        File.Delete(report)
-        Assert.Empty(Jobs.Run(Of frmHorizontalporEstaca)(dwg, "executarhorizontalestaca",
-            Sub(f) Jobs.Find(Of Button)(f, "ExecuteButton").PerformClick()))
-
-        Dim rows As List(Of Object()) = ReadTable(report, 2)
+        Dim rows As List(Of Object()) = RunHorizontal(Sub(f)
+                                                      End Sub, "Grupos.xml")
         Assert.Equal("0+0.000 ", CStr(rows(0)(0)))
         Assert.Equal("24+5.000 ", CStr(rows(rows.Count - 1)(0)))
         Assert.Equal({"5+0.000 TE", "6+10.000 EC", "9+10.000 PT", "15+10.000 PC", "18+0.000 CE", "19+15.000 ET"},
@@ -173,20 +150,16 @@ Public Class EstacaTests
     ''' </summary>
     <Fact>
     Public Sub VerticalListsTheGroundProfileAtEveryStation()
-        Dim dwg As String = Jobs.Drawing("Estaca.xml")
-        Dim report As String = Path.Combine(Path.GetDirectoryName(dwg), "RelVerticalporEstaca.xls")
-        File.Delete(report)
         Dim listed As New List(Of String)
-        Assert.Empty(Jobs.Run(Of frmVerticalporEstaca)(dwg, "executarVerticalEstaca",
+        Dim sheet As ISheet = Jobs.Report(Of frmVerticalporEstaca)("Estaca.xml", "executarVerticalEstaca", "RelVerticalporEstaca.xls",
             Sub(f)
                 For Each item As ListViewItem In Jobs.Find(Of ListView)(f, "ListView").Items
                     listed.Add(item.SubItems(1).Text & " " & item.SubItems(5).Text)
                 Next
-                Jobs.Find(Of Button)(f, "ExecuteButton").PerformClick()
-            End Sub))
+            End Sub)
         Assert.Equal({"Terreno Eixo"}, listed)
 
-        Dim rows As List(Of Object()) = ReadTable(report, 1)
+        Dim rows As List(Of Object()) = ReadTable(sheet, 1)
         Dim expected As List(Of Tuple(Of Double, String)) = Stations(40, 580)
         expected.Insert(0, Tuple.Create(30.0, ""))
         Assert.Equal(expected.ConvertAll(Function(t) Label(t.Item1, t.Item2)), rows.ConvertAll(Function(r) CStr(r(0))))

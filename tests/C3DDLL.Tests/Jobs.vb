@@ -1,6 +1,9 @@
 Imports System.IO
 Imports System.Reflection
+Imports NPOI.HSSF.UserModel
+Imports NPOI.SS.UserModel
 Imports C3DDLL.C3DDLL
+Imports Xunit
 
 ''' <summary>
 ''' Runs a job as a user would: the drawing opened by the example host (registry values included),
@@ -35,6 +38,37 @@ Public Module Jobs
         If Not driven Then texts.Add("(the dialog did not show)")
         Return texts
     End Function
+
+    ''' <summary>
+    ''' Runs a job that writes a report beside the test drawing: the old report deleted, the dialog
+    ''' filled by drive and Criar Relatório pressed, no message box shown; the report's sheet read back.
+    ''' </summary>
+    Public Function Report(Of TForm As Form)(ByVal drawing As String, ByVal macro As String, ByVal name As String, ByVal drive As Action(Of TForm)) As ISheet
+        Dim dwg As String = Jobs.Drawing(drawing)
+        Dim written As String = Path.Combine(Path.GetDirectoryName(dwg), name)
+        File.Delete(written)
+        Assert.Empty(Run(Of TForm)(dwg, macro,
+            Sub(f)
+                drive(f)
+                Find(Of Button)(f, "ExecuteButton").PerformClick()
+            End Sub))
+        Using s As New FileStream(written, FileMode.Open, FileAccess.Read)
+            Return New HSSFWorkbook(s).GetSheetAt(0)
+        End Using
+    End Function
+
+    ''' <summary>The sheet's cell at a row and column numbered from 1, as Excel does.</summary>
+    Public Function Cell(ByVal sheet As ISheet, ByVal row As Integer, ByVal col As Integer) As ICell
+        Return sheet.GetRow(row - 1).GetCell(col - 1)
+    End Function
+
+    ''' <summary>Types a station in the dialog's box as a user does: the box checks and rewrites it when it loses focus to the list.</summary>
+    Public Sub TypeStation(ByVal form As Form, ByVal list As ListView, ByVal box As String, ByVal station As String)
+        Dim edit As TextBox = Find(Of TextBox)(form, box)
+        edit.Focus()
+        edit.Text = station
+        list.Focus()
+    End Sub
 
     ''' <summary>A control of the dialog by its name.</summary>
     Public Function Find(Of T As Control)(ByVal form As Form, ByVal name As String) As T

@@ -1,5 +1,3 @@
-Imports System.IO
-Imports NPOI.HSSF.UserModel
 Imports NPOI.SS.UserModel
 Imports C3DDLL.C3DDLL
 Imports Xunit
@@ -28,39 +26,31 @@ Public Class NotaDeServicoTests
     ''' </summary>
     <Fact>
     Public Sub TableJobWritesOneTablePerStationInRange()
-        Dim dwg As String = Jobs.Drawing("NotaDeServico.xml")
-        Dim report As String = Path.Combine(Path.GetDirectoryName(dwg), "RelNotaDeServicoCanal.xls")
-        File.Delete(report)
         Dim codes As New List(Of String)
-        Dim shown As List(Of String) = Jobs.Run(Of frmNotaDeServico)(dwg, "executarNSCanal",
+        Dim sheet As ISheet = Jobs.Report(Of frmNotaDeServico)("NotaDeServico.xml", "executarNSCanal", "RelNotaDeServicoCanal.xls",
             Sub(f)
                 For Each c As Object In Jobs.Find(Of ComboBox)(f, "CodeCombo").Items
                     codes.Add(c)
                 Next
                 Jobs.Find(Of TextBox)(f, "StartStaEdit").Text = "6+00.000"
                 Jobs.Find(Of TextBox)(f, "EndStaEdit").Text = "8+00.000"
-                Jobs.Find(Of Button)(f, "ExecuteButton").PerformClick()
             End Sub)
-        Assert.Empty(shown)
         Assert.Equal({"Top", "Pave", "Daylight"}, codes)
 
-        Using s As New FileStream(report, FileMode.Open, FileAccess.Read)
-            Dim sheet As ISheet = New HSSFWorkbook(s).GetSheetAt(0)
-            Assert.Equal("Nota de Serviço - Corredor Principal", sheet.GetRow(1).GetCell(0).StringCellValue)
-            Assert.Equal({"Estaca:", "6+00.00"}, Texts(sheet, 4))
-            Assert.Equal({"Pto.", "OFFSET", "2", "1", "EIXO", "1", "2", "OFFSET"}, Texts(sheet, 5))
-            Assert.Equal({"Dist", "-5,411", "-5", "-3,5", "0", "3,5", "5", "6,766"}, Texts(sheet, 6))
-            Assert.Equal({"Cota", "102,441", "102,03", "102,09", "102,16", "102,09", "102,03", "100,853"}, Texts(sheet, 7))
-            Assert.Equal({"Estaca:", "7+00.00"}, Texts(sheet, 9))
-            Assert.Equal({"Dist", "-6,302", "-5", "-3,5", "0", "3,5", "5", "5,112"}, Texts(sheet, 11))
-            Assert.Equal({"Estaca:", "8+00.00"}, Texts(sheet, 14))
-            Assert.Equal({"Cota", "101,75", "102,75", "102,81", "102,88", "102,81", "102,75", "102,629"}, Texts(sheet, 17))
-            Dim tables As Integer = 0
-            For r As Integer = 0 To sheet.LastRowNum
-                If sheet.GetRow(r) IsNot Nothing AndAlso Texts(sheet, r + 1).Contains("Estaca:") Then tables = tables + 1
-            Next
-            Assert.Equal(3, tables)
-        End Using
+        Assert.Equal("Nota de Serviço - Corredor Principal", sheet.GetRow(1).GetCell(0).StringCellValue)
+        Assert.Equal({"Estaca:", "6+00.00"}, Texts(sheet, 4))
+        Assert.Equal({"Pto.", "OFFSET", "2", "1", "EIXO", "1", "2", "OFFSET"}, Texts(sheet, 5))
+        Assert.Equal({"Dist", "-5,411", "-5", "-3,5", "0", "3,5", "5", "6,766"}, Texts(sheet, 6))
+        Assert.Equal({"Cota", "102,441", "102,03", "102,09", "102,16", "102,09", "102,03", "100,853"}, Texts(sheet, 7))
+        Assert.Equal({"Estaca:", "7+00.00"}, Texts(sheet, 9))
+        Assert.Equal({"Dist", "-6,302", "-5", "-3,5", "0", "3,5", "5", "5,112"}, Texts(sheet, 11))
+        Assert.Equal({"Estaca:", "8+00.00"}, Texts(sheet, 14))
+        Assert.Equal({"Cota", "101,75", "102,75", "102,81", "102,88", "102,81", "102,75", "102,629"}, Texts(sheet, 17))
+        Dim tables As Integer = 0
+        For r As Integer = 0 To sheet.LastRowNum
+            If sheet.GetRow(r) IsNot Nothing AndAlso Texts(sheet, r + 1).Contains("Estaca:") Then tables = tables + 1
+        Next
+        Assert.Equal(3, tables)
     End Sub
 
     ''' <summary>

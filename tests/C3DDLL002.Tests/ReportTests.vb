@@ -1,5 +1,3 @@
-Imports System.IO
-Imports NPOI.HSSF.UserModel
 Imports NPOI.SS.UserModel
 Imports Autodesk.AECC.Interop.Land
 Imports C3DDLL
@@ -12,34 +10,18 @@ Imports Xunit
 ''' </summary>
 Public Class ReportTests
 
-    ''' <summary>The sheet's cell at a row and column numbered from 1, as Excel does.</summary>
-    Private Shared Function Cell(ByVal sheet As ISheet, ByVal row As Integer, ByVal col As Integer) As ICell
-        Return sheet.GetRow(row - 1).GetCell(col - 1)
-    End Function
-
     ''' <summary>Runs the macro with only the list row named <paramref name="name"/> checked and reads its report.</summary>
     Private Shared Function RunJob(Of T As Form)(ByVal macro As String, ByVal report As String, ByVal name As String, Optional ByVal startStation As String = Nothing, Optional ByVal drawing As String = "Sample.xml") As ISheet
-        Dim dwg As String = Jobs.Drawing(drawing)
-        report = Path.Combine(Path.GetDirectoryName(dwg), report)
-        File.Delete(report)
-        Assert.Empty(Jobs.Run(Of T)(dwg, macro,
+        Return Jobs.Report(Of T)(drawing, macro, report,
             Sub(f)
                 For Each item As ListViewItem In Jobs.Find(Of ListView)(f, "ListView").Items
                     item.Checked = item.SubItems(1).Text = name
                     If item.Checked AndAlso startStation IsNot Nothing Then
-                        ' Typed as a user does: the box checks and rewrites it when it loses focus.
                         item.Selected = True
-                        Dim box As TextBox = Jobs.Find(Of TextBox)(f, "StartStaEdit")
-                        box.Focus()
-                        box.Text = startStation
-                        item.ListView.Focus()
+                        Jobs.TypeStation(f, item.ListView, "StartStaEdit", startStation)
                     End If
                 Next
-                Jobs.Find(Of Button)(f, "ExecuteButton").PerformClick()
-            End Sub))
-        Using s As New FileStream(report, FileMode.Open, FileAccess.Read)
-            Return New HSSFWorkbook(s).GetSheetAt(0)
-        End Using
+            End Sub)
     End Function
 
     Private Shared Function Alignment(ByVal name As String) As AeccAlignment
@@ -170,24 +152,17 @@ Public Class ReportTests
     ''' </summary>
     <Fact>
     Public Sub NotaDeServicoTabelaHoldsTheStationsPoints()
-        Dim dwg As String = Jobs.Drawing("Sample.xml")
-        Dim report As String = Path.Combine(Path.GetDirectoryName(dwg), "RelNotaDeServicoCanal.xls")
-        File.Delete(report)
-        Assert.Empty(Jobs.Run(Of frmNotaDeServico)(dwg, "executarNSCanal",
+        Dim sheet As ISheet = Jobs.Report(Of frmNotaDeServico)("Sample.xml", "executarNSCanal", "RelNotaDeServicoCanal.xls",
             Sub(f)
                 Jobs.Find(Of TextBox)(f, "StartStaEdit").Text = "6+00.000"
                 Jobs.Find(Of TextBox)(f, "EndStaEdit").Text = "6+00.000"
-                Jobs.Find(Of Button)(f, "ExecuteButton").PerformClick()
-            End Sub))
-        Using s As New FileStream(report, FileMode.Open, FileAccess.Read)
-            Dim sheet As ISheet = New HSSFWorkbook(s).GetSheetAt(0)
-            Dim row = Function(r As Integer) sheet.GetRow(r - 1).Cells.Select(Function(c) c.ToString()).Where(Function(t) t <> "")
-            Assert.Equal({"Estaca:", "6+00.00"}, row(4))
-            Assert.Equal({"Pto.", "OFFSET", "2", "1", "EIXO", "1", "2", "OFFSET"}, row(5))
-            Assert.Equal({"Dist", "-5,411", "-5", "-3,5", "0", "3,5", "5", "6,766"}, row(6))
-            Assert.Equal({"Cota", "102,441", "102,03", "102,09", "102,16", "102,09", "102,03", "100,853"}, row(7))
-            Assert.Single(Enumerable.Range(1, sheet.LastRowNum + 1).Where(Function(r) sheet.GetRow(r - 1) IsNot Nothing AndAlso row(r).Contains("Estaca:")))
-        End Using
+            End Sub)
+        Dim row = Function(r As Integer) sheet.GetRow(r - 1).Cells.Select(Function(c) c.ToString()).Where(Function(t) t <> "")
+        Assert.Equal({"Estaca:", "6+00.00"}, row(4))
+        Assert.Equal({"Pto.", "OFFSET", "2", "1", "EIXO", "1", "2", "OFFSET"}, row(5))
+        Assert.Equal({"Dist", "-5,411", "-5", "-3,5", "0", "3,5", "5", "6,766"}, row(6))
+        Assert.Equal({"Cota", "102,441", "102,03", "102,09", "102,16", "102,09", "102,03", "100,853"}, row(7))
+        Assert.Single(Enumerable.Range(1, sheet.LastRowNum + 1).Where(Function(r) sheet.GetRow(r - 1) IsNot Nothing AndAlso row(r).Contains("Estaca:")))
     End Sub
 
     ''' <summary>
@@ -225,25 +200,15 @@ Public Class ReportTests
     ''' </summary>
     <Fact>
     Public Sub HorizontalPorEstacaKeepsTheTypedRange()
-        Dim dwg As String = Jobs.Drawing("Estaca.xml")
-        Dim report As String = Path.Combine(Path.GetDirectoryName(dwg), "RelHorizontalporEstaca.xls")
-        File.Delete(report)
-        Assert.Empty(Jobs.Run(Of frmHorizontalporEstaca)(dwg, "executarhorizontalestaca",
+        Dim sheet As ISheet = Jobs.Report(Of frmHorizontalporEstaca)("Estaca.xml", "executarhorizontalestaca", "RelHorizontalporEstaca.xls",
             Sub(f)
                 Dim list As ListView = Jobs.Find(Of ListView)(f, "ListView")
                 list.Items(0).Selected = True
-                For Each typed As String() In {New String() {"StartStaEdit", "5+0.000"}, New String() {"EndStaEdit", "15+0.000"}}
-                    Dim box As TextBox = Jobs.Find(Of TextBox)(f, typed(0))
-                    box.Focus()
-                    box.Text = typed(1)
-                    list.Focus()
-                Next
-                Jobs.Find(Of Button)(f, "ExecuteButton").PerformClick()
-            End Sub))
-        Using s As New FileStream(report, FileMode.Open, FileAccess.Read)
-            Assert.Equal({"0+10.000", "5+0.000", "6+0.000", "7+0.000", "7+15.000 PC", "8+0.000", "9+0.000", "10+0.000", "11+0.000", "12+0.000",
-                          "12+15.000 PT", "13+0.000", "14+0.000", "15+0.000", "17+15.000 TE", "19+15.000 EC", "22+15.000 CE", "24+15.000 ET", "30+0.000"}, Column(New HSSFWorkbook(s).GetSheetAt(0), 1))
-        End Using
+                Jobs.TypeStation(f, list, "StartStaEdit", "5+0.000")
+                Jobs.TypeStation(f, list, "EndStaEdit", "15+0.000")
+            End Sub)
+        Assert.Equal({"0+10.000", "5+0.000", "6+0.000", "7+0.000", "7+15.000 PC", "8+0.000", "9+0.000", "10+0.000", "11+0.000", "12+0.000",
+                      "12+15.000 PT", "13+0.000", "14+0.000", "15+0.000", "17+15.000 TE", "19+15.000 EC", "22+15.000 CE", "24+15.000 ET", "30+0.000"}, Column(sheet, 1))
     End Sub
 
 End Class
