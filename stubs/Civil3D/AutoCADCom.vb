@@ -9,7 +9,6 @@ Namespace Autodesk.AutoCAD.Interop
 
     Public Interface IAcadApplication
         ReadOnly Property Path As String
-        ReadOnly Property ActiveDocument As AcadDocument
         Function GetInterfaceObject(ByVal ProgID As String) As Object
     End Interface
 
@@ -29,7 +28,7 @@ Namespace Autodesk.AutoCAD.Interop
         End Property
 
         ''' <summary>The active drawing's document (the same object Civil 3D's document wraps).</summary>
-        Public ReadOnly Property ActiveDocument As AcadDocument Implements IAcadApplication.ActiveDocument
+        Public ReadOnly Property ActiveDocument As AcadDocument
             Get
                 Return Autodesk.AECC.Interop.UiLand.AeccDocument.Of(Core.Application.DocumentManager.MdiActiveDocument)
             End Get

@@ -32,9 +32,6 @@ Namespace Autodesk.AutoCAD.Runtime
 
     Public Class Exception
         Inherits System.Exception
-        Public Sub New(ByVal message As String)
-            MyBase.New(message)
-        End Sub
     End Class
 
 End Namespace

@@ -6,7 +6,6 @@
 '   <Abbreviations>
 '     <Alignment TangentCurveIntersect="PC" .../>  <Profile PVIStation="PIV" .../>
 '   </Abbreviations>
-Imports System.Xml.Linq
 Imports Autodesk.AutoCAD.ApplicationServices
 
 Namespace Autodesk.Civil.ApplicationServices

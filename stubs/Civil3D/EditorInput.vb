@@ -1,7 +1,6 @@
 ' Stand-in for AutoCAD's command line (Autodesk.AutoCAD.EditorInput) and object ids: messages go to
 ' the host's standard output; an entity pick prints its prompt and reads the picked object's name
 ' from the host's standard input (end of input cancels the pick).
-Imports System.Collections.Generic
 Imports Autodesk.AutoCAD.DatabaseServices
 
 Namespace Autodesk.AutoCAD.DatabaseServices

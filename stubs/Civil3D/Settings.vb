@@ -173,11 +173,6 @@ Namespace Autodesk.AECC.Interop.Land
         Friend Sub New(ByVal f As AeccSettingsFeature, ByVal kind As String)
             MyBase.New(f, kind)
         End Sub
-        Public ReadOnly Property Format As AeccSettingsProperty(Of AeccFormatType)
-            Get
-                Return New AeccSettingsProperty(Of AeccFormatType)(F, Kind, "format")
-            End Get
-        End Property
     End Class
 
     Public Class AeccSettingsDirection
