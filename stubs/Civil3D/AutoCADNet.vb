@@ -88,7 +88,7 @@ Namespace Autodesk.AutoCAD.ApplicationServices
 
         Friend Sub New(ByVal drawing As DrawingFile)
             Me.Drawing = drawing
-            _database = New Autodesk.AutoCAD.DatabaseServices.Database(drawing)
+            _database = New Autodesk.AutoCAD.DatabaseServices.Database()
         End Sub
 
         ''' <summary>The drawing's full path, in the host's form (backslashes).</summary>
@@ -137,10 +137,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
     ''' <summary>A drawing's database.</summary>
     Public Class Database
-        Friend ReadOnly Drawing As Autodesk.AutoCAD.ApplicationServices.DrawingFile
-
-        Friend Sub New(ByVal drawing As Autodesk.AutoCAD.ApplicationServices.DrawingFile)
-            Me.Drawing = drawing
+        Friend Sub New()
         End Sub
     End Class
 
