@@ -1,7 +1,6 @@
 ' Stand-in for AutoCAD's COM drawing objects (Autodesk.AutoCAD.Interop, .Interop.Common): layouts,
 ' paper and model space, viewports, tables, text, lines, circles, blocks and their enums.
 ' Layouts and their entities are kept in the document and listed by the host after a tool.
-Imports System.Collections
 
 Namespace Autodesk.AutoCAD.Interop.Common
 

@@ -14,7 +14,6 @@
 '     </Alignment>
 '     <Site name=".."><Alignment .../></Site>
 '   </Drawing>
-Imports System.Xml.Linq
 Imports System.Globalization
 Imports Autodesk.AECC.Interop.Land
 

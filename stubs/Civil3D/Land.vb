@@ -1,7 +1,6 @@
 ' Stand-in for Civil 3D's Land COM API (Autodesk.AECC.Interop.Land): database, sites, alignments with
 ' their entities and geometry points, profiles, ambient settings and the enums the plug-ins compare.
 ' Every value is read from the drawing file or computed from it (Geometry.vb).
-Imports System.Collections
 
 Namespace Autodesk.AECC.Interop.Land
 

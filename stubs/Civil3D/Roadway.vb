@@ -1,9 +1,7 @@
 ' Stand-in for Civil 3D's roadway COM API (Autodesk.AECC.Interop.UiRoadway, .Roadway): the roadway
 ' application and document, the roadway database, corridors, baselines and applied assemblies.
 ' Corridors are read from the drawing file; applied assemblies are computed (RoadwayModel.vb).
-Imports System.Collections
 Imports System.Runtime.InteropServices
-Imports System.Xml.Linq
 Imports Autodesk.AutoCAD.ApplicationServices
 Imports Autodesk.AECC.Interop.Land
 

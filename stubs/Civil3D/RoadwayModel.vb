@@ -1,7 +1,6 @@
 ' Stand-in for Civil 3D's corridor modelling: assemblies applied along a baseline and their
 ' daylight links meeting the ground, sample line ground sections and section view extents.
 ' Everything is computed from the drawing file's assemblies, profiles and ground sections.
-Imports System.Xml.Linq
 Imports Autodesk.AECC.Interop.Land
 Imports Autodesk.AECC.Interop.Roadway
 

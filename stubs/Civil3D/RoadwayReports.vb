@@ -2,7 +2,6 @@
 ' Notas de Serviço report reads its objects through (IAeccCorridor, IAeccBaseline, ...), the geometry
 ' point types it compares, and the members of corridors, sample lines and
 ' sections that only that report calls.
-Imports System.Collections
 Imports Autodesk.AECC.Interop.Land
 Imports Autodesk.AECC.Interop.Roadway
 
@@ -76,13 +75,6 @@ Namespace Autodesk.AECC.Interop.Land
         aeccSectionDataLinear = 1
         aeccSectionDataLevel = 2
     End Enum
-
-    Partial Public Class AeccSections
-        Implements IEnumerable
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return New AeccSection() {Ground}.GetEnumerator()
-        End Function
-    End Class
 
     ''' <summary>A ground section is its points joined by straight links: linear data.</summary>
     Partial Public Class AeccSection

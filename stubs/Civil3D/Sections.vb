@@ -1,7 +1,6 @@
 ' Stand-in for Civil 3D's sample lines and sections (Autodesk.AECC.Interop.Land): sample line groups,
 ' sample lines, their ground sections and section views. Sample lines and their ground points are
 ' read from the drawing file; section view extents are computed from the sections they show.
-Imports System.Collections
 Imports Autodesk.AutoCAD.ApplicationServices
 
 Namespace Autodesk.AECC.Interop.Land
@@ -62,7 +61,7 @@ Namespace Autodesk.AECC.Interop.Land
         ''' <summary>The ground section.</summary>
         Public Overridable ReadOnly Property Sections As AeccSections
             Get
-                Return New AeccSections With {.Ground = New AeccSection With {.Ground = Ground}}
+                Return New AeccSections(New AeccSection() {New AeccSection With {.Ground = Ground}})
             End Get
         End Property
 
@@ -144,13 +143,10 @@ Namespace Autodesk.AECC.Interop.Land
     End Class
 
     Partial Public Class AeccSections
-        Friend Ground As AeccSection
-        Default Public ReadOnly Property Item(ByVal index As Object) As AeccSection
-            Get
-                If CInt(index) <> 0 Then Throw New ArgumentOutOfRangeException("index")
-                Return Ground
-            End Get
-        End Property
+        Inherits AeccCollection(Of AeccSection)
+        Friend Sub New(ByVal items As IList(Of AeccSection))
+            MyBase.New(items)
+        End Sub
     End Class
 
     Partial Public Class AeccSection
