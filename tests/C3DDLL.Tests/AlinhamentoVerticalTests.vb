@@ -72,12 +72,7 @@ Public Class AlinhamentoVerticalTests
     ''' </summary>
     <Fact>
     Public Sub StationRangeKeepsThePVIsInsideIt()
-        Dim sheet As ISheet = Run(Sub(f)
-                                      Dim list As ListView = Jobs.Find(Of ListView)(f, "ListView")
-                                      list.Items(0).Selected = True
-                                      Jobs.TypeStation(f, list, "StartStaEdit", "15+0")
-                                      Jobs.TypeStation(f, list, "EndStaEdit", "30+0")
-                                  End Sub)
+        Dim sheet As ISheet = Run(Sub(f) Jobs.TypeStations(f, 0, "15+0", "30+0"))
         AssertRow(sheet, 8, "PCV", "23+0.000", 98.8, -2)
         AssertRow(sheet, 9, "PIV", "25+0.000", 98, Nothing)
         AssertRow(sheet, 10, "PTV", "29+0.000", 98.8, 1)

@@ -26,8 +26,7 @@ Public Class CurvasHorizontaisDadosTests
                 Dim list As ListView = Jobs.Find(Of ListView)(f, "ListView")
                 list.Items(1 - listIndex).Checked = False
                 If startStation IsNot Nothing Then
-                    list.Items(listIndex).Selected = True
-                    Jobs.TypeStation(f, list, "StartStaEdit", startStation)
+                    Jobs.TypeStations(f, listIndex, startStation)
                     rowStart = list.Items(listIndex).SubItems(3).Text
                 End If
             End Sub)

@@ -26,9 +26,7 @@ Public Class CurvasHorizontaisTests
                     listed.Add(item.SubItems(1).Text)
                 Next
                 list.Items(1).Checked = False
-                list.Items(0).Selected = True
-                Jobs.TypeStation(f, list, "StartStaEdit", "10+0.000")
-                Jobs.TypeStation(f, list, "EndStaEdit", "21+7.080")
+                Jobs.TypeStations(f, 0, "10+0.000", "21+7.080")
                 listed.Add(list.Items(0).SubItems(3).Text & " .. " & list.Items(0).SubItems(4).Text)
             End Sub)
         Assert.Equal({"Eixo", "Ramo", "10+0.000 .. 21+7.080"}, listed)

@@ -107,13 +107,7 @@ Public Class EstacaTests
     ''' </summary>
     <Fact>
     Public Sub HorizontalRangeKeepsOnlyItsStations()
-        Dim rows As List(Of Object()) = RunHorizontal(
-            Sub(f)
-                Dim list As ListView = Jobs.Find(Of ListView)(f, "ListView")
-                list.Items(0).Selected = True
-                Jobs.TypeStation(f, list, "StartStaEdit", "5+0.000")
-                Jobs.TypeStation(f, list, "EndStaEdit", "15+0.000")
-            End Sub)
+        Dim rows As List(Of Object()) = RunHorizontal(Sub(f) Jobs.TypeStations(f, 0, "5+0.000", "15+0.000"))
 
         Dim expected As List(Of Tuple(Of Double, String)) = Stations(100, 300)
         expected.Insert(0, Tuple.Create(10.0, ""))

@@ -62,12 +62,20 @@ Public Module Jobs
         Return sheet.GetRow(row - 1).GetCell(col - 1)
     End Function
 
-    ''' <summary>Types a station in the dialog's box as a user does: the box checks and rewrites it when it loses focus to the list.</summary>
-    Public Sub TypeStation(ByVal form As Form, ByVal list As ListView, ByVal box As String, ByVal station As String)
-        Dim edit As TextBox = Find(Of TextBox)(form, box)
-        edit.Focus()
-        edit.Text = station
-        list.Focus()
+    ''' <summary>
+    ''' Selects the list's row and types its start (and end) station as a user does: each box checks
+    ''' and rewrites its station when it loses focus to the list.
+    ''' </summary>
+    Public Sub TypeStations(ByVal form As Form, ByVal row As Integer, ByVal start As String, Optional ByVal [end] As String = Nothing)
+        Dim list As ListView = Find(Of ListView)(form, "ListView")
+        list.Items(row).Selected = True
+        For Each typed As String() In {New String() {"StartStaEdit", start}, New String() {"EndStaEdit", [end]}}
+            If typed(1) Is Nothing Then Continue For
+            Dim box As TextBox = Find(Of TextBox)(form, typed(0))
+            box.Focus()
+            box.Text = typed(1)
+            list.Focus()
+        Next
     End Sub
 
     ''' <summary>A control of the dialog by its name.</summary>

@@ -17,8 +17,7 @@ Public Class ReportTests
                 For Each item As ListViewItem In Jobs.Find(Of ListView)(f, "ListView").Items
                     item.Checked = item.SubItems(1).Text = name
                     If item.Checked AndAlso startStation IsNot Nothing Then
-                        item.Selected = True
-                        Jobs.TypeStation(f, item.ListView, "StartStaEdit", startStation)
+                        Jobs.TypeStations(f, item.Index, startStation)
                     End If
                 Next
             End Sub)
@@ -201,12 +200,7 @@ Public Class ReportTests
     <Fact>
     Public Sub HorizontalPorEstacaKeepsTheTypedRange()
         Dim sheet As ISheet = Jobs.Report(Of frmHorizontalporEstaca)("Estaca.xml", "executarhorizontalestaca", "RelHorizontalporEstaca.xls",
-            Sub(f)
-                Dim list As ListView = Jobs.Find(Of ListView)(f, "ListView")
-                list.Items(0).Selected = True
-                Jobs.TypeStation(f, list, "StartStaEdit", "5+0.000")
-                Jobs.TypeStation(f, list, "EndStaEdit", "15+0.000")
-            End Sub)
+            Sub(f) Jobs.TypeStations(f, 0, "5+0.000", "15+0.000"))
         Assert.Equal({"0+10.000", "5+0.000", "6+0.000", "7+0.000", "7+15.000 PC", "8+0.000", "9+0.000", "10+0.000", "11+0.000", "12+0.000",
                       "12+15.000 PT", "13+0.000", "14+0.000", "15+0.000", "17+15.000 TE", "19+15.000 EC", "22+15.000 CE", "24+15.000 ET", "30+0.000"}, Column(sheet, 1))
     End Sub
