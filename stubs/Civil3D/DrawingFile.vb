@@ -59,17 +59,13 @@ Namespace Autodesk.AutoCAD.ApplicationServices
             Return Double.Parse(a.Value, CultureInfo.InvariantCulture)
         End Function
 
-        ''' <summary>Every alignment, siteless first, then by site.</summary>
-        Friend Function AllAlignments() As List(Of AeccAlignment)
+        ''' <summary>The alignment of that name, siteless first, then by site.</summary>
+        Friend Function FindAlignment(ByVal name As String) As AeccAlignment
             Dim l As New List(Of AeccAlignment)(Siteless)
             For Each s As AeccSite In Sites
                 l.AddRange(s.AlignmentList)
             Next
-            Return l
-        End Function
-
-        Friend Function FindAlignment(ByVal name As String) As AeccAlignment
-            Return AllAlignments().Find(Function(a) a.Name = name)
+            Return l.Find(Function(a) a.Name = name)
         End Function
 
         ''' <summary>
