@@ -2,7 +2,6 @@ Imports Autodesk.AutoCAD.ApplicationServices
 Imports Autodesk.AutoCAD.Interop
 Imports Autodesk.AECC.Interop.Land
 Imports Autodesk.AECC.Interop.Roadway
-Imports C3DDLL.C3DDLL
 
 ''' <summary>
 ''' Dialog of both Nota de Serviço jobs: corridor, baseline, sample line group, link code and

@@ -1244,8 +1244,8 @@ Namespace C3DDLL
                     If matrizTodasEstruturas(contaz, 6) IsNot Nothing Or matrizTodasEstruturas(contaz, 9) IsNot Nothing Then
 
                         If matrizTodasEstruturas(contaz, 6) IsNot Nothing Then
-                        dadosfinais(linha, 5) = CDbl(matrizTodasEstruturas(contaz, 2))
-                        dadosfinais(linha + 1, 5) = CDbl(matrizTodasEstruturas(contaz, 1))
+                            dadosfinais(linha, 5) = CDbl(matrizTodasEstruturas(contaz, 2))
+                            dadosfinais(linha + 1, 5) = CDbl(matrizTodasEstruturas(contaz, 1))
                         End If
                         dadosfinais(linha, 6) = CDbl(matrizTodasEstruturas(contaz, 7))
                         dadosfinais(linha + 1, 6) = CDbl(matrizTodasEstruturas(contaz, 8))

@@ -1023,8 +1023,8 @@ Public Module DataExtractorAlinhamentoHorizontal
                     ' above. Change these places together or start coordinates land on the wrong
                     ' rows.
                     If Not matrizTodasEstruturas(linhaElemento, 6) Is Nothing Then
-                    dadosfinais(linha, 5) = CDbl(matrizTodasEstruturas(linhaElemento, 2))
-                    dadosfinais(linha + 1, 5) = CDbl(matrizTodasEstruturas(linhaElemento, 1))
+                        dadosfinais(linha, 5) = CDbl(matrizTodasEstruturas(linhaElemento, 2))
+                        dadosfinais(linha + 1, 5) = CDbl(matrizTodasEstruturas(linhaElemento, 1))
                     End If
 
                     dadosfinais(linha, 6) = CDbl(matrizTodasEstruturas(linhaElemento, 7))
