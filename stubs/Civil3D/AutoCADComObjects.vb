@@ -22,27 +22,12 @@ Namespace Autodesk.AutoCAD.Interop.Common
     End Enum
 
     Public Enum AcAttachmentPoint
-        acAttachmentPointTopLeft = 1
-        acAttachmentPointTopCenter = 2
-        acAttachmentPointTopRight = 3
-        acAttachmentPointMiddleLeft = 4
         acAttachmentPointMiddleCenter = 5
         acAttachmentPointMiddleRight = 6
-        acAttachmentPointBottomLeft = 7
-        acAttachmentPointBottomCenter = 8
-        acAttachmentPointBottomRight = 9
     End Enum
 
     Public Enum AcCellAlignment
-        acTopLeft = 1
-        acTopCenter = 2
         acTopRight = 3
-        acMiddleLeft = 4
-        acMiddleCenter = 5
-        acMiddleRight = 6
-        acBottomLeft = 7
-        acBottomCenter = 8
-        acBottomRight = 9
     End Enum
 
     ''' <summary>A point argument (x, y[, z]) as text, and its copy.</summary>
