@@ -36,8 +36,6 @@ namespace Subassembly
                 needRecompileProxyDLL = true;
             else
             {
-                // An existing DLL with no template present returns early, leaving the method
-                // fields null, so every public call then throws NullReferenceException.
                 if (File.Exists(proxyCodeTemplateFile))
                 {
                     DateTime proxyDLLLastWriteTime = File.GetLastWriteTime(proxyDLLFile);
@@ -49,8 +47,7 @@ namespace Subassembly
                 }
                 else
                 {
-                    //No code template. Do nothing.
-                    return;
+                    //No code template: the existing DLL is loaded below.
                 }
             }
 

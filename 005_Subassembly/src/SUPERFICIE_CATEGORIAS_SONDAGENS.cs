@@ -31,8 +31,7 @@ namespace Subassembly
 			}
 			else
 			{
-				// An existing dll with no template beside the host executable is never loaded, so
-				// the fields stay null and every call below throws.
+				// An existing dll with no template beside the host executable is loaded as it is.
 				if (File.Exists(template))
 				{
 					DateTime dllTime = File.GetLastWriteTime(dllFile);
@@ -42,8 +41,6 @@ namespace Subassembly
 					if (dllTime < templateTime)
 						needsCompile = true;
 				}
-				else
-				   return;//No template available
 			}
 			
 			if (needsCompile)

@@ -41,17 +41,11 @@ namespace Subassembly
             }
             else
             {
-                if (!File.Exists(templatePath))
-                {
-                    // With the library present but the template missing, this returns before
-                    // InitializeMethods, so the method fields and the proxy instance stay null.
-                    return;
-                }
                 DateTime proxyWriteTime = File.GetLastWriteTime(proxyDllPath);
                 DateTime templateWriteTime = File.GetLastWriteTime(templatePath);
-                // The library is rebuilt only when the template is strictly newer; equal
-                // timestamps keep the existing library.
-                if (proxyWriteTime < templateWriteTime)
+                // The library is rebuilt only when the template is there and strictly newer; equal
+                // timestamps or no template keep the existing library.
+                if (File.Exists(templatePath) && proxyWriteTime < templateWriteTime)
                 {
                     needsCompile = true;
                 }

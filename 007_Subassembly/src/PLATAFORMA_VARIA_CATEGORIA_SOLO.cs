@@ -40,8 +40,6 @@ namespace Subassembly
                 if (proxyTime < templateTime)
                     recompile = true;
             }
-            else
-                return;
 
             if (recompile)
             {

@@ -50,9 +50,7 @@ namespace Subassembly
                 }
                 else
                 {
-                    // Existing DLL but no template: keep all members null and skip loading, so
-                    // every forwarding method below throws NullReferenceException.
-                    return;
+                    // Existing DLL but no template: the existing DLL is loaded below.
                 }
             }
             if (needRecompileProxy)

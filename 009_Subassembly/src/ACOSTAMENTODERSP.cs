@@ -49,9 +49,7 @@ namespace Subassembly
             }
             else
             {
-                // No proxy and no template: nothing is loaded, so the fields stay null and the
-                // pass-through methods fail.
-                return;
+                // A proxy but no template: the existing proxy is loaded below.
             }
 
             // write the C# source code to the generated Dll

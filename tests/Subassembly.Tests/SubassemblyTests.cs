@@ -98,13 +98,11 @@ namespace Subassembly.Tests
         }
 
         [Theory, MemberData(nameof(Parts))]
-        public void ProxyDllWithoutTemplateConstructsButCallsFail(string folder, string asm, string name, string xaml, string version)
+        public void ProxyDllWithoutTemplateIsLoaded(string folder, string asm, string name, string xaml, string version)
         {
             Start(folder, asm, name, xaml, version);
             File.Delete(template);
-            string[] lines = Run(1).Split(new[] { '\n' }, StringSplitOptions.RemoveEmptyEntries);
-            Assert.Equal(Calls, lines.Select(l => l.Split(':')[0]));
-            Assert.All(lines, l => Assert.Contains(": System.NullReferenceException: ", l));
+            Assert.Equal(expected, Run(0));
         }
     }
 }
