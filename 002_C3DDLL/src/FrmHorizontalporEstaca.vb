@@ -272,7 +272,7 @@ Public Class frmHorizontalporEstaca
     Private Sub EndStaEdit_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles EndStaEdit.LostFocus
         Try
             Dim newVal As Double
-            Dim item As ListViewItem = ListView.SelectedItems.Item(0)
+            Dim item As ListViewItem = If(ListView.SelectedItems.Count > 0, ListView.SelectedItems.Item(0), Nothing)
             If g_oAlignment Is Nothing Or item Is Nothing Then
                 StartStaEdit.Text = ""
                 Exit Sub
@@ -312,7 +312,7 @@ Public Class frmHorizontalporEstaca
     End Sub
     Private Sub EndStaEdit_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles EndStaEdit.TextChanged
         Try
-            Dim item As ListViewItem = ListView.SelectedItems.Item(0)
+            Dim item As ListViewItem = If(ListView.SelectedItems.Count > 0, ListView.SelectedItems.Item(0), Nothing)
             If Not item Is Nothing Then
                 ' Copies the edit into the selected row. The report reads stations from the row
                 ' text, not from g_StartStation or g_EndStation.
@@ -344,7 +344,7 @@ Public Class frmHorizontalporEstaca
         Try
 
             Dim newVal As Double
-            Dim item As ListViewItem = ListView.SelectedItems.Item(0)
+            Dim item As ListViewItem = If(ListView.SelectedItems.Count > 0, ListView.SelectedItems.Item(0), Nothing)
 
             If g_oAlignment Is Nothing Or item Is Nothing Then
                 StartStaEdit.Text = ""
@@ -382,7 +382,7 @@ Public Class frmHorizontalporEstaca
     End Sub
     Private Sub StartStaEdit_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles StartStaEdit.TextChanged
         Try
-            Dim item As ListViewItem = ListView.SelectedItems.Item(0)
+            Dim item As ListViewItem = If(ListView.SelectedItems.Count > 0, ListView.SelectedItems.Item(0), Nothing)
             If Not item Is Nothing Then
                 ' Mirrors the start edit into the row that the report reads.
                 item.SubItems(nStationStartIndex).Text = StartStaEdit.Text

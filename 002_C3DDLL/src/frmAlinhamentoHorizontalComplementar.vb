@@ -258,7 +258,7 @@ Public Class frmAlinhamentoHorizontalComplementar
             Dim station As Double
             Dim lvItem As ListViewItem
 
-            lvItem = ListView.SelectedItems().Item(0)
+            If ListView.SelectedItems.Count > 0 Then lvItem = ListView.SelectedItems().Item(0)
 
             ' Without a selected alignment there is no range to check against.
             If (g_oAlignment Is Nothing) Or (lvItem Is Nothing) Then
@@ -296,7 +296,7 @@ Public Class frmAlinhamentoHorizontalComplementar
 
         Dim lvItem As ListViewItem
 
-        lvItem = ListView.SelectedItems().Item(0)
+        If ListView.SelectedItems.Count > 0 Then lvItem = ListView.SelectedItems().Item(0)
 
         If Not (lvItem Is Nothing) Then
             ' Edits are written back into the selected row. ExecuteButton_Click1 reads each row's
@@ -316,7 +316,7 @@ Public Class frmAlinhamentoHorizontalComplementar
             Dim station As Double
             Dim lvItem As ListViewItem
 
-            lvItem = ListView.SelectedItems().Item(0)
+            If ListView.SelectedItems.Count > 0 Then lvItem = ListView.SelectedItems().Item(0)
 
             If (g_oAlignment Is Nothing) Or (lvItem Is Nothing) Then
                 StartStaEdit.Text = ""
@@ -355,7 +355,7 @@ Public Class frmAlinhamentoHorizontalComplementar
         Try
             Dim lvItem As ListViewItem
 
-            lvItem = ListView.SelectedItems().Item(0)
+            If ListView.SelectedItems.Count > 0 Then lvItem = ListView.SelectedItems().Item(0)
 
             If Not (lvItem Is Nothing) Then
                 lvItem.SubItems(nStationStartIndex).Text = StartStaEdit.Text

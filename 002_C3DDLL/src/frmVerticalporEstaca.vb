@@ -276,7 +276,7 @@ Public Class frmVerticalporEstaca
 
             Dim oItem As ListViewItem
             Dim dEndSta As Double
-            oItem = ListView.SelectedItems(CInt(0))
+            If ListView.SelectedItems.Count > 0 Then oItem = ListView.SelectedItems(CInt(0))
 
             If g_oProfile Is Nothing Or oItem Is Nothing Then
                 StartStaEdit.Text = ""
@@ -313,7 +313,7 @@ Public Class frmVerticalporEstaca
         Try
 
             Dim oItem As ListViewItem
-            oItem = ListView.SelectedItems(CInt(0))
+            If ListView.SelectedItems.Count > 0 Then oItem = ListView.SelectedItems(CInt(0))
             If Not oItem Is Nothing Then
                 ' Column 4 of the selected row is the end station read by ExecuteButton.
                 oItem.SubItems(CInt(4)).Text = EndStaEdit.Text
@@ -348,7 +348,7 @@ Public Class frmVerticalporEstaca
             Try
                 Dim oItem As ListViewItem
                 Dim dStartSta As Double
-                oItem = ListView.SelectedItems(CInt(0))
+                If ListView.SelectedItems.Count > 0 Then oItem = ListView.SelectedItems(CInt(0))
 
                 If g_oProfile Is Nothing Or oItem Is Nothing Then
                     StartStaEdit.Text = ""
@@ -387,7 +387,7 @@ Public Class frmVerticalporEstaca
         Try
 
             Dim oItem As ListViewItem
-            oItem = ListView.SelectedItems(CInt(0))
+            If ListView.SelectedItems.Count > 0 Then oItem = ListView.SelectedItems(CInt(0))
 
             If Not oItem Is Nothing Then
                 ' Column 3 of the selected row is the start station read by ExecuteButton.

@@ -238,7 +238,7 @@ Partial Public Class frmAlinhamentoHorizontal
             Dim selectedItem As ListViewItem
             Dim rawVal As Double
 
-            selectedItem = ListView.SelectedItems.Item(0)
+            If ListView.SelectedItems.Count > 0 Then selectedItem = ListView.SelectedItems.Item(0)
             If g_oAlignment Is Nothing Or (selectedItem Is Nothing) Then
                 StartStaEdit.Text = ""
             Else
@@ -271,7 +271,7 @@ Partial Public Class frmAlinhamentoHorizontal
     ''' </summary>
     Private Sub EndStaEdit_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles EndStaEdit.TextChanged
         Dim selectedItem As ListViewItem
-        selectedItem = ListView.SelectedItems.Item(0)
+        If ListView.SelectedItems.Count > 0 Then selectedItem = ListView.SelectedItems.Item(0)
         If (selectedItem Is Nothing) Then Exit Sub
 
         selectedItem.SubItems().Item(nStationEndIndex).Text = EndStaEdit.Text
@@ -288,7 +288,7 @@ Partial Public Class frmAlinhamentoHorizontal
             Dim selectedItem As ListViewItem
             Dim rawVal As Double
 
-            selectedItem = ListView.SelectedItems.Item(0)
+            If ListView.SelectedItems.Count > 0 Then selectedItem = ListView.SelectedItems.Item(0)
             If (g_oAlignment Is Nothing) Or selectedItem Is Nothing Then
                 StartStaEdit.Text = ""
             Else
@@ -315,7 +315,7 @@ Partial Public Class frmAlinhamentoHorizontal
     Private Sub StartStaEdit_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles StartStaEdit.TextChanged
         Try
             Dim selectedItem As ListViewItem
-            selectedItem = ListView.SelectedItems.Item(0)
+            If ListView.SelectedItems.Count > 0 Then selectedItem = ListView.SelectedItems.Item(0)
             If (selectedItem Is Nothing) Then Exit Sub
 
             selectedItem.SubItems().Item(nStationStartIndex).Text = StartStaEdit.Text

@@ -226,7 +226,7 @@ Public Class frmAlinhamentoVertical
         Try
             Dim stationVal As Double
 
-            Dim itm As ListViewItem = ListView.SelectedItems.Item(0)
+            Dim itm As ListViewItem = If(ListView.SelectedItems.Count > 0, ListView.SelectedItems.Item(0), Nothing)
             If g_oProfile Is Nothing Or itm Is Nothing Then
                 StartStaEdit.Text = ""
                 Exit Sub
@@ -260,7 +260,7 @@ Public Class frmAlinhamentoVertical
     Private Sub EndStaEdit_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles EndStaEdit.TextChanged
         Try
 
-            Dim itm As ListViewItem = ListView.SelectedItems.Item(0)
+            Dim itm As ListViewItem = If(ListView.SelectedItems.Count > 0, ListView.SelectedItems.Item(0), Nothing)
             If itm Is Nothing Then
                 Exit Sub
             End If
@@ -285,7 +285,7 @@ Public Class frmAlinhamentoVertical
         Try
             Dim stationVal As Double
 
-            Dim itm As ListViewItem = ListView.SelectedItems.Item(0)
+            Dim itm As ListViewItem = If(ListView.SelectedItems.Count > 0, ListView.SelectedItems.Item(0), Nothing)
             If g_oProfile Is Nothing Or itm Is Nothing Then
                 StartStaEdit.Text = ""
                 Exit Sub
@@ -316,7 +316,7 @@ Public Class frmAlinhamentoVertical
 
     Private Sub StartStaEdit_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles StartStaEdit.TextChanged
         Try
-            Dim itm As ListViewItem = ListView.SelectedItems.Item(0)
+            Dim itm As ListViewItem = If(ListView.SelectedItems.Count > 0, ListView.SelectedItems.Item(0), Nothing)
             If itm Is Nothing Then
                 Exit Sub
             End If

@@ -287,7 +287,7 @@ Public Class frmVerticalporEstaca
 
             Dim d As Double
             Dim oAeccProfile As ListViewItem
-            oAeccProfile = ListView.SelectedItems(0)
+            If ListView.SelectedItems.Count > 0 Then oAeccProfile = ListView.SelectedItems(0)
 
             If g_oProfile Is Nothing Or oAeccProfile Is Nothing Then
                 StartStaEdit.Text = ""
@@ -321,7 +321,7 @@ Public Class frmVerticalporEstaca
         Dim oListItem As ListViewItem
 
         Try
-            oListItem = ListView.SelectedItems(0)
+            If ListView.SelectedItems.Count > 0 Then oListItem = ListView.SelectedItems(0)
             If Not oListItem Is Nothing Then
                 oListItem.SubItems(nStationEndIndex).Text = EndStaEdit.Text
             End If
@@ -355,7 +355,7 @@ Public Class frmVerticalporEstaca
             Try
                 Dim d As Double
                 Dim oAeccProfile As ListViewItem
-                oAeccProfile = ListView.SelectedItems(0)
+                If ListView.SelectedItems.Count > 0 Then oAeccProfile = ListView.SelectedItems(0)
 
 
                 If g_oProfile Is Nothing Or oAeccProfile Is Nothing Then
@@ -402,7 +402,7 @@ Public Class frmVerticalporEstaca
         Dim oListItem As ListViewItem
 
         Try
-            oListItem = ListView.SelectedItems(0)
+            If ListView.SelectedItems.Count > 0 Then oListItem = ListView.SelectedItems(0)
             If Not oListItem Is Nothing Then
                 oListItem.SubItems(nStationStartIndex).Text = StartStaEdit.Text
             End If
