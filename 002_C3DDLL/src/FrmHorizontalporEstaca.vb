@@ -274,7 +274,7 @@ Public Class frmHorizontalporEstaca
             Dim newVal As Double
             Dim item As ListViewItem = If(ListView.SelectedItems.Count > 0, ListView.SelectedItems.Item(0), Nothing)
             If g_oAlignment Is Nothing Or item Is Nothing Then
-                StartStaEdit.Text = ""
+                EndStaEdit.Text = ""
                 Exit Sub
             End If
 

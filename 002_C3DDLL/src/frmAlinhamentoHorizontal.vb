@@ -210,7 +210,7 @@ Public Class frmAlinhamentoHorizontal
             Dim selItem As ListViewItem
             If ListView.SelectedItems.Count > 0 Then selItem = ListView.SelectedItems(0)
             If (g_oAlignment Is Nothing) Or (selItem Is Nothing) Then
-                Me.StartStaEdit.Text = ""
+                Me.EndStaEdit.Text = ""
                 Exit Sub
             End If
             Try

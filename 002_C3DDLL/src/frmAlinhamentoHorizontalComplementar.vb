@@ -262,7 +262,7 @@ Public Class frmAlinhamentoHorizontalComplementar
 
             ' Without a selected alignment there is no range to check against.
             If (g_oAlignment Is Nothing) Or (lvItem Is Nothing) Then
-                StartStaEdit.Text = ""
+                EndStaEdit.Text = ""
 
                 Exit Sub
             End If

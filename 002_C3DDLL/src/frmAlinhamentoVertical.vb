@@ -282,7 +282,7 @@ Public Class frmAlinhamentoVertical
 
 
             If g_oProfile Is Nothing Or lvwItem Is Nothing Then
-                StartStaEdit.Text = ""
+                EndStaEdit.Text = ""
             Else
                 Try
                     tmpStation = valorEstacaV(EndStaEdit.Text, g_oProfile)

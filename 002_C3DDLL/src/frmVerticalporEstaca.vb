@@ -279,7 +279,7 @@ Public Class frmVerticalporEstaca
             If ListView.SelectedItems.Count > 0 Then oItem = ListView.SelectedItems(CInt(0))
 
             If g_oProfile Is Nothing Or oItem Is Nothing Then
-                StartStaEdit.Text = ""
+                EndStaEdit.Text = ""
                 Exit Sub
             End If
 

@@ -240,7 +240,7 @@ Partial Public Class frmAlinhamentoHorizontal
 
             If ListView.SelectedItems.Count > 0 Then selectedItem = ListView.SelectedItems.Item(0)
             If g_oAlignment Is Nothing Or (selectedItem Is Nothing) Then
-                StartStaEdit.Text = ""
+                EndStaEdit.Text = ""
             Else
 
                 Try

@@ -273,7 +273,7 @@ Partial Public Class frmAlinhamentoHorizontalComplementar
             End If
 
             If g_oAlignment Is Nothing Or oitem Is Nothing Then
-                StartStaEdit.Text = ""
+                EndStaEdit.Text = ""
                 Exit Sub
             End If
 

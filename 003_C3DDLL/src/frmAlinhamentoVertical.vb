@@ -228,7 +228,7 @@ Public Class frmAlinhamentoVertical
 
             Dim itm As ListViewItem = If(ListView.SelectedItems.Count > 0, ListView.SelectedItems.Item(0), Nothing)
             If g_oProfile Is Nothing Or itm Is Nothing Then
-                StartStaEdit.Text = ""
+                EndStaEdit.Text = ""
                 Exit Sub
             End If
 

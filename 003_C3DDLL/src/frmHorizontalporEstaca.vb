@@ -213,7 +213,7 @@ Public Class frmHorizontalporEstaca
             If ListView.SelectedItems.Count > 0 Then lvi = ListView.SelectedItems.Item(0)
 
             If g_oAlignment Is Nothing Or lvi Is Nothing Then
-                StartStaEdit.Text = ""
+                EndStaEdit.Text = ""
                 Exit Sub
             End If
 

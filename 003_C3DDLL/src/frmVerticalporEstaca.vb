@@ -290,7 +290,7 @@ Public Class frmVerticalporEstaca
             If ListView.SelectedItems.Count > 0 Then oAeccProfile = ListView.SelectedItems(0)
 
             If g_oProfile Is Nothing Or oAeccProfile Is Nothing Then
-                StartStaEdit.Text = ""
+                EndStaEdit.Text = ""
                 Exit Sub
             End If
 
