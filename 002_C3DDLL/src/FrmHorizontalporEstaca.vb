@@ -555,7 +555,7 @@ Public Class frmHorizontalporEstaca
                 .ValidateNames = True
                 .FileName = g_reportFileName
                 'Display the SaveFileDlg
-                If .ShowDialog() Then
+                If .ShowDialog() = DialogResult.OK Then
 
                     g_reportFileName = saveFileDlg.FileName
                     ReportFileNameEdit.Text = g_reportFileName

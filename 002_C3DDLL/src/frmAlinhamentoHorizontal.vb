@@ -447,7 +447,7 @@ Public Class frmAlinhamentoHorizontal
                 .FilterIndex = 1
                 .ValidateNames = True
                 .FileName = g_reportFileName
-                If .ShowDialog <> Windows.Forms.DialogResult.None Then
+                If .ShowDialog = Windows.Forms.DialogResult.OK Then
                     g_reportFileName = saveDlg.FileName
                     ReportFileNameEdit.Text = g_reportFileName
                 Else

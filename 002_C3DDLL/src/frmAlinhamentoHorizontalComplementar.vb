@@ -532,7 +532,7 @@ Public Class frmAlinhamentoHorizontalComplementar
                 .FileName = g_reportFileName
 
                 ' The chosen path replaces g_reportFileName and is shown in the edit box.
-                If (.ShowDialog() <> System.Windows.Forms.DialogResult.None) Then
+                If (.ShowDialog() = System.Windows.Forms.DialogResult.OK) Then
                     g_reportFileName = saveFileDialog.FileName
                     ReportFileNameEdit.Text = g_reportFileName
                 Else

@@ -559,7 +559,7 @@ Public Class frmAlinhamentoVertical
             .ValidateNames = True
             .FileName = g_reportFileName
 
-            If .ShowDialog() Then
+            If .ShowDialog() = DialogResult.OK Then
                 g_reportFileName = dialog.FileName
                 ReportFileNameEdit.Text = g_reportFileName
             Else

@@ -587,7 +587,7 @@ Public Class frmVerticalporEstaca
                 ' The dialog opens on the current report path.
                 .FileName = g_reportFileName
 
-                If .ShowDialog Then 'if selection is changed
+                If .ShowDialog = DialogResult.OK Then 'if selection is changed
                     g_reportFileName = sfd.FileName
                     ReportFileNameEdit.Text = g_reportFileName
                 Else 'if the selection is cancel

@@ -461,7 +461,7 @@ Partial Public Class frmAlinhamentoHorizontal
             SaveFileDialog.ValidateNames = True
             SaveFileDialog.FileName = g_reportFileName
             RetVal = SaveFileDialog.ShowDialog()
-            If RetVal <> DialogResult.None Then
+            If RetVal = DialogResult.OK Then
                 g_reportFileName = SaveFileDialog.FileName
 
                 ReportFileNameEdit.Text = g_reportFileName

@@ -557,7 +557,7 @@ Partial Public Class frmAlinhamentoHorizontalComplementar
 
             myDlg.FileName = g_reportFileName
 
-            If myDlg.ShowDialog Then
+            If myDlg.ShowDialog = DialogResult.OK Then
                 g_reportFileName = myDlg.FileName
                 ReportFileNameEdit.Text = g_reportFileName
             Else

@@ -478,7 +478,7 @@ Public Class frmAlinhamentoVertical
         SaveFileDialog1.ValidateNames = True
         SaveFileDialog1.FileName = g_reportFileName
 
-        If SaveFileDialog1.ShowDialog Then
+        If SaveFileDialog1.ShowDialog = DialogResult.OK Then
             g_reportFileName = SaveFileDialog1.FileName
             ReportFileNameEdit.Text = g_reportFileName
         End If

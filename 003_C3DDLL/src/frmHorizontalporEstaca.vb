@@ -477,7 +477,7 @@ Public Class frmHorizontalporEstaca
 
             End With
 
-            If result Then
+            If result = DialogResult.OK Then
                 g_reportFileName = fs.FileName
                 ReportFileNameEdit.Text = g_reportFileName
             Else

@@ -606,7 +606,7 @@ Public Class frmVerticalporEstaca
             dlgFileName.ValidateNames = True
             dlgFileName.FileName = g_reportFileName
 
-            If dlgFileName.ShowDialog() Then
+            If dlgFileName.ShowDialog() = DialogResult.OK Then
                 g_reportFileName = dlgFileName.FileName
                 ReportFileNameEdit.Text = g_reportFileName
             Else
