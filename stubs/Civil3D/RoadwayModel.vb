@@ -9,6 +9,7 @@ Namespace Autodesk.AutoCAD.ApplicationServices
     '   <Assembly name=".." centre="point code">
     '     <Link codes="Top,Pave" width=".." slope="-0.02" point="ETW"/>   (each side, outward)
     '     <Link codes="Top,Daylight" cut="H per 1 V" fill="H per 1 V" point="Daylight"/>
+    '     <Link ... when="cut|fill"/>   (applied only where its start is in cut, or in fill)
     '   </Assembly>
     '   <Corridor name=".." description=".."><Baseline alignment=".." profile=".." assembly=".."/></Corridor>
     '   <Alignment ...><SampleLineGroup name="..">
@@ -173,6 +174,7 @@ Namespace Autodesk.AutoCAD.ApplicationServices
             For Each side As Integer In New Integer() {-1, 1}
                 Dim last As AppliedPoint = centre
                 For Each l As XElement In Links
+                    If l.Attribute("when") IsNot Nothing AndAlso (CStr(l.Attribute("when")) = "cut") <> (ground.ElevationAt(last.Offset) >= last.Elevation + profElev) Then Continue For
                     Dim off As Double, elev As Double
                     If l.Attribute("cut") IsNot Nothing Then
                         Dim cut As Double = Val(CStr(l.Attribute("cut")))
