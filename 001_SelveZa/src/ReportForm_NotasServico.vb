@@ -727,8 +727,9 @@ ExitTag:
 
             ReportConverter.GenerateReportFileFromHTML(sTempHtmlFilePath, Me.ctlSaveReport.SavePath, Me.ctlSaveReport.ReportFileType)
         Catch ex As Exception
-            ' On any failure the method leaves without a message, without ProgressEnd and without
-            ' opening the report.
+            ' On any failure the progress ends and the error is shown; the report is not opened.
+            Me.ctlProgressBar.ProgressEnd()
+            ReportUtilities.ACADMsgBox(ex.Message)
             Exit Sub
         End Try
 
