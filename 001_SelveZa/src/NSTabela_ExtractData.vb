@@ -139,7 +139,7 @@ Class NSTabela_ExtractData
 
                 Try
                     oLinksSlp = oBaseline.AppliedAssembly(oSampleLine.Station).GetLinksByCode(sCodeName)
-                Catch ex As Exception
+                Catch ex As System.Exception
                     Continue For
                 End Try
 
@@ -219,12 +219,13 @@ Class NSTabela_ExtractData
             Dim oLinks As Autodesk.AECC.Interop.Roadway.AeccCalculatedLinks
 
             Dim sld As New Slope_SectionData
-            ' On Error Resume Next stays active for the rest of ExtractData. A failing profile or
-            ' assembly query leaves sectionElev or oLinks as they were, and every later error in
-            ' the loop is skipped instead of thrown.
+            ' On Error Resume Next stays active for the rest of ExtractData. A station whose profile
+            ' or assembly query fails is left out, and every later error in the loop is skipped
+            ' instead of thrown.
             On Error Resume Next
             sectionElev = oBaseline.Profile.ElevationAt(dSampleSta)
             oLinks = oBaseline.AppliedAssembly(dSampleSta).GetLinksByCode(sCodeName)
+            If Err.Number <> 0 Then Continue For
             oBaseline.AppliedAssembly(dSampleSta).GetLinks()
 
             sld.CenterLineInfo.Fill("CL", 0, sectionElev, "")
