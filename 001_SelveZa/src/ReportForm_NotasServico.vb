@@ -495,7 +495,8 @@ ExitTag:
         For Each oSectionData In NSTabela_ExtractData.SlopeStakeData.Values
 
             jj = jj + 1
-            kk = 0
+            ' The centre line columns follow the left blocks, also when the left side has no points.
+            kk = NSTabela_ExtractData.leftCorridorLinks.Count * 3
 
             Dim ccPoints As Integer = 0
 
