@@ -569,7 +569,7 @@ Class NSTabela_ExtractData
                         pd.mSlope = GetSlopeData(pd.mOffsetValue, lastPointData.mOffsetValue, pd.mElevationValue, lastPointData.mElevationValue)
                     End If
 
-                    last2PD = pd
+                    last2PD = lastPointData
                     lastPointData = pd
                 Loop
             End Using
