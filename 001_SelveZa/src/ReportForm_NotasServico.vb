@@ -319,7 +319,7 @@ ExitTag:
         End If
 
         '过滤无Link的标记
-        If oBLInfo.mIsLinkCodesFilterred = False Then
+        If oBLInfo.mIsLinkCodesFilterred = False AndAlso Combo_LineGroup.SelectedItem IsNot Nothing Then
             Dim oSampleLineGroupInfo As CSampleLineGroup = oBLInfo.mSampleLineGroups(Combo_LineGroup.SelectedItem.ToString)
             FilterLinkCode(oBLInfo, oSampleLineGroupInfo)
         End If
