@@ -597,7 +597,7 @@ ExitTag:
         oHtmlWriter.AddAttribute(HtmlTextWriterAttribute.Colspan, 6)
         oHtmlWriter.RenderTd("Eixo", False, "center")
         oHtmlWriter.AddAttribute(HtmlTextWriterAttribute.Width, "35%")
-        oHtmlWriter.AddAttribute(HtmlTextWriterAttribute.Colspan, NSTabela_ExtractData.rightCorridorLinks.Count * 3)
+        oHtmlWriter.AddAttribute(HtmlTextWriterAttribute.Colspan, (NSTabela_ExtractData.rightCorridorLinks.Count - 1) * 3)
         oHtmlWriter.RenderTd("Lado Direito", False, "center")
 
         oHtmlWriter.TrEnd()
