@@ -692,9 +692,7 @@ Class NSTabela_ExtractData
         Abrvs.ec = alignAbbrevSettings.GetAlignmentAbbreviation(AbbreviationAlignmentType.SpiralCurveIntersect)
         Dim profileAbbrevSettings As SettingsAbbreviationProfile = cvdoc.Settings.DrawingSettings.AbbreviationsSettings.Profile
         Dim profileAbbreviationTypesArray As System.Array = [Enum].GetValues(GetType(AbbreviationProfileType))
-        ' The vertical curve start takes the PVI station abbreviation, and the end takes the
-        ' end-of-vertical-curve one.
-        Abrvs.pcv = profileAbbrevSettings.GetProfileAbbreviation(AbbreviationProfileType.PVIStation)
+        Abrvs.pcv = profileAbbrevSettings.GetProfileAbbreviation(AbbreviationProfileType.BeginVerticalCurveStation)
         Abrvs.ptv = profileAbbrevSettings.GetProfileAbbreviation(AbbreviationProfileType.EndVerticalCurveStation)
     End Sub
 

@@ -55,6 +55,7 @@ Namespace Autodesk.Civil.Settings
     Public Enum AbbreviationProfileType
         PVIStation = 1
         EndVerticalCurveStation = 2
+        BeginVerticalCurveStation = 3
     End Enum
 
     Public Class SettingsRoot

@@ -107,7 +107,7 @@ Public Class NotasServicoTests
         Dim verticalPoints As New List(Of KeyValuePair(Of Double, String))
         For Each pvi As Autodesk.AECC.Interop.Land.AeccProfilePVI In baseline.Profile.PVIs
             If TypeOf pvi Is Autodesk.AECC.Interop.Land.AeccProfilePVICurve Then
-                verticalPoints.Add(New KeyValuePair(Of Double, String)(CType(pvi, Autodesk.AECC.Interop.Land.AeccProfilePVICurve).BeginStation, "PIV"))
+                verticalPoints.Add(New KeyValuePair(Of Double, String)(CType(pvi, Autodesk.AECC.Interop.Land.AeccProfilePVICurve).BeginStation, "PCV"))
                 verticalPoints.Add(New KeyValuePair(Of Double, String)(CType(pvi, Autodesk.AECC.Interop.Land.AeccProfilePVICurve).EndStation, "PTV"))
             End If
         Next
