@@ -231,17 +231,16 @@ Module DataExtractorNotaDeServico
 
             If oSampleLine.Station >= stationStart And oSampleLine.Station <= stationEnd Then
 
-                oSampleLines.Item(0).SectionViews.Item(0).GetBoundingBox(xmin2, ymin2)
+                If oSampleLines.Item(0).SectionViews.Count > 0 Then oSampleLines.Item(0).SectionViews.Item(0).GetBoundingBox(xmin2, ymin2)
                 vistas1 = oSampleLines.Item(contaSampleLine).SectionViews.Count
                 oSampleLine.GetBoundingBox(xmin1, ymin1)
 
                 valorPonto1 = matrizPontoCota(linhaMatriz, 190)
                 valorPonto2 = matrizPontoCota(linhaMatriz, 191)
 
-                ' A sample line in range with no section views ends the whole function, not just
-                ' this sheet. Sheets already built stay.
+                ' A sample line in range with no section views gets no sheet; the next one does.
                 If vistas1 = 0 Then
-                    Exit Function
+                    GoTo ProxSecao
                 End If
 
                 soma = matrizPontoCota(linhaMatriz, 194) + (-1 * matrizPontoCota(linhaMatriz, 195))
@@ -255,11 +254,14 @@ Module DataExtractorNotaDeServico
                 Dim lineOffset, lineElevation, circleCenter, textoCota, LineVert As Object
                 Dim minimoY, maximoY As Double
 
-                ' A layout named exactly after the sample line is reused without the prefix.
-                ' Otherwise a new layout named prefix_sampleLine is added.
+                ' A layout named after the sample line, bare or with the prefix as an earlier run
+                ' named it, is drawn on again. Otherwise a new layout named prefix_sampleLine is
+                ' added.
                 For contLayout = 0 To documentos.Layouts.count - 1
-                    If documentos.Layouts(contLayout).Name = nomeLayout Then
+                    If documentos.Layouts(contLayout).Name = nomeLayout Or documentos.Layouts(contLayout).Name = txtPrefixo & "_" & nomeLayout Then
                         layoutExiste = True
+                        oLayout = documentos.Layouts(contLayout)
+                        nomeLayout = oLayout.Name
                         Exit For
                     End If
                 Next
@@ -273,20 +275,20 @@ Module DataExtractorNotaDeServico
                 nomeMidia = documentos.Layouts(nomeLayout).CanonicalMediaName
                 nomeMidia = documentos.Layouts(nomeLayout).ConfigName
 
-                ' Any plot rotation other than 90 degrees is set to 90 degrees, with a
-                ' regeneration after each change.
-                If documentos.ActiveLayout.PlotRotation = AcPlotRotation.ac0degrees Then
-                    documentos.ActiveLayout.PlotRotation = AcPlotRotation.ac90degrees
+                ' Any plot rotation of the sheet's layout other than 90 degrees is set to 90
+                ' degrees, with a regeneration after each change.
+                If oLayout.PlotRotation = AcPlotRotation.ac0degrees Then
+                    oLayout.PlotRotation = AcPlotRotation.ac90degrees
                     documentos.Regen(AcRegenType.acAllViewports)
                 End If
 
-                If documentos.ActiveLayout.PlotRotation = AcPlotRotation.ac180degrees Then
-                    documentos.ActiveLayout.PlotRotation = AcPlotRotation.ac90degrees
+                If oLayout.PlotRotation = AcPlotRotation.ac180degrees Then
+                    oLayout.PlotRotation = AcPlotRotation.ac90degrees
                     documentos.Regen(AcRegenType.acAllViewports)
                 End If
 
-                If documentos.ActiveLayout.PlotRotation = AcPlotRotation.ac270degrees Then
-                    documentos.ActiveLayout.PlotRotation = AcPlotRotation.ac90degrees
+                If oLayout.PlotRotation = AcPlotRotation.ac270degrees Then
+                    oLayout.PlotRotation = AcPlotRotation.ac90degrees
                     documentos.Regen(AcRegenType.acAllViewports)
                 End If
 
@@ -364,8 +366,8 @@ Module DataExtractorNotaDeServico
                 viewPort.Document.Activate()
 
                 ' soma is column 194 minus column 195. Each range sets a viewport scale and its
-                ' printed label as a pair, so change both together. Above 240 nothing is assigned
-                ' and the values from an earlier sheet stay (0 and Nothing on the first).
+                ' printed label as a pair, so change both together. Above 180 the widest, 1:1000,
+                ' is taken.
                 If soma <= 50 Then
                     scaleEstaca = 5
                     scaleTexto = "1:200"
@@ -375,7 +377,7 @@ Module DataExtractorNotaDeServico
                 ElseIf (soma > 120) And (soma <= 180) Then
                     scaleEstaca = 4 / 3
                     scaleTexto = "1:750"
-                ElseIf (soma > 180) And (soma <= 240) Then
+                ElseIf soma > 180 Then
                     scaleEstaca = 1
                     scaleTexto = "1:1000"
                 End If
@@ -840,6 +842,7 @@ Module DataExtractorNotaDeServico
             ' Both row counters advance for every sample line in the group, including lines
             ' outside the station range. So matrizPontoCota needs one row per sample line in
             ' enumeration order, not one row per printed sheet.
+ProxSecao:
             linhaMatriz = linhaMatriz + 1
             contaSampleLine = contaSampleLine + 1
         Next

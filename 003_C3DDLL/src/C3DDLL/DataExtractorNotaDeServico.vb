@@ -262,7 +262,7 @@ Public Module DataExtractorNotaDeServico
             If oSampleLine.Station >= stationStart And oSampleLine.Station <= stationEnd Then
 
                 ' MONTAR LAYOUT
-                oSampleLines.Item(0).SectionViews.Item(0).GetBoundingBox(ptInsertBox3X, ptInsertBox3Y)
+                If oSampleLines.Item(0).SectionViews.Count > 0 Then oSampleLines.Item(0).SectionViews.Item(0).GetBoundingBox(ptInsertBox3X, ptInsertBox3Y)
                 Dim qtdeSectionViews As Integer = oSampleLines.Item(cont).SectionViews.Count
 
                 oSampleLine.GetBoundingBox(XINSERTBOX3, YINSERTBOX3)
@@ -281,12 +281,13 @@ Public Module DataExtractorNotaDeServico
                     'PRIMEIRO LAYOUT COM SEÇÃO VOLTA
                     Dim existeLayout As Boolean = False
                     layoutName = oSampleLine.Name
-                    ' The existence test compares the bare sample line name. When it matches, that
-                    ' layout is used without the prefix and xLayoutSechVoltaViewport is not
-                    ' reassigned.
+                    ' A layout named after the sample line, bare or with the prefix as an earlier
+                    ' run named it, is drawn on again under its own name.
                     For iLayout As Integer = 0 To oAcadDocument.Layouts.count() - 1
-                        If oAcadDocument.Layouts(iLayout).Name = layoutName Then
+                        If oAcadDocument.Layouts(iLayout).Name = layoutName Or oAcadDocument.Layouts(iLayout).Name = txtPrefixo & "_" & layoutName Then
                             existeLayout = True
+                            xLayoutSechVoltaViewport = oAcadDocument.Layouts(iLayout)
+                            layoutName = xLayoutSechVoltaViewport.Name
                             Exit For
                         End If
                     Next
@@ -302,18 +303,18 @@ Public Module DataExtractorNotaDeServico
                     Dim canonicalMediaName As String = oAcadDocument.Layouts(layoutName).CanonicalMediaName
                     Dim configName As String = oAcadDocument.Layouts(layoutName).ConfigName
 
-                    ' Any plot rotation of the active layout other than 90 degrees is forced to 90
+                    ' Any plot rotation of the sheet's layout other than 90 degrees is forced to 90
                     ' degrees, with a regen after each change.
-                    If oAcadDocument.ActiveLayout.PlotRotation = AcPlotRotation.ac0degrees Then
-                        oAcadDocument.ActiveLayout.PlotRotation = AcPlotRotation.ac90degrees
+                    If xLayoutSechVoltaViewport.PlotRotation = AcPlotRotation.ac0degrees Then
+                        xLayoutSechVoltaViewport.PlotRotation = AcPlotRotation.ac90degrees
                         oAcadDocument.Regen(AcRegenType.acActiveViewport)
                     End If
-                    If oAcadDocument.ActiveLayout.PlotRotation = AcPlotRotation.ac180degrees Then
-                        oAcadDocument.ActiveLayout.PlotRotation = AcPlotRotation.ac90degrees
+                    If xLayoutSechVoltaViewport.PlotRotation = AcPlotRotation.ac180degrees Then
+                        xLayoutSechVoltaViewport.PlotRotation = AcPlotRotation.ac90degrees
                         oAcadDocument.Regen(AcRegenType.acActiveViewport)
                     End If
-                    If oAcadDocument.ActiveLayout.PlotRotation = AcPlotRotation.ac270degrees Then
-                        oAcadDocument.ActiveLayout.PlotRotation = AcPlotRotation.ac90degrees
+                    If xLayoutSechVoltaViewport.PlotRotation = AcPlotRotation.ac270degrees Then
+                        xLayoutSechVoltaViewport.PlotRotation = AcPlotRotation.ac90degrees
                         oAcadDocument.Regen(AcRegenType.acActiveViewport)
                     End If
 
@@ -431,7 +432,7 @@ Public Module DataExtractorNotaDeServico
                     ElseIf layoutBottomPoint > 120 And layoutBottomPoint <= 180 Then
                         scaleFactor = 1.3333333333333333
                         escalaLayout = "1:750"
-                    ElseIf layoutBottomPoint > 180 And layoutBottomPoint <= 240 Then
+                    ElseIf layoutBottomPoint > 180 Then
                         scaleFactor = 1
                         escalaLayout = "1:1000"
                     End If
@@ -932,11 +933,11 @@ Public Module DataExtractorNotaDeServico
                 End If
 
             End If
+ProxSecao:
             idx = idx + 1
             cont = cont + 1
         Next
         count = count + 1
-ProxSecao:
 
     End Function
 
