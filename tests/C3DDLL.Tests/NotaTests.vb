@@ -26,6 +26,20 @@ Public Class NotaTests
         Return added.FindAll(Function(l) l.StartsWith("Layout ")).ConvertAll(Function(l) l.Split(" "c)(1))
     End Function
 
+    ''' <summary>Runs the table job from start to end; returns the report's sheet.</summary>
+    Private Shared Function Table(ByVal start As String, ByVal [end] As String) As ISheet
+        Return Jobs.Report(Of frmNotaDeServico)("Nota.xml", "executarNSCanal", "RelNotaDeServicoCanal.xls",
+            Sub(f)
+                Jobs.Find(Of TextBox)(f, "StartStaEdit").Text = start
+                Jobs.Find(Of TextBox)(f, "EndStaEdit").Text = [end]
+            End Sub)
+    End Function
+
+    ''' <summary>The sheet's row from column 1 to last, unwritten cells as "".</summary>
+    Private Shared Function Row(ByVal sheet As ISheet, ByVal r As Integer, ByVal last As Integer) As IEnumerable(Of String)
+        Return Enumerable.Range(1, last).Select(Function(c) If(Jobs.Cell(sheet, r, c), "").ToString())
+    End Function
+
     ''' <summary>A layout named after the sample line (SL-120) is drawn on as it is.</summary>
     <Fact>
     Public Sub LayoutNamedAfterTheSampleLineIsDrawnOn()
@@ -60,6 +74,31 @@ Public Class NotaTests
     <Fact>
     Public Sub SheetIsPlottedAtNinetyDegrees()
         Assert.EndsWith(", plot rotation ac90degrees)", Sheets("5+00.000", "5+00.000")(0))
+    End Sub
+
+    ''' <summary>
+    ''' At 5+00 the right daylight falls on the shoulder edge, so only the left OFFSET is there:
+    ''' the points count down to 1 at the axis on the left and up from 1 to the last on the right.
+    ''' </summary>
+    <Fact>
+    Public Sub PointsAreNumberedFromTheAxisWithOnlyTheLeftOffset()
+        Assert.Equal({"Pto.", "OFFSET", "2", "1", "EIXO", "1", "2"}, Row(Table("5+00.000", "5+00.000"), 5, 9).Where(Function(t) t <> ""))
+    End Sub
+
+    ''' <summary>Each table is shifted whole to line up its axis: its first point too.</summary>
+    <Fact>
+    Public Sub FirstPointIsShiftedWithTheOthers()
+        Dim sheet As ISheet = Table("6+00.000", "6+00.000")
+        Assert.Equal({"Pto.", "", "OFFSET", "2", "1", "EIXO", "1", "2", "OFFSET"}, Row(sheet, 5, 9))
+        Assert.Equal({"Dist", "", "-5,411", "-5", "-3,5", "0", "3,5", "5", "6,766"}, Row(sheet, 6, 9))
+    End Sub
+
+    ''' <summary>A second report in the same session holds only its own stations.</summary>
+    <Fact>
+    Public Sub SecondReportHoldsOnlyItsOwnStations()
+        Table("6+00.000", "8+00.000")
+        Dim sheet As ISheet = Table("6+00.000", "6+00.000")
+        Assert.Single(Enumerable.Range(0, sheet.LastRowNum + 1).Where(Function(r) sheet.GetRow(r) IsNot Nothing AndAlso Row(sheet, r + 1, 1).Single() = "Estaca:"))
     End Sub
 
 End Class

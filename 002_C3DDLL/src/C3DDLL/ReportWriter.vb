@@ -843,9 +843,11 @@ Partial Public Module ReportWriter
       Dim xlWorkSheet As Excel.Worksheet
       Try
          ' Both counters persist in the module, and preencheExcel increments matrizExcelLastCol2,
-         ' so they are zeroed before each report.
+         ' so they are zeroed before each report; the buffer and its last row are emptied too.
          matrizExcelLastCol1 = 0
          matrizExcelLastCol2 = 0
+         Array.Clear(matrizExcel, 0, matrizExcel.Length)
+         matrizExcelLastLin = 0
          xlApp = New Excel.Application
          xlApp.Workbooks.Open(rptName)
          xlWorkBook = xlApp.Workbooks.Item(1)
@@ -945,8 +947,8 @@ Partial Public Module ReportWriter
          k1 = 0
          i = 1
          DataExtractorNotaDeServico.contaColuna = 0
-         ' Scans buffer columns 0 through UBound(arrData, 1) - 2.
-         Do While k1 < UBound(arrData, 1) - 1
+         ' Scans buffer columns 0 through UBound(arrData, 1) - 1.
+         Do While k1 < UBound(arrData, 1)
 
             If DataExtractorNotaDeServico.matrizNSExcel(0, k1) = "" And DataExtractorNotaDeServico.matrizNSExcel(1, k1) = "" And DataExtractorNotaDeServico.matrizNSExcel(2, k1) = "" Then
                k1 = k1 + 1
@@ -1121,14 +1123,16 @@ Partial Public Module ReportWriter
             Next
 
          End If
+         ' One OFFSET left of centre: the left side counts down to 1 after it, the right side up
+         ' from 1 to the last column.
          If cc_ndaylight > 0 And cc_ndaylight < controle7 And cc_ndaylight2 < 0 Then
-            e1 = controle7 - 1
+            e1 = controle7 - cc_ndaylight - 1
             For e = cc_ndaylight + 1 To controle7 - 1
                DataExtractorNotaDeServico.matriz2(0, e) = CStr(e1)
                e1 = e1 - 1
             Next
             e1 = 1
-            For e = controle7 + 1 To DataExtractorNotaDeServico.contaColuna - 1
+            For e = controle7 + 1 To DataExtractorNotaDeServico.contaColuna
                DataExtractorNotaDeServico.matriz2(0, e) = CStr(e1)
                e1 = e1 + 1
             Next
@@ -1177,7 +1181,7 @@ Partial Public Module ReportWriter
 
          End If
          If cc_ndaylight > 0 And cc_ndaylight < k_neg And cc_ndaylight2 < 0 Then
-            e1 = k_neg - 1
+            e1 = k_neg - cc_ndaylight
             For e = cc_ndaylight + 1 To k_neg
                DataExtractorNotaDeServico.matriz2(0, e) = CStr(e1)
                e1 = e1 - 1
@@ -1271,8 +1275,8 @@ Partial Public Module ReportWriter
             .HorizontalAlignment = Excel.XlHAlign.xlHAlignRight
          End With
       Else
-         ' Columns 1 and 2 are never shifted, so the row labels stay in column 1.
-         If col <= 2 Then
+         ' Column 1 is never shifted, so the row labels stay in column 1.
+         If col <= 1 Then
             desloc = 0
          End If
          With xlWorkSheet.Range(xlWorkSheet.Cells(lin, col + desloc), xlWorkSheet.Cells(lin, col + desloc))

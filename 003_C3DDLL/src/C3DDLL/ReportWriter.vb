@@ -1435,10 +1435,12 @@ Public Module ReportWriter
         Dim xlWorkSheet As Excel.Worksheet
 
         Try
-            ' Both are maxima accumulated across tables, so they are reset for each report.
-            ' matrizExcel itself is not cleared here, so cells left by an earlier call stay in it.
+            ' Both are maxima accumulated across tables, so they are reset for each report, and
+            ' matrizExcel and its last row are emptied, so no cell of an earlier call stays.
             matrizExcelLastCol1 = 0
             matrizExcelLastCol2 = 0
+            Array.Clear(matrizExcel, 0, matrizExcel.Length)
+            matrizExcelLastLin = 0
             xlApp = New Excel.Application
             xlApp.Workbooks.Open(rptName)
             xlWorkBook = xlApp.Workbooks.Item(1)
@@ -1524,7 +1526,7 @@ Public Module ReportWriter
             ' cells are all empty. After this, matriz2 columns 1..contaColuna hold only filled
             ' points. The skip test does not depend on master, so all three passes keep the same
             ' columns.
-            While p2 < UBound(arrData) - 1
+            While p2 < UBound(arrData)
                 If DataExtractorNotaDeServico.matrizNSExcel(0, p2) = "" And DataExtractorNotaDeServico.matrizNSExcel(1, p2) = "" And DataExtractorNotaDeServico.matrizNSExcel(2, p2) = "" Then
                     p2 = p2 + 1
                 Else
@@ -1698,15 +1700,15 @@ Public Module ReportWriter
 
             'situacao 4 : tem OFFSET esquerda mas não tem OFFSET direita
             If ContaOFFSET > 0 And ContaOFFSET < posicaoEixo And ContaOFFSET1 < 0 Then
-                ' The only OFFSET lies left of the axis. Left numbering starts after it, and right
-                ' numbering runs to contaColuna - 1, so the last column keeps its label.
-                master = posicaoEixo - 1
+                ' The only OFFSET lies left of the axis. Left numbering starts after it and counts
+                ' down to 1 at the axis; right numbering runs to the last column.
+                master = posicaoEixo - ContaOFFSET - 1
                 For p2 = ContaOFFSET + 1 To posicaoEixo - 1
                     DataExtractorNotaDeServico.matriz2(0, p2) = master
                     master = master - 1
                 Next p2
                 master = 1
-                For p2 = posicaoEixo + 1 To DataExtractorNotaDeServico.contaColuna - 1
+                For p2 = posicaoEixo + 1 To DataExtractorNotaDeServico.contaColuna
                     DataExtractorNotaDeServico.matriz2(0, p2) = master
                     master = master + 1
                 Next p2
@@ -1771,7 +1773,7 @@ Public Module ReportWriter
             If ContaOFFSET > 0 And ContaOFFSET < SinalNegativo And ContaOFFSET1 < 0 Then
                 ' Example: ContaOFFSET = 1 and SinalNegativo = 3 give columns 2, 3 the labels 2,
                 ' 1, and the columns after them 1, 2, and so on.
-                master = SinalNegativo - 1
+                master = SinalNegativo - ContaOFFSET
                 For p2 = ContaOFFSET + 1 To SinalNegativo
                     DataExtractorNotaDeServico.matriz2(0, p2) = master
                     master = master - 1
@@ -1838,8 +1840,8 @@ Public Module ReportWriter
 
     ''' <summary>
     ''' Writes one matrizExcel cell to the sheet. "C" and "D" cells go to columns 1 and 2; all
-    ''' others go to col + desloc, except columns 1 and 2, which are never shifted. A negative shift
-    ''' is treated as none.
+    ''' others go to col + desloc, except column 1, the row labels, which is never shifted. A
+    ''' negative shift is treated as none.
     ''' </summary>
     Private Sub preencheCells(ByRef xlWorkSheet As Excel.Worksheet, ByRef lin As Long, ByRef col As Integer, ByVal desloc As Integer)
         If desloc < 0 Then desloc = 0
@@ -1864,7 +1866,7 @@ Public Module ReportWriter
                 .HorizontalAlignment = Excel.XlHAlign.xlHAlignRight
             End With
         Else
-            If col <= 2 Then desloc = 0
+            If col <= 1 Then desloc = 0
             With xlWorkSheet.Range(xlWorkSheet.Cells(lin, col + desloc), xlWorkSheet.Cells(lin, col + desloc))
                 .Font.Size = 10
                 .Font.Name = "Arial Unicode MS"
@@ -1911,7 +1913,7 @@ Public Module ReportWriter
                 If matrizExcel(lin, col, 0) = "EIXO" Then sidepos = matrizExcelLastCol1 - col + 1 : Exit For
             Next col
             ' The left side is written from the axis outward, then the right side. preencheCells
-            ' leaves columns 1 and 2 unshifted, so the row labels stay in column 1.
+            ' leaves column 1 unshifted, so the row labels stay in column 1.
             For i = matrizExcelLastCol1 To 1 Step -1
                 preencheCells(xlWorkSheet, lin, i, sidepos)
             Next i
