@@ -53,7 +53,7 @@ Namespace Microsoft.Office.Interop.Excel
     End Class
 
     Public Class Workbooks
-        Private ReadOnly app As Application
+        Friend ReadOnly app As Application
         Private ReadOnly books As New List(Of Workbook)
 
         Friend Sub New(ByVal app As Application)
@@ -101,7 +101,7 @@ Namespace Microsoft.Office.Interop.Excel
     End Class
 
     Public Class Workbook
-        Private ReadOnly owner As Workbooks
+        Friend ReadOnly owner As Workbooks
         Friend ReadOnly Book As HSSFWorkbook
         Friend FullName As String
         Public ReadOnly Property Sheets As Sheets
@@ -175,11 +175,16 @@ Namespace Microsoft.Office.Interop.Excel
 
         Public ReadOnly Property Pictures As New Pictures(Me)
 
-        ''' <summary>Saves the whole workbook as an .xls file; the workbook then belongs to that file.</summary>
+        ''' <summary>
+        ''' Saves the whole workbook as an .xls file; the workbook then belongs to that file. With
+        ''' DisplayAlerts on, Excel asks before replacing a file; no one answers a hidden Excel here,
+        ''' and the save fails as when the answer is No.
+        ''' </summary>
         Public Sub SaveAs(ByVal Filename As String, Optional ByVal FileFormat As Object = Nothing, Optional ByVal Password As Object = Nothing,
                           Optional ByVal WriteResPassword As Object = Nothing, Optional ByVal ReadOnlyRecommended As Object = Nothing,
                           Optional ByVal CreateBackup As Object = Nothing, Optional ByVal AddToMru As Object = Nothing,
                           Optional ByVal TextCodepage As Object = Nothing, Optional ByVal TextVisualLayout As Object = Nothing)
+            If Book.owner.app.DisplayAlerts AndAlso File.Exists(Filename) Then Throw New COMException("SaveAs: " & Filename & " exists and replacing it was not confirmed", &H800A03EC)
             Book.FullName = Filename
             Book.Save()
         End Sub

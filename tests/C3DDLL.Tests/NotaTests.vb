@@ -101,4 +101,27 @@ Public Class NotaTests
         Assert.Single(Enumerable.Range(0, sheet.LastRowNum + 1).Where(Function(r) sheet.GetRow(r) IsNot Nothing AndAlso Row(sheet, r + 1, 1).Single() = "Estaca:"))
     End Sub
 
+    ''' <summary>Running the table job again writes over the report of the first run.</summary>
+    <Fact>
+    Public Sub ReportIsWrittenOverTheEarlierOne()
+        Table("6+00.000", "6+00.000")
+        ' The message box a click shows is answered by a timer of its own.
+        Assert.Empty(MessageBoxes.Answering(Sub() Jobs.Run(Of frmNotaDeServico)(Jobs.Drawing("Nota.xml"), "executarNSCanal",
+            Sub(f) Jobs.Find(Of Button)(f, "ExecuteButton").PerformClick())))
+    End Sub
+
+    ''' <summary>A report file that cannot be opened: the writers return the error's text.</summary>
+    <Fact>
+    Public Sub ServiceNoteReportReturnsItsError()
+        Dim missing As String = Jobs.Drawing("Ausente.xls")
+        Assert.Contains("Ausente.xls", ReportWriter.AppendReportNotaDeServicoCanal(Nothing, Nothing, Nothing, 0, 0, missing, "Top", 4))
+    End Sub
+
+    ''' <summary>So does every append: Excel quits and the error is not lost in Finally.</summary>
+    <Fact>
+    Public Sub AppendReturnsTheErrorOfAReportThatCannotBeOpened()
+        Dim missing As String = Jobs.Drawing("Ausente.xls")
+        Assert.Contains("Ausente.xls", ReportWriter.AppendReportVerticalPorEstaca(Nothing, 0, 0, missing, 4))
+    End Sub
+
 End Class

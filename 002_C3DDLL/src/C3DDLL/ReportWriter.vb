@@ -186,14 +186,16 @@ Partial Public Module ReportWriter
             End With
          End If
 
-         xlApp.DisplayAlerts = True
+         ' Alerts off: the hidden Excel replaces an existing report without asking.
+         xlApp.DisplayAlerts = False
          xlWorkSheet.SaveAs(rptName)
       Catch ex As Exception
          Return ex.Message
       Finally
-         ' Close runs without saving, so only the SaveAs above keeps the file.
-         xlWorkBook.Close()
-         xlApp.Quit()
+         ' Close runs without saving, so only the SaveAs above keeps the file. Excel or the
+         ' workbook is Nothing when it failed to start or be added.
+         If xlWorkBook IsNot Nothing Then xlWorkBook.Close()
+         If xlApp IsNot Nothing Then xlApp.Quit()
          releaseObject(xlApp)
          releaseObject(xlWorkBook)
          releaseObject(xlWorkSheet)
@@ -275,12 +277,14 @@ Partial Public Module ReportWriter
       Catch ex As Exception
          Return ex.Message
       Finally
-         xlApp.DisplayAlerts = False
          ' Save sits in Finally, as in every append method here, so rows written before an
-         ' exception are still kept.
-         xlWorkBook.Save()
-         xlWorkBook.Close()
-         xlApp.Quit()
+         ' exception are still kept; when the report could not be opened there is no workbook.
+         If xlWorkBook IsNot Nothing Then
+            xlApp.DisplayAlerts = False
+            xlWorkBook.Save()
+            xlWorkBook.Close()
+         End If
+         If xlApp IsNot Nothing Then xlApp.Quit()
          releaseObject(xlApp)
          releaseObject(xlWorkBook)
          releaseObject(xlWorkSheet)
@@ -445,10 +449,12 @@ Partial Public Module ReportWriter
       Catch ex As Exception
          Return ex.Message
       Finally
-         xlApp.DisplayAlerts = False
-         xlWorkBook.Save()
-         xlWorkBook.Close()
-         xlApp.Quit()
+         If xlWorkBook IsNot Nothing Then
+            xlApp.DisplayAlerts = False
+            xlWorkBook.Save()
+            xlWorkBook.Close()
+         End If
+         If xlApp IsNot Nothing Then xlApp.Quit()
          releaseObject(xlApp)
          releaseObject(xlWorkBook)
          releaseObject(xlWorkSheet)
@@ -519,10 +525,12 @@ Partial Public Module ReportWriter
       Catch ex As Exception
          Return ex.Message
       Finally
-         xlApp.DisplayAlerts = False
-         xlWorkBook.Save()
-         xlWorkBook.Close()
-         xlApp.Quit()
+         If xlWorkBook IsNot Nothing Then
+            xlApp.DisplayAlerts = False
+            xlWorkBook.Save()
+            xlWorkBook.Close()
+         End If
+         If xlApp IsNot Nothing Then xlApp.Quit()
          releaseObject(xlApp)
          releaseObject(xlWorkBook)
          releaseObject(xlWorkSheet)
@@ -676,10 +684,12 @@ Partial Public Module ReportWriter
       Catch ex As Exception
          Return ex.Message
       Finally
-         xlApp.DisplayAlerts = False
-         xlWorkBook.Save()
-         xlWorkBook.Close()
-         xlApp.Quit()
+         If xlWorkBook IsNot Nothing Then
+            xlApp.DisplayAlerts = False
+            xlWorkBook.Save()
+            xlWorkBook.Close()
+         End If
+         If xlApp IsNot Nothing Then xlApp.Quit()
          releaseObject(xlApp)
          releaseObject(xlWorkBook)
          releaseObject(xlWorkSheet)
@@ -826,17 +836,19 @@ Partial Public Module ReportWriter
       Catch ex As Exception
          Return ex.Message
       Finally
-         xlApp.DisplayAlerts = False
-         xlWorkBook.Save()
-         xlWorkBook.Close()
-         xlApp.Quit()
+         If xlWorkBook IsNot Nothing Then
+            xlApp.DisplayAlerts = False
+            xlWorkBook.Save()
+            xlWorkBook.Close()
+         End If
+         If xlApp IsNot Nothing Then xlApp.Quit()
          releaseObject(xlApp)
          releaseObject(xlWorkBook)
          releaseObject(xlWorkSheet)
       End Try
    End Function
 
-   Public Function AppendReportNotaDeServicoCanal(oCorridor As AeccCorridor, oBaseline As AeccBaseline, oSampleLineGroup As AeccSampleLineGroup, stationStart As Double, stationEnd As Double, rptName As String, sCodeName As String, lastrow As Long) As Long
+   Public Function AppendReportNotaDeServicoCanal(oCorridor As AeccCorridor, oBaseline As AeccBaseline, oSampleLineGroup As AeccSampleLineGroup, stationStart As Double, stationEnd As Double, rptName As String, sCodeName As String, lastrow As Long) As String
       Dim obj As Object = System.Reflection.Missing.Value
       Dim xlApp As Excel.Application
       Dim xlWorkBook As Excel.Workbook
@@ -881,10 +893,12 @@ Partial Public Module ReportWriter
       Catch ex As Exception
          Return ex.Message
       Finally
-         xlApp.DisplayAlerts = False
-         xlWorkBook.Save()
-         xlWorkBook.Close()
-         xlApp.Quit()
+         If xlWorkBook IsNot Nothing Then
+            xlApp.DisplayAlerts = False
+            xlWorkBook.Save()
+            xlWorkBook.Close()
+         End If
+         If xlApp IsNot Nothing Then xlApp.Quit()
          releaseObject(xlApp)
          releaseObject(xlWorkBook)
          releaseObject(xlWorkSheet)

@@ -196,17 +196,17 @@ Public Module ReportWriter
             '---------------Fim inclusao logo------------------------------
 
 
-            xlApp.DisplayAlerts = True
-            ' With DisplayAlerts on, Excel asks before replacing an existing file of the same
-            ' name.
+            ' With DisplayAlerts off, the hidden Excel replaces an existing file of the same name
+            ' without asking.
+            xlApp.DisplayAlerts = False
             xlWorkSheet.SaveAs(rptName, missing, missing, missing, missing, missing, missing, missing, missing)
         Catch ex As Exception
             Return ex.Message
         Finally
             ' Close, Quit and the releases run on every path, so no hidden Excel instance is left
-            ' running after a normal return.
-            xlWorkBook.Close()
-            xlApp.Quit()
+            ' running; Excel or the workbook is Nothing when it failed to start or be added.
+            If xlWorkBook IsNot Nothing Then xlWorkBook.Close()
+            If xlApp IsNot Nothing Then xlApp.Quit()
             releaseObject(xlApp)
             releaseObject(xlWorkBook)
             releaseObject(xlWorkSheet)
@@ -285,11 +285,14 @@ Public Module ReportWriter
 
         Finally
             ' Alerts are off so Save and Close do not prompt. The save also runs after an
-            ' exception, keeping whatever rows were already written.
-            xlApp.DisplayAlerts = False
-            xlWorkBook.Save()
-            xlWorkBook.Close()
-            xlApp.Quit()
+            ' exception, keeping whatever rows were already written; when the report could not
+            ' be opened there is no workbook to save.
+            If xlWorkBook IsNot Nothing Then
+                xlApp.DisplayAlerts = False
+                xlWorkBook.Save()
+                xlWorkBook.Close()
+            End If
+            If xlApp IsNot Nothing Then xlApp.Quit()
             releaseObject(xlApp)
             releaseObject(xlWorkBook)
             releaseObject(xlWorkSheet)
@@ -462,10 +465,12 @@ Public Module ReportWriter
             Return ex.Message
 
         Finally
-            xlApp.DisplayAlerts = False
-            xlWorkBook.Save()
-            xlWorkBook.Close()
-            xlApp.Quit()
+            If xlWorkBook IsNot Nothing Then
+                xlApp.DisplayAlerts = False
+                xlWorkBook.Save()
+                xlWorkBook.Close()
+            End If
+            If xlApp IsNot Nothing Then xlApp.Quit()
             releaseObject(xlApp)
             releaseObject(xlWorkBook)
             releaseObject(xlWorkSheet)
@@ -538,10 +543,12 @@ Public Module ReportWriter
             Return ex.Message
 
         Finally
-            xlApp.DisplayAlerts = False
-            xlWorkBook.Save()
-            xlWorkBook.Close()
-            xlApp.Quit()
+            If xlWorkBook IsNot Nothing Then
+                xlApp.DisplayAlerts = False
+                xlWorkBook.Save()
+                xlWorkBook.Close()
+            End If
+            If xlApp IsNot Nothing Then xlApp.Quit()
             releaseObject(xlApp)
             releaseObject(xlWorkBook)
             releaseObject(xlWorkSheet)
@@ -706,10 +713,12 @@ Public Module ReportWriter
             Return ex.Message
 
         Finally
-            xlApp.DisplayAlerts = False
-            xlWorkBook.Save()
-            xlWorkBook.Close()
-            xlApp.Quit()
+            If xlWorkBook IsNot Nothing Then
+                xlApp.DisplayAlerts = False
+                xlWorkBook.Save()
+                xlWorkBook.Close()
+            End If
+            If xlApp IsNot Nothing Then xlApp.Quit()
             releaseObject(xlApp)
             releaseObject(xlWorkBook)
             releaseObject(xlWorkSheet)
@@ -1413,10 +1422,12 @@ Public Module ReportWriter
             Return ex.Message
 
         Finally
-            xlApp.DisplayAlerts = False
-            xlWorkBook.Save()
-            xlWorkBook.Close()
-            xlApp.Quit()
+            If xlWorkBook IsNot Nothing Then
+                xlApp.DisplayAlerts = False
+                xlWorkBook.Save()
+                xlWorkBook.Close()
+            End If
+            If xlApp IsNot Nothing Then xlApp.Quit()
             releaseObject(xlApp)
             releaseObject(xlWorkBook)
             releaseObject(xlWorkSheet)
@@ -1426,9 +1437,10 @@ Public Module ReportWriter
 
     ''' <summary>
     ''' Builds stake-out tables for every station key in g_oSlopeStakeData into matrizExcel and then
-    ''' writes them to the sheet. On success it returns local_Lastrow, the row after the last table.
+    ''' writes them to the sheet. On success it returns local_Lastrow, the row after the last table,
+    ''' as text; on failure the exception message.
     ''' </summary>
-    Public Function AppendReportNotaDeServicoCanal(ByVal oCorridor As AeccCorridor, ByVal oBaseline As AeccBaseline, ByVal oSampleLineGroup As AeccSampleLineGroup, ByVal stationStart As Double, ByVal stationEnd As Double, ByVal rptName As String, ByVal sCodeName As String, ByVal lastrow As Long) As Long
+    Public Function AppendReportNotaDeServicoCanal(ByVal oCorridor As AeccCorridor, ByVal oBaseline As AeccBaseline, ByVal oSampleLineGroup As AeccSampleLineGroup, ByVal stationStart As Double, ByVal stationEnd As Double, ByVal rptName As String, ByVal sCodeName As String, ByVal lastrow As Long) As String
         Dim missing As Object = System.Reflection.Missing.Value
         Dim xlApp As Excel.Application
         Dim xlWorkBook As Excel.Workbook
@@ -1467,17 +1479,19 @@ Public Module ReportWriter
             preencheExcel(xlWorkSheet)
 
             xlApp.ActiveWindow.DisplayGridlines = False
-            Return CLng(local_Lastrow.ToString)
+            Return local_Lastrow.ToString
 
         Catch ex As Exception
 
-            Return CLng(ex.Message)
+            Return ex.Message
 
         Finally
-            xlApp.DisplayAlerts = False
-            xlWorkBook.Save()
-            xlWorkBook.Close()
-            xlApp.Quit()
+            If xlWorkBook IsNot Nothing Then
+                xlApp.DisplayAlerts = False
+                xlWorkBook.Save()
+                xlWorkBook.Close()
+            End If
+            If xlApp IsNot Nothing Then xlApp.Quit()
             releaseObject(xlApp)
             releaseObject(xlWorkBook)
             releaseObject(xlWorkSheet)
