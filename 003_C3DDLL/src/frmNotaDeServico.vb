@@ -213,7 +213,12 @@ Public Class frmNotaDeServico
                     Exit Sub
                 End If
                 Me.ProgressBar.Value = 10
-                AppendReportNotaDeServicoCanal(oCorridor, oBaseline, oSampleLineGroup, start_sta, end_sta, g_reportFileName, sCodeName, 4)
+                ' The append returns the row after the last table, or the error's message.
+                reportStatus = AppendReportNotaDeServicoCanal(oCorridor, oBaseline, oSampleLineGroup, start_sta, end_sta, g_reportFileName, sCodeName, 4)
+                If Not IsNumeric(reportStatus) Then
+                    MsgBox(reportStatus)
+                    Exit Sub
+                End If
             End If
 
             Me.ProgressBar.Value = 100
