@@ -10,6 +10,7 @@
 '       <Spiral length=".." radius=".." turn=".." curvature="in|out"/>
 '       <SCS spiralIn=".." radius=".." arc=".." spiralOut=".." turn=".."/>
 '       <SC spiral=".." radius=".." arc=".." turn=".."/>   <CS radius=".." arc=".." spiral=".." turn=".."/>
+'       (any element: entity="n", its place in Entities, which lists entities in the order they were drawn; default: file order)
 '       <Profile name=".." type="FinishedGrade|ExistingGround"><PVI station=".." elevation=".." curve="length" curveIn="length before the PVI, asymmetric"/>...</Profile>
 '     </Alignment>
 '     <Site name=".."><Alignment .../></Site>
@@ -94,7 +95,7 @@ Namespace Autodesk.AutoCAD.ApplicationServices
             al.Geometry = g
             For Each e As XElement In x.Elements()
                 Dim side As Double = If(CStr(e.Attribute("turn")) = "left", -1, 1)
-                Dim el As New Element
+                Dim el As New Element With {.Index = If(e.Attribute("entity") Is Nothing, g.Elements.Count, Num(e, "entity"))}
                 Select Case e.Name.LocalName
                     Case "Tangent"
                         el.Type = AeccAlignmentEntityType.aeccTangent

@@ -93,10 +93,11 @@ Namespace Autodesk.AECC.Interop.Land
         End Function
     End Module
 
-    ''' <summary>One element of the drawing file: its entity type and its segments.</summary>
+    ''' <summary>One element of the drawing file: its entity type, its segments and its place in Entities.</summary>
     Friend Class Element
         Public Type As AeccAlignmentEntityType
         Public Segs As New List(Of Segment)
+        Public Index As Double
     End Class
 
     ''' <summary>An alignment's chain of elements from its start point, direction and station.</summary>
@@ -141,7 +142,7 @@ Namespace Autodesk.AECC.Interop.Land
 
         Public Function MakeEntities() As List(Of AeccAlignmentEntity)
             Dim list As New List(Of AeccAlignmentEntity)
-            For Each el As Element In Elements
+            For Each el As Element In Elements.OrderBy(Function(x) x.Index)
                 list.Add(NewEntity(el.Type, el.Segs))
             Next
             Return list
