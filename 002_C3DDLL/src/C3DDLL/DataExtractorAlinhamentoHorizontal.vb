@@ -385,12 +385,14 @@ Namespace C3DDLL
                             ElseIf matrizPontosNotaveis(linhaPontosNotaveis, 3) Is Nothing And matrizPontosNotaveis(linhaPontosNotaveis, 0) Is Nothing Then
 
                                 ' The current row is empty, meaning the previous row was just
-                                ' closed, so its end point is copied in as this row's start. This
-                                ' branch reads the row above, so linhaPontosNotaveis must be above
-                                ' zero.
-                                matrizPontosNotaveis(linhaPontosNotaveis, 0) = matrizPontosNotaveis(linhaPontosNotaveis - 1, 3)
-                                matrizPontosNotaveis(linhaPontosNotaveis, 1) = matrizPontosNotaveis(linhaPontosNotaveis - 1, 4)
-                                matrizPontosNotaveis(linhaPontosNotaveis, 2) = matrizPontosNotaveis(linhaPontosNotaveis - 1, 5)
+                                ' closed, so its end point is copied in as this row's start. On row
+                                ' 0 the alignment begins inside this curve, and the alignment's
+                                ' start fills it after the walk.
+                                If linhaPontosNotaveis > 0 Then
+                                    matrizPontosNotaveis(linhaPontosNotaveis, 0) = matrizPontosNotaveis(linhaPontosNotaveis - 1, 3)
+                                    matrizPontosNotaveis(linhaPontosNotaveis, 1) = matrizPontosNotaveis(linhaPontosNotaveis - 1, 4)
+                                    matrizPontosNotaveis(linhaPontosNotaveis, 2) = matrizPontosNotaveis(linhaPontosNotaveis - 1, 5)
+                                End If
 
                                 matrizPontosNotaveis(linhaPontosNotaveis, 3) = .Station
                                 matrizPontosNotaveis(linhaPontosNotaveis, 4) = .Northing
@@ -427,11 +429,13 @@ Namespace C3DDLL
                             ElseIf matrizPontosNotaveis(linhaPontosNotaveis, 3) Is Nothing And matrizPontosNotaveis(linhaPontosNotaveis, 0) Is Nothing Then
 
                                 ' The row above was just closed; its end becomes this row's start
-                                ' before this row is closed too. This needs linhaPontosNotaveis
-                                ' above zero.
-                                matrizPontosNotaveis(linhaPontosNotaveis, 0) = matrizPontosNotaveis(linhaPontosNotaveis - 1, 3)
-                                matrizPontosNotaveis(linhaPontosNotaveis, 1) = matrizPontosNotaveis(linhaPontosNotaveis - 1, 4)
-                                matrizPontosNotaveis(linhaPontosNotaveis, 2) = matrizPontosNotaveis(linhaPontosNotaveis - 1, 5)
+                                ' before this row is closed too. On row 0 the alignment's start
+                                ' fills it after the walk.
+                                If linhaPontosNotaveis > 0 Then
+                                    matrizPontosNotaveis(linhaPontosNotaveis, 0) = matrizPontosNotaveis(linhaPontosNotaveis - 1, 3)
+                                    matrizPontosNotaveis(linhaPontosNotaveis, 1) = matrizPontosNotaveis(linhaPontosNotaveis - 1, 4)
+                                    matrizPontosNotaveis(linhaPontosNotaveis, 2) = matrizPontosNotaveis(linhaPontosNotaveis - 1, 5)
+                                End If
 
                                 matrizPontosNotaveis(linhaPontosNotaveis, 3) = .Station
                                 matrizPontosNotaveis(linhaPontosNotaveis, 4) = .Northing
@@ -461,7 +465,7 @@ Namespace C3DDLL
 
                             If linhaPontosNotaveis = 0 And matrizPontosNotaveis(linhaPontosNotaveis, 0) Is Nothing And matrizPontosNotaveis(linhaPontosNotaveis, 1) Is Nothing And matrizPontosNotaveis(linhaPontosNotaveis, 2) Is Nothing Then
 
-                                matrizPontosNotaveis(linhaPontosNotaveis, 0) = inicioAlinhamentoEstaca
+                                matrizPontosNotaveis(linhaPontosNotaveis, 0) = CDbl(inicioAlinhamentoEstaca)
                                 matrizPontosNotaveis(linhaPontosNotaveis, 1) = inicioAlinhamentoNorte
                                 matrizPontosNotaveis(linhaPontosNotaveis, 2) = inicioAlinhamentoEste
                                 matrizPontosNotaveis(linhaPontosNotaveis, 29) = "PC"
@@ -595,7 +599,7 @@ Namespace C3DDLL
             If matrizPontosNotaveis(0, 0) Is Nothing And matrizPontosNotaveis(0, 3) IsNot Nothing And
                 inicioAlinhamentoEstaca <= matrizPontosNotaveis(0, 3) Then
 
-                matrizPontosNotaveis(0, 0) = inicioAlinhamentoEstaca
+                matrizPontosNotaveis(0, 0) = CDbl(inicioAlinhamentoEstaca)
                 matrizPontosNotaveis(0, 1) = inicioAlinhamentoNorte
                 matrizPontosNotaveis(0, 2) = inicioAlinhamentoEste
 
@@ -605,7 +609,7 @@ Namespace C3DDLL
             If matrizPontosNotaveis(linhaPontosNotaveis, 3) Is Nothing And matrizPontosNotaveis(linhaPontosNotaveis, 0) IsNot Nothing And
     fimAlinhamentoEstaca >= matrizPontosNotaveis(linhaPontosNotaveis, 0) Then
 
-                matrizPontosNotaveis(linhaPontosNotaveis, 3) = fimAlinhamentoEstaca
+                matrizPontosNotaveis(linhaPontosNotaveis, 3) = CDbl(fimAlinhamentoEstaca)
                 matrizPontosNotaveis(linhaPontosNotaveis, 4) = fimAlinhamentoNorte
                 matrizPontosNotaveis(linhaPontosNotaveis, 5) = fimAlinhamentoEste
 
@@ -695,7 +699,8 @@ Namespace C3DDLL
 
             ReDim matrizTodasEstruturas(oAlignStations.Count, 0 To 30)
 
-            Dim lookingAzmFinished As Boolean = False
+            ' An alignment without tangents (curves only) has no tangent rows to wait for.
+            Dim lookingAzmFinished As Boolean = (linhaAZM = 0)
             Dim lookingPontosNotaveisFinished As Boolean = False
 
             'Juntar tudo na matriz sempre começando pelos pontos notaveis
@@ -712,8 +717,8 @@ Namespace C3DDLL
                 ' This walks the sorted tangent rows and the notable rows together in one pass,
                 ' ordered by station. The flags change only at the bottom of the loop, so each
                 ' pass runs exactly one of the three branches below. Both counters are compared
-                ' for equality, so linhaAZM and linhaPontosNotaveis must each be at least one
-                ' here.
+                ' for equality, so linhaPontosNotaveis must be at least one here; with no tangent
+                ' (linhaAZM 0) the tangent flag starts True.
                 Do While (Not lookingAzmFinished Or Not lookingPontosNotaveisFinished)
 
 
@@ -835,7 +840,9 @@ Namespace C3DDLL
 
             Else 'qdo não existe pontos notaveis
 
-                Do While Not lookingAzmFinished
+                ' The first copy runs before the flag is read, so an alignment without tangents gets
+                ' one empty row, which FIM takes.
+                Do
                     matrizTodasEstruturas(indexLoopAzimutes, 12) = matrizAzimute(i, 0)
                     matrizTodasEstruturas(indexLoopAzimutes, 13) = matrizAzimute(i, 1)
                     matrizTodasEstruturas(indexLoopAzimutes, 14) = matrizAzimute(i, 2)
@@ -847,7 +854,7 @@ Namespace C3DDLL
 
                     If i = linhaAZM Then lookingAzmFinished = True
 
-                Loop
+                Loop Until lookingAzmFinished
 
             End If
 
@@ -1014,12 +1021,11 @@ Namespace C3DDLL
 
 
             ' Rows in dadosfinais come in pairs, Y then X. INÍCIO takes rows 0-1, each merged row
-            ' two more, and FIM the last two. All of them must fit under the upper bound
-            ' oAlignStations.Count.
-            ReDim dadosfinais(oAlignStations.Count, 0 To 30)
+            ' two more, and FIM the last two.
+            ReDim dadosfinais(2 * linhaFinal + 3, 0 To 30)
             ' dadosfinaisRowSpan parallels dadosfinais cell for cell; 2 is set on cells whose
             ' partner in the row below is left empty.
-            ReDim dadosfinaisRowSpan(oAlignStations.Count, 0 To 30)
+            ReDim dadosfinaisRowSpan(2 * linhaFinal + 3, 0 To 30)
 
             'Preencher a primeira linha dos dados finais (INÍCIO)
 
@@ -1367,7 +1373,7 @@ Namespace C3DDLL
 
                 If dadosfinaisRowSpan(linha - 2, 12) = 2 Then
 
-                    dadosfinais(linha - 2, 12) = Util.formataEstacaExibeAlinhHorizontal(oAlignment, Val(fimAlinhamentoEstaca)).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara)
+                    dadosfinais(linha - 2, 12) = Util.formataEstacaExibeAlinhHorizontal(oAlignment, CDbl(fimAlinhamentoEstaca)).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara)
                     dadosfinaisRowSpan(linha - 2, 12) = 2
 
                 End If
@@ -1906,9 +1912,9 @@ Namespace C3DDLL
         End Function
 
         ''' <summary>
-        ''' Bubble sort of rows 0 to linhaAZM - 1 by start station. Only columns 0-2 move with a
-        ''' row, so any column added to matrizAzimute must be swapped here too. The temporaries are
-        ''' String, so swapped cells hold text afterwards.
+        ''' Bubble sort of rows 0 to linhaAZM - 1 by start station. Columns 0-4 move with a row,
+        ''' so any column added to matrizAzimute must be swapped here too. The temporaries are
+        ''' Object, so swapped stations stay numbers and compare as numbers.
         ''' </summary>
         Public Function organizaAzimute()
 
@@ -1916,15 +1922,21 @@ Namespace C3DDLL
             For k = linhaAZM - 1 To 0 Step -1
                 For j = 0 To k - 1
                     If matrizAzimute(j, 0) > matrizAzimute(j + 1, 0) Then
-                        Dim coluna1 As String = matrizAzimute(j, 0)
-                        Dim coluna2 As String = matrizAzimute(j, 1)
-                        Dim coluna3 As String = matrizAzimute(j, 2)
+                        Dim coluna1 As Object = matrizAzimute(j, 0)
+                        Dim coluna2 As Object = matrizAzimute(j, 1)
+                        Dim coluna3 As Object = matrizAzimute(j, 2)
+                        Dim coluna4 As Object = matrizAzimute(j, 3)
+                        Dim coluna5 As Object = matrizAzimute(j, 4)
                         matrizAzimute(j, 0) = matrizAzimute(j + 1, 0)
                         matrizAzimute(j, 1) = matrizAzimute(j + 1, 1)
                         matrizAzimute(j, 2) = matrizAzimute(j + 1, 2)
+                        matrizAzimute(j, 3) = matrizAzimute(j + 1, 3)
+                        matrizAzimute(j, 4) = matrizAzimute(j + 1, 4)
                         matrizAzimute(j + 1, 0) = coluna1
                         matrizAzimute(j + 1, 1) = coluna2
                         matrizAzimute(j + 1, 2) = coluna3
+                        matrizAzimute(j + 1, 3) = coluna4
+                        matrizAzimute(j + 1, 4) = coluna5
                     End If
                 Next
             Next

@@ -307,11 +307,13 @@ Public Module DataExtractorAlinhamentoHorizontal
 
                     ElseIf (matrizPontosNotaveis(linhaPontosNotaveis, 3) Is Nothing) And (matrizPontosNotaveis(linhaPontosNotaveis, 0) Is Nothing) Then
                         ' No row is open because the previous element was just closed. The start
-                        ' comes from the end of the row before, which needs linhaPontosNotaveis >=
-                        ' 1.
-                        matrizPontosNotaveis(linhaPontosNotaveis, 0) = matrizPontosNotaveis(linhaPontosNotaveis - 1, 3) 'Salva o ponto inicial do elemento
-                        matrizPontosNotaveis(linhaPontosNotaveis, 1) = matrizPontosNotaveis(linhaPontosNotaveis - 1, 4)
-                        matrizPontosNotaveis(linhaPontosNotaveis, 2) = matrizPontosNotaveis(linhaPontosNotaveis - 1, 5)
+                        ' comes from the end of the row before; on row 0 the alignment begins
+                        ' inside this curve, and the alignment start fills it after the walk.
+                        If linhaPontosNotaveis > 0 Then
+                            matrizPontosNotaveis(linhaPontosNotaveis, 0) = matrizPontosNotaveis(linhaPontosNotaveis - 1, 3) 'Salva o ponto inicial do elemento
+                            matrizPontosNotaveis(linhaPontosNotaveis, 1) = matrizPontosNotaveis(linhaPontosNotaveis - 1, 4)
+                            matrizPontosNotaveis(linhaPontosNotaveis, 2) = matrizPontosNotaveis(linhaPontosNotaveis - 1, 5)
+                        End If
 
                         matrizPontosNotaveis(linhaPontosNotaveis, 3) = station.Station 'Salva o ponto final do elemento
                         matrizPontosNotaveis(linhaPontosNotaveis, 4) = station.Northing
@@ -343,9 +345,11 @@ Public Module DataExtractorAlinhamentoHorizontal
                         matrizPontosNotaveis(linhaPontosNotaveis, 2) = station.Easting
 
                     ElseIf (matrizPontosNotaveis(linhaPontosNotaveis, 3) Is Nothing) And (matrizPontosNotaveis(linhaPontosNotaveis, 0) Is Nothing) Then
-                        matrizPontosNotaveis(linhaPontosNotaveis, 0) = matrizPontosNotaveis(linhaPontosNotaveis - 1, 3) 'Salva o ponto inicial do elemento
-                        matrizPontosNotaveis(linhaPontosNotaveis, 1) = matrizPontosNotaveis(linhaPontosNotaveis - 1, 4)
-                        matrizPontosNotaveis(linhaPontosNotaveis, 2) = matrizPontosNotaveis(linhaPontosNotaveis - 1, 5)
+                        If linhaPontosNotaveis > 0 Then
+                            matrizPontosNotaveis(linhaPontosNotaveis, 0) = matrizPontosNotaveis(linhaPontosNotaveis - 1, 3) 'Salva o ponto inicial do elemento
+                            matrizPontosNotaveis(linhaPontosNotaveis, 1) = matrizPontosNotaveis(linhaPontosNotaveis - 1, 4)
+                            matrizPontosNotaveis(linhaPontosNotaveis, 2) = matrizPontosNotaveis(linhaPontosNotaveis - 1, 5)
+                        End If
 
                         matrizPontosNotaveis(linhaPontosNotaveis, 3) = station.Station 'Salva o ponto final do elemento
                         matrizPontosNotaveis(linhaPontosNotaveis, 4) = station.Northing
@@ -373,7 +377,7 @@ Public Module DataExtractorAlinhamentoHorizontal
                     ' curve. The alignment start is used as its start and labelled PC.
                     If linhaPontosNotaveis = 0 And matrizPontosNotaveis(linhaPontosNotaveis, 0) Is Nothing And matrizPontosNotaveis(linhaPontosNotaveis, 1) Is Nothing _
                 And matrizPontosNotaveis(linhaPontosNotaveis, 2) Is Nothing Then
-                        matrizPontosNotaveis(linhaPontosNotaveis, 0) = inicioAlinhamentoEstaca 'Salva o ponto inicial do elemento
+                        matrizPontosNotaveis(linhaPontosNotaveis, 0) = CDbl(inicioAlinhamentoEstaca) 'Salva o ponto inicial do elemento
                         matrizPontosNotaveis(linhaPontosNotaveis, 1) = inicioAlinhamentoNorte
                         matrizPontosNotaveis(linhaPontosNotaveis, 2) = inicioAlinhamentoEste
                         matrizPontosNotaveis(linhaPontosNotaveis, 29) = "PC"
@@ -488,7 +492,7 @@ Public Module DataExtractorAlinhamentoHorizontal
         ' The alignment starts inside an element, so row 0 got an end but no start. The alignment
         ' start fills it.
         If (matrizPontosNotaveis(0, 0) Is Nothing And Not matrizPontosNotaveis(0, 3) Is Nothing) And (inicioAlinhamentoEstaca <= matrizPontosNotaveis(0, 3)) Then
-            matrizPontosNotaveis(0, 0) = inicioAlinhamentoEstaca
+            matrizPontosNotaveis(0, 0) = CDbl(inicioAlinhamentoEstaca)
             matrizPontosNotaveis(0, 1) = inicioAlinhamentoNorte
             matrizPontosNotaveis(0, 2) = inicioAlinhamentoEste
         End If
@@ -496,7 +500,7 @@ Public Module DataExtractorAlinhamentoHorizontal
         ' The last element was still open when the stations ran out. It is closed with the
         ' alignment end and counted, so linhaPontosNotaveis equals the number of complete rows.
         If (matrizPontosNotaveis(linhaPontosNotaveis, 3) Is Nothing And Not matrizPontosNotaveis(linhaPontosNotaveis, 0) Is Nothing) And (fimAlinhamentoEstaca >= matrizPontosNotaveis(linhaPontosNotaveis, 0)) Then
-            matrizPontosNotaveis(linhaPontosNotaveis, 3) = fimAlinhamentoEstaca
+            matrizPontosNotaveis(linhaPontosNotaveis, 3) = CDbl(fimAlinhamentoEstaca)
             matrizPontosNotaveis(linhaPontosNotaveis, 4) = fimAlinhamentoNorte
             matrizPontosNotaveis(linhaPontosNotaveis, 5) = fimAlinhamentoEste
             linhaPontosNotaveis = linhaPontosNotaveis + 1
@@ -573,7 +577,8 @@ Public Module DataExtractorAlinhamentoHorizontal
         'Início das estruturas para Concatenação
         matrizTodasEstruturas = New Object(stations.Count, 30) {} 'Salva dados de todas as estruturas conforme as estacas
         Dim flagPntsNot As Boolean = False
-        Dim flagTan As Boolean = False
+        ' An alignment without tangents (curves only) has no tangent rows to wait for.
+        Dim flagTan As Boolean = (linhaAZM = 0)
         l = 0
         k = 0
         linhaEstrutura = 0
@@ -709,7 +714,7 @@ Public Module DataExtractorAlinhamentoHorizontal
             End If
 
             ' Repeats until all linhaAZM tangents are copied. The first copy runs before the count
-            ' is checked.
+            ' is checked, so an alignment without tangents gets one empty row, which FIM takes.
             If flagTan = False Then
                 GoTo 98
             End If
@@ -831,8 +836,9 @@ Public Module DataExtractorAlinhamentoHorizontal
             Next
 
         Next
-        dadosfinais = New Object(stations.Count, 30) {}
-        dadosfinaisRowSpan = New Integer(stations.Count, 30) {}
+        ' Rows for INÍCIO, two per merged row and FIM.
+        dadosfinais = New Object(2 * linhaFinal + 3, 30) {}
+        dadosfinaisRowSpan = New Integer(2 * linhaFinal + 3, 30) {}
 
         Dim contador As Integer = 1
         linha = 0
@@ -1115,7 +1121,7 @@ Public Module DataExtractorAlinhamentoHorizontal
             dadosfinaisRowSpan(linha - 2, 0) = 2
             dadosfinais(linha - 1, 3) = ""
             If dadosfinaisRowSpan(linha - 2, 12) = 2 Then
-                dadosfinais(linha - 2, 12) = Util.formataEstacaExibeAlinhHorizontal(oAlignment, Val(fimAlinhamentoEstaca)).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara)
+                dadosfinais(linha - 2, 12) = Util.formataEstacaExibeAlinhHorizontal(oAlignment, CDbl(fimAlinhamentoEstaca)).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara)
                 dadosfinaisRowSpan(linha - 2, 12) = 2
             End If
         End If
@@ -1413,14 +1419,16 @@ Public Module DataExtractorAlinhamentoHorizontal
     End Function
 
     ''' <summary>
-    ''' Bubble sort, ascending on column 0, over the first linhaAZM rows. n rows take up to n(n-1)/2
-    ''' comparisons; for example, 6 tangents take 15.
+    ''' Bubble sort, ascending on column 0, over the first linhaAZM rows, moving columns 0-4
+    ''' together. n rows take up to n(n-1)/2 comparisons; for example, 6 tangents take 15.
     ''' </summary>
     Public Function organizaAzimute()
 
-        Dim aux As String 'Auxiliary variable to store the REGION [i]
-        Dim aux2 As String 'Auxiliary variable to store the REGION [i + 1]
-        Dim aux3 As String 'Auxiliary variable
+        ' Object, so the stations stay numbers and compare as numbers after a swap.
+        Dim aux As Object 'Auxiliary variable to store the REGION [i]
+        Dim aux2 As Object 'Auxiliary variable to store the REGION [i + 1]
+        Dim aux3 As Object 'Auxiliary variable
+        Dim aux4, aux5 As Object
 
         For limite = linhaAZM - 1 To 0 Step -1
             For j = 0 To limite - 1
@@ -1429,14 +1437,20 @@ Public Module DataExtractorAlinhamentoHorizontal
                     aux = matrizAzimute(j, 0)
                     aux2 = matrizAzimute(j, 1)
                     aux3 = matrizAzimute(j, 2)
+                    aux4 = matrizAzimute(j, 3)
+                    aux5 = matrizAzimute(j, 4)
 
                     matrizAzimute(j, 0) = matrizAzimute(j + 1, 0)
                     matrizAzimute(j, 1) = matrizAzimute(j + 1, 1)
                     matrizAzimute(j, 2) = matrizAzimute(j + 1, 2)
+                    matrizAzimute(j, 3) = matrizAzimute(j + 1, 3)
+                    matrizAzimute(j, 4) = matrizAzimute(j + 1, 4)
 
                     matrizAzimute(j + 1, 0) = aux
                     matrizAzimute(j + 1, 1) = aux2
                     matrizAzimute(j + 1, 2) = aux3
+                    matrizAzimute(j + 1, 3) = aux4
+                    matrizAzimute(j + 1, 4) = aux5
 
                 End If
             Next
