@@ -157,11 +157,11 @@ Public Module DataExtractorHorizontalPorEstaca
         linhaTodosPontos = 0
 
         'pega de 20 em 20 - troquei por stationindexincrement
-        Dim inicio As Double = oAlignment.StationIndexIncrement * Int((oAlignment.StartingStation + 20) / oAlignment.StationIndexIncrement)
+        Dim inicio As Double = oAlignment.StationIndexIncrement * Int((oAlignment.StartingStation + oAlignment.StationIndexIncrement) / oAlignment.StationIndexIncrement)
 
         ' This starts on a multiple of the increment above the start station. With an increment of
-        ' 20, start 5 gives 20*Int(25/20) = 20. The start itself is kept separately in
-        ' inicioAlinhamento*.
+        ' 20, start 5 gives 20*Int(25/20) = 20; with 10, start 0 gives 10*Int(10/10) = 10. The start
+        ' itself is kept separately in inicioAlinhamento*.
         For station = inicio To oAlignment.EndingStation Step oAlignment.StationIndexIncrement
             ' Only regular steps are limited to the requested range. Key points added later are
             ' not filtered by it.
@@ -377,9 +377,9 @@ Public Module DataExtractorHorizontalPorEstaca
 
     Public Sub organizaTodosPontos(ByVal oAlignment As AeccAlignment, ByVal stationStart As Double, ByVal stationEnd As Double)
 
-        ' Swapped values pass through these strings, so moved rows hold text. Later reads convert
-        ' back with Val, CType or Convert.
-        Dim estacaAux, norteAux, esteAux, descricaoAux As String
+        ' Swapped values pass through these as they are, so moved stations stay numbers and
+        ' compare as numbers.
+        Dim estacaAux, norteAux, esteAux, descricaoAux As Object
 
         Dim estaca1 As Double
         Dim estaca2 As Double
@@ -451,7 +451,7 @@ Public Module DataExtractorHorizontalPorEstaca
 
         'PEGA PONTO INICIAL DA POLILINHA DO ALINHAMENTO
         If Math.Round(Convert.ToDouble(inicioAlinhamentoEstaca), 3) < Math.Round(CType(matrizTodosPontos(0, 0), Double), 3) Then
-            matrizDadosFinais(0, 0) = formataEstacaExibeHorizontalPorEstaca(oAlignment, Val(inicioAlinhamentoEstaca)).Replace(rplDe, rplPara) + " " + inicioAlinhamentoInsere
+            matrizDadosFinais(0, 0) = formataEstacaExibeHorizontalPorEstaca(oAlignment, Convert.ToDouble(inicioAlinhamentoEstaca)).Replace(rplDe, rplPara) + " " + inicioAlinhamentoInsere
             matrizDadosFinais(0, 1) = Convert.ToDouble(inicioAlinhamentoNorte)
             matrizDadosFinais(0, 2) = Convert.ToDouble(inicioAlinhamentoEste)
             linhaDadosFinais = linhaDadosFinais + 1 'PASSA PARA PRÓXIMA LINHA PARA INSERIR PRÓXIMO PONTO
@@ -536,7 +536,7 @@ Public Module DataExtractorHorizontalPorEstaca
         If fimAlinhamentoEstaca > matrizTodosPontos(i - 1, 0) Then
             matrizDadosFinais(linhaDadosFinaisPI, 0) = _
                         formataEstacaExibeHorizontalPorEstaca(oAlignment, _
-                                                              Val(fimAlinhamentoEstaca)).Replace(rplDe, rplPara) + " " + marcaPTETFinal
+                                                              Convert.ToDouble(fimAlinhamentoEstaca)).Replace(rplDe, rplPara) + " " + marcaPTETFinal
             matrizDadosFinais(linhaDadosFinaisPI, 1) = Convert.ToDouble(fimAlinhamentoNorte)
             matrizDadosFinais(linhaDadosFinaisPI, 2) = Convert.ToDouble(fimAlinhamentoEste)
             linhaDadosFinais = linhaDadosFinais + 1 'PASSA PARA PRÓXIMA LINHA PARA INSERIR PRÓXIMO PONTO

@@ -142,9 +142,9 @@ Public Module DataExtractorHorizontalPorEstaca
         linhaTodosPontos = 0
 
         ' The first station is the multiple of StationIndexIncrement at or below StartingStation +
-        ' 20. For example, start 0 with increment 20 gives 20 * Int(20 / 20) = 20, so the start
-        ' itself is skipped here and is added as its own row by montaDadosFinais.
-        For navigate = oAlignment.StationIndexIncrement * Int((oAlignment.StartingStation + 20) / oAlignment.StationIndexIncrement) To oAlignment.EndingStation Step oAlignment.StationIndexIncrement
+        ' StationIndexIncrement. For example, start 0 with increment 10 gives 10 * Int(10 / 10) =
+        ' 10, so the start itself is skipped here and is added as its own row by montaDadosFinais.
+        For navigate = oAlignment.StationIndexIncrement * Int((oAlignment.StartingStation + oAlignment.StationIndexIncrement) / oAlignment.StationIndexIncrement) To oAlignment.EndingStation Step oAlignment.StationIndexIncrement
 
             ' Only regular stations inside the requested range are stored. Column 3 stays empty
             ' for them, so they are printed without a tag.
@@ -326,15 +326,16 @@ Public Module DataExtractorHorizontalPorEstaca
 
     ''' <summary>
     ''' This is a bubble sort ascending by station. All four columns are swapped together so
-    ''' coordinates and tag stay with their station. The strict &gt; keeps rows with equal stations
-    ''' in insertion order. With fewer than two rows nothing is swapped.
+    ''' coordinates and tag stay with their station, and as they are (numbers stay numbers). The
+    ''' strict &gt; keeps rows with equal stations in insertion order. With fewer than two rows
+    ''' nothing is swapped.
     ''' </summary>
     Public Sub organizaTodosPontos(ByVal oAlignment As AeccAlignment, ByVal stationStart As Double, ByVal stationEnd As Double)
         Dim D As Integer = linhaTodosPontos - 1
         Dim E2 As Integer
         Dim s, l As Integer
         Dim x, x2 As Double
-        Dim strPontos, strPontos2, strPontos3, strPontos4 As String
+        Dim strPontos, strPontos2, strPontos3, strPontos4 As Object
         For l = D To 1 Step -1
             s = l - 1
             For E2 = 0 To s
@@ -403,7 +404,7 @@ Public Module DataExtractorHorizontalPorEstaca
         ' station at 3 decimals. Its suffix is inicioAlinhamentoInsere, which is either empty or
         ' PC.
         If CDbl(Format(Convert.ToDouble(inicioAlinhamentoEstaca), "0.000")) < CDbl(Format(CDbl(matrizTodosPontos(0, 0)), "0.000")) Then
-            matrizDadosFinais(0, 0) = formataEstacaExibeHorizontalPorEstaca(oAlignment, Val(inicioAlinhamentoEstaca)).Replace(rplDe, rplPara) & " " & inicioAlinhamentoInsere
+            matrizDadosFinais(0, 0) = formataEstacaExibeHorizontalPorEstaca(oAlignment, Convert.ToDouble(inicioAlinhamentoEstaca)).Replace(rplDe, rplPara) & " " & inicioAlinhamentoInsere
             matrizDadosFinais(0, 1) = Convert.ToDouble(inicioAlinhamentoNorte)
             matrizDadosFinais(0, 2) = Convert.ToDouble(inicioAlinhamentoEste)
             linhaDadosFinais = linhaDadosFinais + 1
@@ -469,7 +470,7 @@ Public Module DataExtractorHorizontalPorEstaca
         ' The end row is written at F, the first unused row of the final table, when the end lies
         ' past the last sorted row.
         If fimAlinhamentoEstaca > matrizTodosPontos(loop1 - 1, 0) Then
-            matrizDadosFinais(F, 0) = formataEstacaExibeHorizontalPorEstaca(oAlignment, Val(fimAlinhamentoEstaca)).Replace(rplDe, rplPara) & " " & inserePC
+            matrizDadosFinais(F, 0) = formataEstacaExibeHorizontalPorEstaca(oAlignment, Convert.ToDouble(fimAlinhamentoEstaca)).Replace(rplDe, rplPara) & " " & inserePC
             matrizDadosFinais(F, 1) = Convert.ToDouble(fimAlinhamentoNorte)
             matrizDadosFinais(F, 2) = Convert.ToDouble(fimAlinhamentoEste)
             linhaDadosFinais = linhaDadosFinais + 1
