@@ -285,6 +285,7 @@ Public Module DataExtractorVerticalPorEstaca
         controleET = 0
         controleCE = 0
         controleEC = 0
+        inicioAlinhamentoInsere = ""
 
         '/* Pega pontos notaveis da regua de marcoes e coloca dentro do array TodosPontos */
         For Each oAlignStation In oAlignStations
@@ -465,6 +466,12 @@ Public Module DataExtractorVerticalPorEstaca
             BalizadorPI = "CE"
         End If
 
+        ' A curve found open at a start lying before the first sampled station was counted as
+        ' closed (controlePC raised); the start row still carries its PC.
+        If inicioAlinhamentoInsere = "PC" Then
+            BalizadorPI = "PC"
+        End If
+
         Dim i As Integer
         ' PI rows are written only while pularPI is True, that is outside a PC..PT or TE..ET
         ' stretch. The flag starts False when the range opens inside one. CE and EC do not change
@@ -479,7 +486,7 @@ Public Module DataExtractorVerticalPorEstaca
         ' station and lies within stationStart..stationEnd.
         If Convert.ToDouble(inicioAlinhamentoEstaca) < CDbl(matrizTodosPontos(0, 0)) Then
             If CDbl(inicioAlinhamentoEstaca) >= stationStart And CDbl(inicioAlinhamentoEstaca) <= stationEnd Then
-                matrizDadosFinais(0, 0) = Util.formataEstacaExibeVerticalPorEstaca(oProfile.Alignment, Val(inicioAlinhamentoEstaca)).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara) & " " & BalizadorPI
+                matrizDadosFinais(0, 0) = Util.formataEstacaExibeVerticalPorEstaca(oProfile.Alignment, Convert.ToDouble(inicioAlinhamentoEstaca)).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara) & " " & BalizadorPI
                 matrizDadosFinais(0, 1) = Convert.ToDouble(inicioAlinhamentoElevacao)
                 linhaDadosFinais = linhaDadosFinais + 1
             End If
@@ -532,7 +539,7 @@ Public Module DataExtractorVerticalPorEstaca
         ' written with formataEstacaExibeVerticalPorEstaca. It is written only when the end lies
         ' past the last sorted row.
         If fimAlinhamentoEstaca > matrizTodosPontos(i - 1, 0) Then
-            matrizDadosFinais(balizadorStaDadosF, 0) = oProfile.Alignment.GetStationStringWithEquations(Val(fimAlinhamentoEstaca)).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara) &
+            matrizDadosFinais(balizadorStaDadosF, 0) = oProfile.Alignment.GetStationStringWithEquations(Convert.ToDouble(fimAlinhamentoEstaca)).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara) &
                                                        " " & BalizadorST
             matrizDadosFinais(balizadorStaDadosF, 1) = CDbl(fimAlinhamentoElevacao)
             balizadorStaDadosF = balizadorStaDadosF + 1

@@ -16,7 +16,8 @@ Public Module DataExtractorVerticalPorEstaca
     Public inicioAlinhamentoEstaca As String
     Public inicioAlinhamentoElevacao As String
     ''' <summary>
-    ''' This field is only ever assigned "PC" and is not cleared between runs.
+    ''' "PC" when a run finds the profile starting inside a curve, before its first sampled station;
+    ''' cleared at the start of each run.
     ''' </summary>
     Public inicioAlinhamentoInsere As String
 
@@ -282,6 +283,8 @@ Public Module DataExtractorVerticalPorEstaca
         controleCE = 0
         controleEC = 0
 
+        inicioAlinhamentoInsere = ""
+
         For Each oStation In oStations
             ' Only geometry points inside the profile's station range are collected. stationStart
             ' and stationEnd matter only for the start row.
@@ -493,6 +496,12 @@ Public Module DataExtractorVerticalPorEstaca
             auxFechador = "CE"
         End If
 
+        ' A curve found open at a start lying before the first sampled station was counted as
+        ' closed (controlePC raised); the start row still carries its PC.
+        If inicioAlinhamentoInsere = "PC" Then
+            auxFechador = "PC"
+        End If
+
         Dim contadorTres As Integer
         Dim auxInsere As Boolean
         auxInsere = True
@@ -508,7 +517,7 @@ Public Module DataExtractorVerticalPorEstaca
         ' and inside stationStart to stationEnd.
         If Convert.ToDouble(inicioAlinhamentoEstaca) < CDbl(matrizTodosPontos(0, 0)) Then
             If CDbl(inicioAlinhamentoEstaca) >= stationStart And CDbl(inicioAlinhamentoEstaca) <= stationEnd Then
-                matrizDadosFinais(0, 0) = Util.formataEstacaExibeVerticalPorEstaca(oProfile.Alignment, Val(inicioAlinhamentoEstaca)).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara) & " " & auxFechador
+                matrizDadosFinais(0, 0) = Util.formataEstacaExibeVerticalPorEstaca(oProfile.Alignment, Convert.ToDouble(inicioAlinhamentoEstaca)).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara) & " " & auxFechador
                 matrizDadosFinais(0, 1) = CDbl(Convert.ToDouble(inicioAlinhamentoElevacao))
                 linhaDadosFinais = linhaDadosFinais + 1
             End If
@@ -579,7 +588,7 @@ Public Module DataExtractorVerticalPorEstaca
         ' The end row uses GetStationStringWithEquations for its label, not the Util formatter
         ' used for the other rows. It is written only when the end lies past the last sorted row.
         If fimAlinhamentoEstaca > matrizTodosPontos(contadorDois - 1, 0) Then
-            matrizDadosFinais(linhaDadosTemp, 0) = oProfile.Alignment.GetStationStringWithEquations(Val(fimAlinhamentoEstaca)).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara) & " " & auxFechador
+            matrizDadosFinais(linhaDadosTemp, 0) = oProfile.Alignment.GetStationStringWithEquations(Convert.ToDouble(fimAlinhamentoEstaca)).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara) & " " & auxFechador
             matrizDadosFinais(linhaDadosTemp, 1) = CDbl(fimAlinhamentoElevacao)
             linhaDadosTemp = linhaDadosTemp + 1
 
