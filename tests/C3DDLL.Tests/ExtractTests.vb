@@ -128,14 +128,14 @@ Public Class ExtractTests
     End Sub
 
     ''' <summary>
-    ''' With a decimal comma, stations off the metre keep their decimals: Fim's end (220.25, its spiral
-    ''' group's row relabelled FIM), and Curvas' start and end (10.25, 210.25), where the alignment
-    ''' begins and ends inside its curves.
+    ''' With a decimal comma, stations off the metre keep their decimals where the alignment begins or
+    ''' ends inside a curve: Fim's start (10.25, in its arc) and end (230.5, its spiral group's row
+    ''' relabelled FIM), and Curvas' start and end (10.25, 210.25).
     ''' </summary>
     <Fact>
     Public Sub CoordenadasStartAndEndStationsWithDecimalComma()
         Dim sheet As ISheet = InPtBr(Function() Run(Of frmAlinhamentoHorizontal)(Coordenadas, CoordenadasXls, {"Fim", "Curvas"}))
-        Assert.Equal({"INÍCIO 0+0,000 ", "FIM 5+0,000 11+0,250"}, Entries(sheet, "Fim"))
+        Assert.Equal({"INÍCIO 0+10,250 ", "1 0+10,250 3+0,250", "FIM 5+10,250 11+10,500"}, Entries(sheet, "Fim"))
         Assert.Equal({"INÍCIO 0+10,250 ", "1 0+10,250 5+10,250", "2 5+10,250 10+10,250", "FIM  10+10,250"}, Entries(sheet, "Curvas"))
     End Sub
 
