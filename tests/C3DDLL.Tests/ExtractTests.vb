@@ -97,8 +97,8 @@ Public Class ExtractTests
     End Sub
 
     ''' <summary>
-    ''' Alignments without a tangent: Curvas (two compound arcs from 0+10.25) lists both curves; Arco (a
-    ''' single arc, no PC or PT) its start and end.
+    ''' Alignments without a tangent: Curvas (from 0+10.25, an arc and a reverse arc) lists both curves;
+    ''' Arco (a single arc, no PC or PT) its start and end.
     ''' </summary>
     <Fact>
     Public Sub CoordenadasAlignmentsWithoutTangents()
