@@ -28,17 +28,18 @@ Public Class ExtractTests
 
     ''' <summary>
     ''' Runs a job under Brazilian number formats (decimal comma), which the host also writes to the
-    ''' registry. The plug-in reads its decimal symbol once, when its command class loads; that class
-    ''' is loaded first, as in the other tests of the run.
+    ''' registry. The plug-in reads its decimal symbol (Ponto) once, when its command class loads in
+    ''' a run's first test; it is set as a pt-BR machine's load would set it, and then restored.
     ''' </summary>
     Private Shared Function InPtBr(ByVal job As Func(Of ISheet)) As ISheet
-        Runtime.CompilerServices.RuntimeHelpers.RunClassConstructor(GetType(DLLC3DDLLCommands).TypeHandle)
-        Dim old As CultureInfo = Thread.CurrentThread.CurrentCulture
+        Dim old As CultureInfo = Thread.CurrentThread.CurrentCulture, oldPonto As String = DLLC3DDLLCommands.Ponto
         Thread.CurrentThread.CurrentCulture = New CultureInfo("pt-BR")
+        DLLC3DDLLCommands.Ponto = ","
         Try
             Return job()
         Finally
             Thread.CurrentThread.CurrentCulture = old
+            DLLC3DDLLCommands.Ponto = oldPonto
         End Try
     End Function
 

@@ -81,7 +81,7 @@ Module Util
         ' Values below one increment always start at station 0, so 5.25 with an increment of 20
         ' becomes "0+05.250".
         If formataValor >= stationIncrement Then
-            parte1 = pegaInteiro(Str(formataValor / stationIncrement))
+            parte1 = pegaInteiro(CStr(formataValor / stationIncrement))
         Else
             parte1 = 0
         End If
@@ -128,7 +128,7 @@ Module Util
         Dim parte1, parte2 As String
         Dim intParte1, intParte2 As Long
         If formataValor >= stationIncrement Then
-            parte1 = pegaInteiro(Str(formataValor / stationIncrement))
+            parte1 = pegaInteiro(CStr(formataValor / stationIncrement))
         Else
             parte1 = 0
         End If
@@ -172,7 +172,7 @@ Module Util
         Dim parte1, parte2 As String
         Dim intParte1, intParte2 As Long
         If formataValor >= stationIncrement Then
-            parte1 = pegaInteiro(Str(formataValor / stationIncrement))
+            parte1 = pegaInteiro(CStr(formataValor / stationIncrement))
         Else
             parte1 = 0
         End If
@@ -214,7 +214,7 @@ Module Util
         Dim parte1, parte2 As String
         Dim intParte1, intParte2 As Long
         If formataValor >= stationIncrement Then
-            parte1 = pegaInteiro(Str(formataValor / stationIncrement))
+            parte1 = pegaInteiro(CStr(formataValor / stationIncrement))
         Else
             parte1 = 0
         End If
@@ -232,8 +232,9 @@ Module Util
         Return parte1 & "+" & parte2
     End Function
     ''' <summary>
-    ''' Str writes a leading space before non-negative numbers. That space stays in parteInteira,
-    ''' and CLng accepts it.
+    ''' The quotient arrives as CStr text, written with the culture's decimal separator, which is
+    ''' DLLC3DDLLCommands.Ponto. A leading space (Str writes one) stays in parteInteira, and CLng
+    ''' accepts it.
     ''' </summary>
     Public Function pegaInteiro(ByVal parte1 As String) As Long
         Dim Result As Long
@@ -252,8 +253,7 @@ Module Util
                 i = tamanho
             End If
         Next i
-        ' For values below 1, Str gives text with nothing before the separator but that space, so
-        ' the result is 0.
+        ' Text with nothing before the separator but a space (Str's form of a value below 1) gives 0.
         If (parteInteira <> " ") Then
             Result = CLng(parteInteira)
         Else
