@@ -71,6 +71,21 @@ Public Class NotasServicoTests
         Return result
     End Function
 
+    ''' <summary>Adds the link code, runs Criar Relatório on the drawing and returns the report's rows.</summary>
+    Private Shared Function Report(ByVal drawing As String, ByVal code As String) As List(Of List(Of String))
+        Dim html As String = Path.Combine(Path.GetTempPath(), "NotasServico_" & Guid.NewGuid().ToString("N") & ".html")
+        RunReport(drawing, "",
+            Sub(f)
+                Find(Of ComboBox)(f, "Combo_Link").SelectedItem = code
+                Find(Of Button)(f, "Button_AddLink").PerformClick()
+                Find(Of TextBox)(f, "TextBox_SaveReport").Text = html
+                Find(Of Button)(f, "Button_CreateReport").PerformClick()
+            End Sub)
+        Dim table As List(Of List(Of String)) = Rows(File.ReadAllText(html))
+        File.Delete(html)
+        Return table
+    End Function
+
     Private Shared Function Text(ByVal value As Double) As String
         Return value.ToString("F3")
     End Function
@@ -83,18 +98,8 @@ Public Class NotasServicoTests
     ''' </summary>
     <Fact>
     Public Sub Report_gives_each_sample_line_station_with_both_sides_and_the_centre_line()
-        Dim report As String = Path.Combine(Path.GetTempPath(), "NotasServico_" & Guid.NewGuid().ToString("N") & ".html")
-        Dim code As String = Nothing
-        RunReport(SampleDrawing(), "",
-            Sub(f)
-                Find(Of ComboBox)(f, "Combo_Link").SelectedItem = "Top"
-                code = CStr(Find(Of ComboBox)(f, "Combo_Link").SelectedItem)
-                Find(Of Button)(f, "Button_AddLink").PerformClick()
-                Find(Of TextBox)(f, "TextBox_SaveReport").Text = report
-                Find(Of Button)(f, "Button_CreateReport").PerformClick()
-            End Sub)
-        Dim table As List(Of List(Of String)) = Rows(File.ReadAllText(report))
-        File.Delete(report)
+        Dim code As String = "Top"
+        Dim table As List(Of List(Of String)) = Report(SampleDrawing(), code)
 
         Dim doc As Autodesk.AECC.Interop.UiRoadway.AeccRoadwayDocument = New Autodesk.AECC.Interop.UiRoadway.AeccRoadwayApplicationClass().ActiveDocument
         Dim baseline As Autodesk.AECC.Interop.Roadway.AeccBaseline = doc.Corridors.Item(0).Baselines.Item(0)

@@ -5,26 +5,10 @@ Partial Public Class NotasServicoTests
         Return Path.Combine(Path.GetDirectoryName(Path.GetDirectoryName(Path.GetDirectoryName(SampleDrawing()))), "tests", "SelveZa.Tests", "Drawings", "Selveza.xml")
     End Function
 
-    ''' <summary>The report's rows for the link code, and the column of Estaca in them.</summary>
-    Private Shared Function SelvezaReport(ByVal code As String, ByRef centre As Integer) As List(Of List(Of String))
-        Dim report As String = Path.Combine(Path.GetTempPath(), "Selveza_" & Guid.NewGuid().ToString("N") & ".html")
-        RunReport(SelvezaDrawing(), "",
-            Sub(f)
-                Find(Of ComboBox)(f, "Combo_Link").SelectedItem = code
-                Find(Of Button)(f, "Button_AddLink").PerformClick()
-                Find(Of TextBox)(f, "TextBox_SaveReport").Text = report
-                Find(Of Button)(f, "Button_CreateReport").PerformClick()
-            End Sub)
-        Dim table As List(Of List(Of String)) = Rows(File.ReadAllText(report))
-        File.Delete(report)
-        centre = table(1).IndexOf("Estaca") * 3
-        Return table
-    End Function
-
     <Fact>
     Public Sub Station_without_points_on_the_left_keeps_the_centre_line_in_its_columns()
-        Dim centre As Integer
-        Dim table As List(Of List(Of String)) = SelvezaReport("Ditch", centre)
+        Dim table As List(Of List(Of String)) = Report(SelvezaDrawing(), "Ditch")
+        Dim centre As Integer = table(1).IndexOf("Estaca") * 3
         ' 6+0 is in fill on the left: no ditch there.
         Dim row As List(Of String) = table(4)
         Assert.Equal("6+0.000", row(centre))
@@ -34,8 +18,8 @@ Partial Public Class NotasServicoTests
 
     <Fact>
     Public Sub Station_beyond_the_design_profile_is_not_reported_with_another_stations_data()
-        Dim centre As Integer
-        Dim table As List(Of List(Of String)) = SelvezaReport("Top", centre)
+        Dim table As List(Of List(Of String)) = Report(SelvezaDrawing(), "Top")
+        Dim centre As Integer = table(1).IndexOf("Estaca") * 3
         Assert.Equal(New String() {"5+0.000", "6+0.000"}, table.Skip(3).Select(Function(r) r(centre)))
     End Sub
 
