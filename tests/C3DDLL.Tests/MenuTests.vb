@@ -6,7 +6,7 @@ Imports Xunit
 
 ''' <summary>
 ''' criaMenu on a copy of the stand-in install folder, with AllUsersRootFolder pointing at it as
-''' the installer leaves it (trailing separator).
+''' the installer leaves it (trailing separator), or without the trailing separator.
 ''' </summary>
 Public Class MenuTests
     Implements IDisposable
@@ -39,8 +39,15 @@ Public Class MenuTests
         Return doc.SelectNodes("ToolBox/RootCategory/Category[@name='Relatorios']")
     End Function
 
-    <Fact>
-    Public Sub CriaMenuAddsSevenToolsAndRebuildsThemOnASecondRun()
+    <Theory>
+    <InlineData(True)>
+    <InlineData(False)>
+    Public Sub CriaMenuAddsSevenToolsAndRebuildsThemOnASecondRun(ByVal trailingSeparator As Boolean)
+        If Not trailingSeparator Then
+            Using key As RegistryKey = Registry.LocalMachine.CreateSubKey(RegKey)
+                key.SetValue("AllUsersRootFolder", root)
+            End Using
+        End If
         Dim dll As String = GetType(DLLC3DDLLCommands).Assembly.Location
         Dim macros As String() = {"executarAlinhamentoHorizontal", "executarAlinhamentoHorizontalCompl", "executarhorizontalestaca",
                                   "executarAlinhamentoVertical", "executarVerticalEstaca", "executarNS", "executarNSCanal"}

@@ -278,7 +278,7 @@ Public Class DLLC3DDLLCommands
 
             Dim j As Integer = 0
 
-            Dim sCfgFile As String = CivilInstallPath & "enu\Data\ToolBox\ToolBoxCfg.xml"
+            Dim sCfgFile As String = CivilInstallPath & "\enu\Data\ToolBox\ToolBoxCfg.xml"
 
             Dim XmDoc As System.Xml.XmlDocument = New System.Xml.XmlDocument
 
