@@ -60,10 +60,7 @@ namespace Subassembly
                 sourceCodes = sourceCodes.Replace("%SubassemblyClassName_Proxy%", "ACOSTAMENTO_DER_SP");
                 sourceCodes = sourceCodes.Replace("%XamlFileName_Proxy%", "092664ff899444e3a8191038ea9c5790");
                 sourceCodes = sourceCodes.Replace("%Version_Proxy%", "12.0.842.0");
-                string systemWindowsForms = "System.Windows.Forms.dll";
-                string csharpDll = "Microsoft.CSharp.dll";
-                string systemDll = "System.dll";
-                string[] assembliesReferenced = { systemWindowsForms, csharpDll, systemDll };
+                string[] assembliesReferenced = { "System.Windows.Forms.dll", "Microsoft.CSharp.dll", "System.dll" };
                 if (File.Exists(proxyDLLFile))
                 {
                     // Deleting fails if this process or another has already loaded the DLL,
