@@ -45,21 +45,18 @@ namespace Subassembly
 			
 			if (needsCompile)
 			{
-				//using the template file to compile proxy dlll
+				//using the template file to compile proxy dll
 				string compileCodes = System.IO.File.ReadAllText(template);
 				compileCodes = compileCodes.Replace("%SubassemblyClassName_Proxy%", "SUPERFICIE_CATEGORIAS_SONDAGENS");
                 compileCodes = compileCodes.Replace("%XamlFileName_Proxy%", "af455b03d969428bab6e06661cdc51a2");
                 compileCodes = compileCodes.Replace("%Version_Proxy%", "12.0.842.0");
 										
 				//referenced assemblies
-				string WindowsFormBinary = "System.Windows.Forms.dll";
-				string CSharpBinary = "Microsoft.CSharp.dll";
-				string binarySystem = "System.dll";
 				string[] assembliesReferenced = new string[]
 				{
-					WindowsFormBinary,
-					CSharpBinary,
-					binarySystem,
+					"System.Windows.Forms.dll",
+					"Microsoft.CSharp.dll",
+					"System.dll",
 				};
 				
 				// Deleting first keeps a stale dll from being left in place under the same path
@@ -122,25 +119,25 @@ namespace Subassembly
 		/// </summary>
 		public void Draw()
 		{
-		    // Call sub-assemlby's method
+		    // Call subassembly's method
 		    _DrawMethod.Invoke(_subassemblyProxy, null);
 		}
 		
 		public void GetLogicalNames()
 		{
-		    // Call sub-assemlby's method
+		    // Call subassembly's method
 		    _GetLogicalNamesMethod.Invoke(_subassemblyProxy, null);
 		}
 		
 		public void GetOutputParameters()
 		{
-		    // Call sub-assemlby's method
+		    // Call subassembly's method
 		    _GetOutputParametersMethod.Invoke(_subassemblyProxy, null);
 		}
 		
 		public void GetInputParameters()
 		{
-		    // Call sub-assemlby's method
+		    // Call subassembly's method
 		    _GetInputParametersMethod.Invoke(_subassemblyProxy, null);
 		}
 		
