@@ -1,6 +1,5 @@
 using System;
 using System.IO;
-using System.Linq;
 using System.Reflection;
 using System.Windows.Forms;
 
@@ -25,8 +24,8 @@ namespace Subassembly
             string assemblyPath = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location);
             string proxyDllPath = Path.Combine(assemblyPath, @"bc10c0a721c94874bc3c4eecdbd0888e_Proxy.dll");
 
-            string templatePath = Path.GetDirectoryName(Application.ExecutablePath);
-            string templateFileName = Path.Combine(templatePath, @"ProxyDllTemplate.tpl");
+            string templateDirectory = Path.GetDirectoryName(Application.ExecutablePath);
+            string templateFileName = Path.Combine(templateDirectory, @"ProxyDllTemplate.tpl");
 
             bool recompile = false;
             if (!File.Exists(proxyDllPath))
@@ -43,24 +42,19 @@ namespace Subassembly
 
             if (recompile)
             {
-                string sCode = File.ReadAllText(templateFileName);
+                string sourceCode = File.ReadAllText(templateFileName);
 
-                // Placeholders are replaced in the template source, so the result is full source
-                // code despite the variable name.
-                string className = sCode.Replace("%SubassemblyClassName_Proxy%", "PLATAFORMA_VARIA_CATEGORIA_SOLO");
+                sourceCode = sourceCode.Replace("%SubassemblyClassName_Proxy%", "PLATAFORMA_VARIA_CATEGORIA_SOLO");
 
-                className = className.Replace("%XamlFileName_Proxy%", "bc10c0a721c94874bc3c4eecdbd0888e");
-                className = className.Replace("%Version_Proxy%", "12.0.842.0");
-                string winFormPath = "System.Windows.Forms.dll";
-                string csharpPath = "Microsoft.CSharp.dll";
-                string systemPath = "System.dll";
+                sourceCode = sourceCode.Replace("%XamlFileName_Proxy%", "bc10c0a721c94874bc3c4eecdbd0888e");
+                sourceCode = sourceCode.Replace("%Version_Proxy%", "12.0.842.0");
 
-                string[] assemblies = { winFormPath, csharpPath, systemPath};
+                string[] assemblies = { "System.Windows.Forms.dll", "Microsoft.CSharp.dll", "System.dll" };
 
                 // Delete first so the compiler never reads or locks a stale file at the output
                 // path.
                 if (File.Exists(proxyDllPath)) File.Delete(proxyDllPath);
-                CompileCodes(className, assemblies, proxyDllPath);
+                CompileCodes(sourceCode, assemblies, proxyDllPath);
             }
 
             InitializeMethods(proxyDllPath);
@@ -83,7 +77,7 @@ namespace Subassembly
                 // static.
                 _subassemblyProxy = Activator.CreateInstance(type);
             }
-            catch(Exception ex)
+            catch(Exception)
             {
             }
         }
