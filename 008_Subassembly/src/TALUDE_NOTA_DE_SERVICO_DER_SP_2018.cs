@@ -3,7 +3,6 @@ namespace Subassembly
     using System;
     using System.IO;
     using System.Reflection;
-    using System.CodeDom;
     using System.CodeDom.Compiler;
     using Microsoft.CSharp;
     using System.Windows.Forms;
@@ -31,7 +30,7 @@ namespace Subassembly
             string appInstallPath = Path.GetDirectoryName(Application.ExecutablePath);
             string proxyTemplatePath = Path.Combine(appInstallPath, "ProxyDllTemplate.tpl");
             bool needRecompileProxy = false;
-            if ((!File.Exists(proxyDllPath)))
+            if (!File.Exists(proxyDllPath))
             {
                 needRecompileProxy = true;
             }
@@ -39,11 +38,11 @@ namespace Subassembly
             {
                 if (File.Exists(proxyTemplatePath))
                 {
-                    DateTime lastWriteTime = File.GetLastWriteTime(proxyDllPath);
-                    DateTime lastModification = File.GetLastWriteTime(proxyTemplatePath);
+                    DateTime proxyWriteTime = File.GetLastWriteTime(proxyDllPath);
+                    DateTime templateWriteTime = File.GetLastWriteTime(proxyTemplatePath);
                     // Rebuild only when the template was written after the DLL; equal timestamps
                     // keep the existing DLL.
-                    if ((lastWriteTime < lastModification))
+                    if (proxyWriteTime < templateWriteTime)
                     {
                         needRecompileProxy = true;
                     }
@@ -62,12 +61,9 @@ namespace Subassembly
                 proxyCodes = proxyCodes.Replace("%SubassemblyClassName_Proxy%", "TALUDE_NOTA_DE_SERVIÇO_DER_SP_2018");
                 proxyCodes = proxyCodes.Replace("%XamlFileName_Proxy%", "396a87c1a3274641a544f3e56b0161d0");
                 proxyCodes = proxyCodes.Replace("%Version_Proxy%", "12.0.588.0");
-                string winformAssemblyPath = "System.Windows.Forms.dll";
-                string cSharpAssemblyPath = "Microsoft.CSharp.dll";
-                string systemAssemblyPath = "System.dll";
-                string[] assemblies = new String[3] {winformAssemblyPath,
-                        cSharpAssemblyPath,
-                        systemAssemblyPath};
+                string[] assemblies = new String[3] {"System.Windows.Forms.dll",
+                        "Microsoft.CSharp.dll",
+                        "System.dll"};
                 // Delete first so a failed compile leaves no DLL behind, forcing another attempt
                 // on the next load.
                 if (File.Exists(proxyDllPath))
@@ -98,8 +94,7 @@ namespace Subassembly
         }
         private static void CompileCodes(string sourceCodes, string[] assembliesReferenced, string outputDLLPath)
         {
-            // Third argument true keeps the library on disk, so later loads can reuse it without
-            // recompiling.
+            // The third argument asks for debug information; the library is written to outputDLLPath.
             CompilerParameters cp = new CompilerParameters(assembliesReferenced, outputDLLPath, true);
             cp.GenerateExecutable = false;
             using (CSharpCodeProvider provider = new CSharpCodeProvider())
@@ -114,19 +109,19 @@ namespace Subassembly
         public void Draw()
         {
             // Null argument array: the target methods must take no parameters, or Invoke throws.
-            _DrawMethod.Invoke(_subassemblyProxy, ((object[])(null)));
+            _DrawMethod.Invoke(_subassemblyProxy, null);
         }
         public void GetLogicalNames()
         {
-            _GetLogicalNamesMethod.Invoke(_subassemblyProxy, ((object[])(null)));
+            _GetLogicalNamesMethod.Invoke(_subassemblyProxy, null);
         }
         public void GetOutputParameters()
         {
-            _GetOutputParametersMethod.Invoke(_subassemblyProxy, ((object[])(null)));
+            _GetOutputParametersMethod.Invoke(_subassemblyProxy, null);
         }
         public void GetInputParameters()
         {
-            _GetInputParametersMethod.Invoke(_subassemblyProxy, ((object[])(null)));
+            _GetInputParametersMethod.Invoke(_subassemblyProxy, null);
         }
     }
 }
