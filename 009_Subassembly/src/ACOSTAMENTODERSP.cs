@@ -26,8 +26,8 @@ namespace Subassembly
             string current_dir = Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location);
             string ProxyDllPath = Path.Combine(current_dir, "57f2cf5aa21e4c9b906810b5a8456e94_Proxy.dll");
 
-            string executable_full_path = Path.GetDirectoryName(System.Windows.Forms.Application.ExecutablePath);
-            string template_source_path = Path.Combine(executable_full_path, "ProxyDllTemplate.tpl");
+            string executable_dir = Path.GetDirectoryName(System.Windows.Forms.Application.ExecutablePath);
+            string template_source_path = Path.Combine(executable_dir, "ProxyDllTemplate.tpl");
 
             bool recreate_dll = false;
             if (!File.Exists(ProxyDllPath))
@@ -100,8 +100,7 @@ namespace Subassembly
 
         static void CompileCodes(String sourceCodes, string[] assembliesReferenced, String outputDLLPath)
         {
-            // The final true keeps the compiled assembly in the output file rather than only in
-            // memory.
+            // The final true asks for debug information; the assembly is written to outputDLLPath.
             CompilerParameters param = new CompilerParameters(assembliesReferenced, outputDLLPath, true);
             param.GenerateExecutable = false;
 
