@@ -30,7 +30,7 @@ Partial Friend Class ReportForm_NotasServico
 
     Private ctlCorridorListView As CtrlCorridorListView
     Private ctlStartStation As CtrlStationTextBox
-    Private ctlEndtStation As CtrlStationTextBox
+    Private ctlEndStation As CtrlStationTextBox
     Private ctlProgressBar As CtrlProgressBar
     Private ctlSaveReport As CtrlSaveReportFile
     Private ctlWidthEditBox As CtrlDistanceTextBox
@@ -112,7 +112,7 @@ ExitTag:
         Return False
     End Function
 
-    Private Sub ReportForm_NSDesenho_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub ReportForm_NotasServico_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim sCorridorName As String
         For Each sCorridorName In m_Corridors.Keys
             Combo_Corridor.Items.Add(sCorridorName)
@@ -145,10 +145,10 @@ ExitTag:
         Me.ctlProgressBar.Initialize(Me.ProgressBar_Creating, Me.GroupBox_Progress)
         Me.ctlStartStation = New CtrlStationTextBox
         Me.ctlStartStation.Initialize(Me.TextBox_StartStation)
-        Me.ctlEndtStation = New CtrlStationTextBox
-        Me.ctlEndtStation.Initialize(Me.TextBox_EndStation)
+        Me.ctlEndStation = New CtrlStationTextBox
+        Me.ctlEndStation.Initialize(Me.TextBox_EndStation)
         Me.ctlCorridorListView = New CtrlCorridorListView
-        Me.ctlCorridorListView.Initialize(Me.ListView_Corridors, Me.ctlStartStation, Me.ctlEndtStation)
+        Me.ctlCorridorListView.Initialize(Me.ListView_Corridors, Me.ctlStartStation, Me.ctlEndStation)
         Me.ctlSaveReport = New CtrlSaveReportFile(Me.TextBox_SaveReport, Me.Button_Save)
         Me.ctlWidthEditBox = New CtrlDistanceTextBox
         Me.ctlThicknessEditBox = New CtrlDistanceTextBox
@@ -544,19 +544,19 @@ ExitTag:
             kk = kk + 1
 
             ccPoints = 0
-            For Each oPointData2 As Slope_PointData In oSectionData.RightDatas.Values
+            For Each oRightPointData As Slope_PointData In oSectionData.RightDatas.Values
                 ' Right-side columns start after every left block and the six centreline columns.
                 ' Right link index 0 is skipped, so with 3 left codes the right link at index 1
                 ' fills columns 15-17.
                 kk = NSTabela_ExtractData.leftCorridorLinks.Count * 3 + 6
                 For i As Integer = 1 To NSTabela_ExtractData.rightCorridorLinks.Count - 1
-                    If NSTabela_ExtractData.rightCorridorLinks.Item(i).ToString = oPointData2.mCodes Then
-                        dadosFinais(ll, kk) = oPointData2.mOffsetString.Substring(0, oPointData2.mOffsetString.Length - 1)
-                        dadosFinais(ll, kk + 1) = oPointData2.mElevationString.Substring(0, oPointData2.mElevationString.Length - 1)
-                        If oPointData2.mSlope = "" Then
+                    If NSTabela_ExtractData.rightCorridorLinks.Item(i).ToString = oRightPointData.mCodes Then
+                        dadosFinais(ll, kk) = oRightPointData.mOffsetString.Substring(0, oRightPointData.mOffsetString.Length - 1)
+                        dadosFinais(ll, kk + 1) = oRightPointData.mElevationString.Substring(0, oRightPointData.mElevationString.Length - 1)
+                        If oRightPointData.mSlope = "" Then
                             dadosFinais(ll, kk + 2) = "0.00"
                         Else
-                            dadosFinais(ll, kk + 2) = oPointData2.mSlope
+                            dadosFinais(ll, kk + 2) = oRightPointData.mSlope
                         End If
 
                     End If
@@ -918,7 +918,7 @@ ExitTag:
         Return valorRetorno
     End Function
 
-    Private Sub Button1_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub WriteAbbreviations(ByVal sender As Object, ByVal e As EventArgs)
         Dim oEditor As Editor = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Editor
         Dim cvDoc As Autodesk.Civil.ApplicationServices.CivilDocument = Autodesk.Civil.ApplicationServices.CivilApplication.ActiveDocument
         Dim names As Autodesk.Civil.Settings.SettingsAbbreviationAlignment = cvDoc.Settings.DrawingSettings.AbbreviationsSettings.AlignmentGeoPointText
