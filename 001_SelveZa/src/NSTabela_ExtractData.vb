@@ -276,11 +276,11 @@ Class NSTabela_ExtractData
                     ' of the last one. A section with no links gives an empty list.
                     sld.EGDatas.Add(sectionNumber, New List(Of Slope_PointData))
                     Dim pdlist As List(Of Slope_PointData) = sld.EGDatas(sectionNumber)
-                    Dim aeccSctionLinks As Autodesk.AECC.Interop.Land.AeccSectionLinks = sSection.Links
-                    Dim totalSectionLinks As Object = aeccSctionLinks.Count
+                    Dim aeccSectionLinks As Autodesk.AECC.Interop.Land.AeccSectionLinks = sSection.Links
+                    Dim totalSectionLinks As Object = aeccSectionLinks.Count
 
                     For index As Integer = 0 To totalSectionLinks - 1
-                        Dim sectionLink As Autodesk.AECC.Interop.Land.AeccSectionLink = aeccSctionLinks.Item(index)
+                        Dim sectionLink As Autodesk.AECC.Interop.Land.AeccSectionLink = aeccSectionLinks.Item(index)
                         Dim pd As New Slope_PointData()
                         pd.Fill("", sectionLink.StartPointX, sectionLink.StartPointY, "")
                         pdlist.Add(pd)
