@@ -53,7 +53,7 @@ Partial Friend Class ReportForm_NotasServico
         Dim bNoCorridor As Boolean = False
         Dim iResultLinkCodesGroup As Integer = 0
         Dim iResultSampleLine As Integer = 0
-        Dim iResultLine As Integer = 0
+        Dim iResultSampleLineGroup As Integer = 0
         Dim iResultAlignment As Integer = 0
 
         Try
@@ -73,19 +73,19 @@ Partial Friend Class ReportForm_NotasServico
                     Dim oCorridorInfo As New CCorridor
 
                     Dim iResultAlignmentTemp As Integer = 0
+                    Dim iResultSampleLineGroupTemp As Integer = 0
                     Dim iResultSampleLineTemp As Integer = 0
-                    Dim iResultLineTemp As Integer = 0
                     Dim iResultLinkCodesGroupTemp As Integer = 0
 
-                    If buildCorridorInfo(oCorridor, oCorridorInfo, iResultAlignmentTemp, iResultSampleLineTemp, iResultLineTemp, iResultLinkCodesGroupTemp) Then
+                    If buildCorridorInfo(oCorridor, oCorridorInfo, iResultAlignmentTemp, iResultSampleLineGroupTemp, iResultSampleLineTemp, iResultLinkCodesGroupTemp) Then
                         m_Corridors.Add(oCorridor.Name, oCorridorInfo)
                     End If
 
                     ' Totals also include corridors whose info was not added to m_Corridors.
                     iResultAlignment += iResultAlignmentTemp
+                    iResultSampleLineGroup += iResultSampleLineGroupTemp
                     iResultSampleLine += iResultSampleLineTemp
-                    iResultLinkCodesGroup += iResultLineTemp
-                    iResultLine += iResultLinkCodesGroupTemp
+                    iResultLinkCodesGroup += iResultLinkCodesGroupTemp
                 End If
             Next
         Catch ex As Exception
@@ -99,11 +99,11 @@ ExitTag:
             ReportUtilities.ACADMsgBox(String.Format(My.Resources.LocalizedStrings.Msg_No_Corridors_In_Drawing, ReportApplication.AeccXDocument.Name))
         ElseIf iResultAlignment < 1 Then
             ReportUtilities.ACADMsgBox(My.Resources.LocalizedStrings.NotasServico_Msg_NoAlignment)
-        ElseIf iResultSampleLine < 1 Then
+        ElseIf iResultSampleLineGroup < 1 Then
             ReportUtilities.ACADMsgBox(My.Resources.LocalizedStrings.NotasServico_Msg_NoLineGrp)
-        ElseIf iResultLine < 1 Then
-            ReportUtilities.ACADMsgBox(My.Resources.LocalizedStrings.NotasServico_Msg_NoLine)
         ElseIf iResultLinkCodesGroup < 1 Then
+            ReportUtilities.ACADMsgBox(My.Resources.LocalizedStrings.NotasServico_Msg_NoLine)
+        ElseIf iResultSampleLine < 1 Then
             ReportUtilities.ACADMsgBox(My.Resources.LocalizedStrings.NotasServico_Msg_NoSampleLine)
         Else
             Return True
