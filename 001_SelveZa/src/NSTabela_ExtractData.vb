@@ -237,7 +237,7 @@ Class NSTabela_ExtractData
                 ' Stations are compared as text rounded to three decimals, so tiny floating
                 ' differences still match. Setting lin to the count ends the loop at the first
                 ' match.
-                If CStr(Format(matrizPNH(lin, 0), "0.000")) = CStr(Format(sld.Estaca, "0.000")) Then
+                If Format(matrizPNH(lin, 0), "0.000") = Format(sld.Estaca, "0.000") Then
                     sld.PNHorizontal = matrizPNH(lin, 1)
                     lin = linhaPNH
                 End If
@@ -247,7 +247,7 @@ Class NSTabela_ExtractData
 
             ' Verifica se estaca é Ponto Notável Vertical
             For lin As Integer = 0 To linhaPNV - 1
-                If CStr(Format(matrizPNV(lin, 0), "0.000")) = CStr(Format(sld.Estaca, "0.000")) Then
+                If Format(matrizPNV(lin, 0), "0.000") = Format(sld.Estaca, "0.000") Then
                     sld.PNVertical = matrizPNV(lin, 1)
                     lin = linhaPNV
                     temEstacaPV = True
@@ -257,7 +257,7 @@ Class NSTabela_ExtractData
             ' Dado o ERMA verifica a estaca
             If temEstacaPV = False Then
                 For lin As Integer = 0 To linhaPNV - 1
-                    If CStr(Format(matrizPNV(lin, 0), "0.000")) = CStr(Format(sld.Estaca, "0.000")) Then
+                    If Format(matrizPNV(lin, 0), "0.000") = Format(sld.Estaca, "0.000") Then
                         sld.PNVertical = matrizPNV(lin, 1)
                         lin = linhaPNV
                         temEstacaPV = True
@@ -408,7 +408,7 @@ Class NSTabela_ExtractData
                 Dim resultH2 As Double = m_oSlopeStakeData.ElementAt(linhaH + 1).Value.Estaca
 
                 If (matrizPNV(linhaV, 0) >= resultH1 And matrizPNV(linhaV, 0) < resultH2) Then
-                    m_oSlopeStakeData.ElementAt(linhaH).Value.PNVertical = CType(matrizPNV(linhaV, 1).ToString, Char())
+                    m_oSlopeStakeData.ElementAt(linhaH).Value.PNVertical = matrizPNV(linhaV, 1).ToString
                 End If
             Next
         Next

@@ -784,7 +784,7 @@ ExitTag:
         ' 1234.5: 1234.5/20 = 61.725, truncated to 61, remainder 14.5, giving "61+14.500".
         If formataValor >= StationIncrement Then
 
-            PartePosPonto = CDbl(formataValor / StationIncrement)
+            PartePosPonto = formataValor / StationIncrement
             stationInt = pegaInteiro(PartePosPonto.ToString).ToString
 
         Else
