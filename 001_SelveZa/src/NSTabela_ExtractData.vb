@@ -37,49 +37,37 @@ Class NSTabela_ExtractData
 
     Private Shared Function FormatCoordSettings(ByVal dDis As Double) As String
         Dim oDistSettings As Autodesk.AECC.Interop.Land.AeccSettingsCoordinate
-        Dim sDist As String
         oDistSettings = ReportApplication.AeccXRoadwayDatabase.Settings.SectionSettings.AmbientSettings.CoordinateSettings
-        sDist = ReportFormat.FormatDistance(dDis, oDistSettings.Unit.Value, oDistSettings.Precision.Value, oDistSettings.Rounding.Value, oDistSettings.Sign.Value, True)
-
-        Return sDist
+        Return ReportFormat.FormatDistance(dDis, oDistSettings.Unit.Value, oDistSettings.Precision.Value, oDistSettings.Rounding.Value, oDistSettings.Sign.Value, True)
     End Function
 
     Public Shared Function FormatDistSettings(ByVal dDis As Double, ByRef dDisRounded As Double, ByVal precisao As Integer) As String
         Dim oDistSettings As Autodesk.AECC.Interop.Land.IAeccSettingsDistance
-        Dim sDist As String
         oDistSettings = ReportApplication.AeccXRoadwayDatabase.Settings.SectionSettings.AmbientSettings.DistanceSettings
 
         ' Retorna distancia já arredondada
         dDisRounded = ReportFormat.RoundDouble(dDis, 2, oDistSettings.Rounding.Value)
 
         ' Formata a distancia arredondada
-        sDist = ReportFormat.FormatDistance(dDis, oDistSettings.Unit.Value, precisao, oDistSettings.Rounding.Value, oDistSettings.Sign.Value, True)
-
-        Return sDist
+        Return ReportFormat.FormatDistance(dDis, oDistSettings.Unit.Value, precisao, oDistSettings.Rounding.Value, oDistSettings.Sign.Value, True)
     End Function
 
     Private Shared Function FormatDirSettings(ByVal dDirection As Double) As String
         Dim oDirSettings As Autodesk.AECC.Interop.Land.AeccSettingsDirection
-        Dim sDirText As String
 
         oDirSettings = ReportApplication.AeccXRoadwayDatabase.Settings.SectionSettings.AmbientSettings.DirectionSettings
-        sDirText = ReportFormat.FormatDirection(dDirection, oDirSettings.Unit.Value, oDirSettings.Precision.Value, oDirSettings.Rounding.Value, oDirSettings.Format.Value, oDirSettings.Direction.Value, oDirSettings.Capitalization.Value, oDirSettings.Sign.Value, oDirSettings.MeasurementType.Value, oDirSettings.BearingQuadrant.Value)
-
-        Return sDirText
+        Return ReportFormat.FormatDirection(dDirection, oDirSettings.Unit.Value, oDirSettings.Precision.Value, oDirSettings.Rounding.Value, oDirSettings.Format.Value, oDirSettings.Direction.Value, oDirSettings.Capitalization.Value, oDirSettings.Sign.Value, oDirSettings.MeasurementType.Value, oDirSettings.BearingQuadrant.Value)
     End Function
 
     Public Shared Function FormatElevSettings(dElev As Double, ByRef dElevRounded As Double, ByRef precisao As Integer) As String
         Dim oElevSettings As Autodesk.AECC.Interop.Land.AeccSettingsElevation
-        Dim sElev As String
         oElevSettings = ReportApplication.AeccXRoadwayDatabase.Settings.SectionSettings.AmbientSettings.ElevationSettings
 
         ' The rounded value and the text both use precisao, but the text is formatted from the
         ' unrounded elevation.
         dElevRounded = ReportFormat.RoundDouble(dElev, precisao, oElevSettings.Rounding.Value)
 
-        sElev = ReportFormat.FormatDistance(dElev, oElevSettings.Unit.Value, precisao, oElevSettings.Rounding.Value, oElevSettings.Sign.Value, True)
-
-        Return sElev
+        Return ReportFormat.FormatDistance(dElev, oElevSettings.Unit.Value, precisao, oElevSettings.Rounding.Value, oElevSettings.Sign.Value, True)
     End Function
 #End Region
 

@@ -569,9 +569,7 @@ ExitTag:
             ll = ll + 1
         Next
 
-        Dim linhas As Integer = ll
-
-        montaTabelaFinal(linhas, oHtmlWriter)
+        montaTabelaFinal(ll, oHtmlWriter)
 
         oHtmlWriter.TableEnd()
 
