@@ -663,13 +663,13 @@ Class NSTabela_ExtractData
         Dim ed As Editor = doc.Editor
         Dim cvdoc As Autodesk.Civil.ApplicationServices.CivilDocument = CivilApplication.ActiveDocument
 
-        'Parte 1 - Exemplo de uso da propriedade AlignmentAbbreviationSettings. Essa propriedade serve para
+        'Exemplo de uso da propriedade AlignmentAbbreviationSettings. Essa propriedade serve para
         'acessar as configurações de abreviação relativas ao objeto alinhamento. Vários outros AbbreviationSettings
         'podem ser acessados, como, por exemplo: Profile Abbreviation, Lot Abbreviation, Grading Group Abbreviation, etc
         Dim alignAbbrevSettings As SettingsAbbreviationAlignment = cvdoc.Settings.DrawingSettings.AbbreviationsSettings.AlignmentGeoPointText
         Dim alignmentAbbrevTypesArray As System.Array = [Enum].GetValues(GetType(AbbreviationAlignmentType))
 
-        'Parte 3 - Armazenando as abreviações nas respectivas variáveis
+        'Armazenando as abreviações nas respectivas variáveis
         Abrvs.pc = alignAbbrevSettings.GetAlignmentAbbreviation(AbbreviationAlignmentType.TangentCurveIntersect)
         Abrvs.pt = alignAbbrevSettings.GetAlignmentAbbreviation(AbbreviationAlignmentType.CurveTangentIntersect)
         Abrvs.pcc = alignAbbrevSettings.GetAlignmentAbbreviation(AbbreviationAlignmentType.CompoundCurveCurveIntersect)
