@@ -164,9 +164,9 @@ Class NSTabela_ExtractData
             k = CInt(Math.Ceiling(numSteps / steps))
         End If
 
-        Dim precisao As Autodesk.AECC.Interop.Land.IAeccSettingsDistance
+        Dim oDistSettings As Autodesk.AECC.Interop.Land.IAeccSettingsDistance
 
-        precisao = ReportApplication.AeccXRoadwayDatabase.Settings.SectionSettings.AmbientSettings.DistanceSettings
+        oDistSettings = ReportApplication.AeccXRoadwayDatabase.Settings.SectionSettings.AmbientSettings.DistanceSettings
 
         ' The shared results are cleared on every call, so only the last run's data is kept.
         ' pontosNotaveis must run before the loop, which reads matrizPNH and matrizPNV.
@@ -410,9 +410,9 @@ Class NSTabela_ExtractData
     Private Shared Sub pontosNotaveis(oBaseline As Autodesk.AECC.Interop.Roadway.IAeccBaseline, stationStart As Double, stationEnd As Double)
         Dim alignment As Autodesk.AECC.Interop.Land.AeccAlignment
         Dim alignmentData As Autodesk.AECC.Interop.Land.AeccAlignmentStations = oBaseline.Profile.Alignment.GetStations(Autodesk.AECC.Interop.Land.AeccStationType.aeccStationCurrent, 0.0, 0.0)
-        Dim precisao As Autodesk.AECC.Interop.Land.AeccSettingsStation
+        Dim oStationSettings As Autodesk.AECC.Interop.Land.AeccSettingsStation
 
-        precisao = ReportApplication.AeccXDatabase.Settings.AlignmentSettings.AmbientSettings.StationSettings
+        oStationSettings = ReportApplication.AeccXDatabase.Settings.AlignmentSettings.AmbientSettings.StationSettings
 
         linhaPNH = 0
         ' The horizontal matrix has two rows per alignment station. The vertical one is sized from
