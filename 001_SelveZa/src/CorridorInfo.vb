@@ -17,7 +17,7 @@ Friend Class CBaseline
     ''' <summary>
     ''' Set once FilterLinkCode has dropped the codes no sample line has.
     ''' </summary>
-    Public mIsLinkCodesFilterred As Boolean = False
+    Public mIsLinkCodesFiltered As Boolean = False
 End Class
 
 Friend Class CSampleLineGroup

@@ -206,7 +206,7 @@ ExitTag:
         ' Every link code of the corridor. FilterLinkCode drops those no sample line reaches when
         ' the baseline is first shown.
         oBaselineInfo.mLinkCodesGroups.Clear()
-        oBaselineInfo.mIsLinkCodesFilterred = False
+        oBaselineInfo.mIsLinkCodesFiltered = False
         Dim sCodeName As String
         For Each sCodeName In oBaseline.Corridor.GetLinkCodes()
             If Not oBaselineInfo.mLinkCodesGroups.ContainsKey(sCodeName) Then
@@ -319,7 +319,7 @@ ExitTag:
         End If
 
         '过滤无Link的标记
-        If oBLInfo.mIsLinkCodesFilterred = False AndAlso Combo_LineGroup.SelectedItem IsNot Nothing Then
+        If oBLInfo.mIsLinkCodesFiltered = False AndAlso Combo_LineGroup.SelectedItem IsNot Nothing Then
             Dim oSampleLineGroupInfo As CSampleLineGroup = oBLInfo.mSampleLineGroups(Combo_LineGroup.SelectedItem.ToString)
             FilterLinkCode(oBLInfo, oSampleLineGroupInfo)
         End If
@@ -703,7 +703,7 @@ ExitTag:
 
         ' Set even when every code was removed, so the filter does not run again for this
         ' baseline.
-        oBaseLineInfo.mIsLinkCodesFilterred = True
+        oBaseLineInfo.mIsLinkCodesFiltered = True
         oBaseLineInfo.mLinkCodesGroups = oCodeInfo_Temp
     End Sub
 
