@@ -15,7 +15,7 @@ Namespace C3DDLL
 Module Util
     Public Const MAX_STRING_LENGTH = 256
     Public oSentinelKey As New SentinelKey
-    Public oSentinelKeysLicenSe As New SentinelKeysLicense
+    Public oSentinelKeysLicense As New SentinelKeysLicense
     Public oFeatureInfo As New SentinelKey.FeatureInfo
     Public separadorVirgula As String = ","
     Public separadorPonto As String = ","
@@ -27,7 +27,7 @@ Module Util
     Dim stringLen As Integer = 48
 
     Private Function ConvertByteArrayToString(ByVal btText() As Byte) As String
-        Dim Char_Renamed As String
+        Dim strChar As String
         Dim intPos As Integer
         Dim i As Integer
         intPos = 0
@@ -36,8 +36,8 @@ Module Util
         ' skipped, not treated as a terminator.
         For i = 0 To 255
             If btText(i) <> 0 Then
-                Char_Renamed = Chr(btText(i))
-                ConvertByteArrayToString = ConvertByteArrayToString + Char_Renamed
+                strChar = Chr(btText(i))
+                ConvertByteArrayToString = ConvertByteArrayToString + strChar
             End If
         Next i
         Return ConvertByteArrayToString
@@ -64,16 +64,16 @@ Module Util
         stationIncrement = oProfile.Alignment.StationIndexIncrement
         valor = formataValor
         Dim encontrouPonto As Boolean
-        Dim quantidadeCasasInteiro, quantidadeCasasDecimais As Integer
+        Dim qtdeDigitosDecimais, qtdeDigitosInteiros As Integer
         For i = 0 To Len(valor) - 1
             If Mid(valor, i + 1, 1) = DLLC3DDLLCommands.Ponto Then
                 encontrouPonto = True
             End If
             If Not encontrouPonto Then
-                quantidadeCasasDecimais = quantidadeCasasDecimais + 1
+                qtdeDigitosInteiros = qtdeDigitosInteiros + 1
             End If
             If encontrouPonto Then
-                quantidadeCasasInteiro = quantidadeCasasInteiro + 1
+                qtdeDigitosDecimais = qtdeDigitosDecimais + 1
             End If
         Next i
         Dim parte1, parte2 As String
@@ -113,16 +113,16 @@ Module Util
         stationIncrement = oAlignment.StationIndexIncrement
         valor = formataValor
         Dim encontrouPonto As Boolean
-        Dim quantidadeCasasInteiro, quantidadeCasasDecimais As Integer
+        Dim qtdeDigitosDecimais, qtdeDigitosInteiros As Integer
         For i = 0 To Len(valor) - 1
             If Mid(valor, i + 1, 1) = DLLC3DDLLCommands.Ponto Then
                 encontrouPonto = True
             End If
             If Not encontrouPonto Then
-                quantidadeCasasDecimais = quantidadeCasasDecimais + 1
+                qtdeDigitosInteiros = qtdeDigitosInteiros + 1
             End If
             If encontrouPonto Then
-                quantidadeCasasInteiro = quantidadeCasasInteiro + 1
+                qtdeDigitosDecimais = qtdeDigitosDecimais + 1
             End If
         Next i
         Dim parte1, parte2 As String
@@ -157,16 +157,16 @@ Module Util
         stationIncrement = oAlignment.StationIndexIncrement
         valor = formataValor
         Dim encontrouPonto As Boolean
-        Dim quantidadeCasasInteiro, quantidadeCasasDecimais As Integer
+        Dim qtdeDigitosDecimais, qtdeDigitosInteiros As Integer
         For i = 0 To Len(valor) - 1
             If Mid(valor, i + 1, 1) = "." Then
                 encontrouPonto = True
             End If
             If Not encontrouPonto Then
-                quantidadeCasasDecimais = quantidadeCasasDecimais + 1
+                qtdeDigitosInteiros = qtdeDigitosInteiros + 1
             End If
             If encontrouPonto Then
-                quantidadeCasasInteiro = quantidadeCasasInteiro + 1
+                qtdeDigitosDecimais = qtdeDigitosDecimais + 1
             End If
         Next i
         Dim parte1, parte2 As String
@@ -199,16 +199,16 @@ Module Util
         stationIncrement = oAlignment.StationIndexIncrement
         valor = formataValor
         Dim encontrouPonto As Boolean
-        Dim quantidadeCasasInteiro, quantidadeCasasDecimais As Integer
+        Dim qtdeDigitosDecimais, qtdeDigitosInteiros As Integer
         For i = 0 To Len(valor) - 1
             If Mid(valor, i + 1, 1) = "." Then
                 encontrouPonto = True
             End If
             If Not encontrouPonto Then
-                quantidadeCasasDecimais = quantidadeCasasDecimais + 1
+                qtdeDigitosInteiros = qtdeDigitosInteiros + 1
             End If
             If encontrouPonto Then
-                quantidadeCasasInteiro = quantidadeCasasInteiro + 1
+                qtdeDigitosDecimais = qtdeDigitosDecimais + 1
             End If
         Next i
         Dim parte1, parte2 As String
@@ -262,7 +262,7 @@ Module Util
         Return Result
     End Function
     ''' <summary>
-    ''' casasDecimais counts the characters before the separator, which are the integer digits of
+    ''' casasInteiras counts the characters before the separator, which are the integer digits of
     ''' parte2. Text already that long or longer comes back unchanged.
     ''' </summary>
     Public Function verificaFormatacao(ByVal parte2 As String, ByVal indexIncrement As String) As String
@@ -274,12 +274,12 @@ Module Util
         Dim tamanho As Integer
         tamanho = Len(parte2)
         Dim zeros As String
-        Dim casasDecimais As Integer
+        Dim casasInteiras As Integer
         Dim i As Integer
         Dim encontrouPonto As Boolean = False
         For i = 0 To tamanho - 1
             If (Mid(parte2, i + 1, 1) <> DLLC3DDLLCommands.Ponto And Not encontrouPonto) Then
-                casasDecimais = casasDecimais + 1
+                casasInteiras = casasInteiras + 1
             End If
             If Mid(parte2, i + 1, 1) = DLLC3DDLLCommands.Ponto Then
                 encontrouPonto = True
@@ -287,16 +287,16 @@ Module Util
             End If
         Next i
 
-        If casasDecimais = quantidadeCasas - 1 Then
+        If casasInteiras = quantidadeCasas - 1 Then
             Result = parte2
         End If
-        If casasDecimais < quantidadeCasas - 1 Then
-            For i = 0 To (quantidadeCasas - 1 - casasDecimais) - 1
+        If casasInteiras < quantidadeCasas - 1 Then
+            For i = 0 To (quantidadeCasas - 1 - casasInteiras) - 1
                 parte2 = "0" & parte2
             Next i
             Result = parte2
         End If
-        If casasDecimais > quantidadeCasas - 1 Then
+        If casasInteiras > quantidadeCasas - 1 Then
             Result = parte2
         End If
         Return Result
