@@ -134,10 +134,10 @@ Module Util
         End If
         diferenca = formataValor - parte1 * stationIncrement
         If formataValor - parte1 * stationIncrement <> 0 Then
-            parte2 = Format(Convert.ToDouble((formataValor - Val(parte1) * stationIncrement)), "#0.000")
+            parte2 = Format((formataValor - Val(parte1) * stationIncrement), "#0.000")
         Else
             If diferenca < 1 Then
-                parte2 = Format(Convert.ToDouble(diferenca), "#0.000")
+                parte2 = Format(diferenca, "#0.000")
             Else
                 parte2 = "0.000"
             End If
@@ -220,10 +220,10 @@ Module Util
         End If
         diferenca = formataValor - parte1 * stationIncrement
         If formataValor - parte1 * stationIncrement <> 0 Then
-            parte2 = Format(Convert.ToDouble((formataValor - Val(parte1) * stationIncrement)), "#0.000")
+            parte2 = Format((formataValor - Val(parte1) * stationIncrement), "#0.000")
         Else
             If diferenca < 1 Then
-                parte2 = Format(Convert.ToDouble(diferenca), "#0.000")
+                parte2 = Format(diferenca, "#0.000")
             Else
                 parte2 = "0.000"
             End If
