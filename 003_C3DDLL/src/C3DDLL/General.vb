@@ -68,14 +68,10 @@ Public Module General
   ''' </summary>
   Public Function getAeccDb() As AeccDatabase
 
-		Dim m_oAeccDb As AeccDatabase
-
 		Dim m_oCivilApp As AeccApplication
 
 		m_oCivilApp = CType(Autodesk.AutoCAD.ApplicationServices.Application.AcadApplication, Autodesk.AutoCAD.Interop.IAcadApplication).GetInterfaceObject("AeccXUiLand.AeccApplication.13.2")
-		m_oAeccDb = CType(m_oCivilApp.ActiveDocument, AeccDocument).Application.ActiveDocument.Database
-
-		getAeccDb = m_oAeccDb
+		getAeccDb = m_oCivilApp.ActiveDocument.Application.ActiveDocument.Database
 
 	End Function
 
@@ -101,8 +97,7 @@ Public Module General
 		' Only the first "+" is removed, and Val always reads "." as the decimal mark and stops at
 		' the first invalid character. For example, "12+345.67" gives 12345.67, and non-numeric
 		' text gives 0.
-		Dim rawStation As Double = Val(Replace(equaStation, "+", "", 1, 1))
-		GetRawStation = rawStation
+		GetRawStation = Val(Replace(equaStation, "+", "", 1, 1))
 	End Function
 
 	''-- Get a descriptive unit
@@ -113,9 +108,9 @@ Public Module General
 
 		' g_oAeccDb must already be set by InitCivil3D, or this throws NullReferenceException.
 		Select Case (DLLC3DDLLCommands.g_oAeccDb.Settings.DrawingSettings.AmbientSettings.DistanceSettings.Unit.Value)
-			Case CType(3, AeccCoordinateUnitType)
+			Case AeccCoordinateUnitType.aeccCoordinateUnitFoot
 				GetUnitStr = "Feet"
-			Case CType(1, AeccCoordinateUnitType)
+			Case AeccCoordinateUnitType.aeccCoordinateUnitMeter
 				GetUnitStr = "Meters"
 			Case Else
 				GetUnitStr = ""
