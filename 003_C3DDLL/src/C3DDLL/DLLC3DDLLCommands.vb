@@ -126,20 +126,20 @@ Public Class DLLC3DDLLCommands
                 Exit Sub
             End If
 
-            Dim nm As String
+            Dim sDllPath As String
             ' This full path becomes each tool's executefile, and RemoveMenu matches on the same
             ' value to find its own tools.
-            nm = System.Reflection.Assembly.GetExecutingAssembly.Location
+            sDllPath = System.Reflection.Assembly.GetExecutingAssembly.Location
 
-            Dim ErrInfo1 As String = ""
+            Dim ErroRegistro As String = ""
             Dim CivilInstallPath As String
 
             Dim RegKey As String
 
             RegKey = "Software\Autodesk\AutoCAD\R23.1\ACAD-3000:409"
 
-            CivilInstallPath = RegValue(Microsoft.Win32.RegistryHive.LocalMachine, RegKey, "AllUsersRootFolder", ErrInfo1)
-            If ErrInfo1 <> "" Then
+            CivilInstallPath = RegValue(Microsoft.Win32.RegistryHive.LocalMachine, RegKey, "AllUsersRootFolder", ErroRegistro)
+            If ErroRegistro <> "" Then
                 MsgBox("Erro na leitura das variaveis de registro")
                 Exit Sub
             End If
@@ -232,8 +232,8 @@ Public Class DLLC3DDLLCommands
                     Tool.SetAttribute("macroname", Menu(p).macroname)
                     Tool.SetAttribute("description", Menu(p).description)
                     ' The absolute path is stored. If the DLL moves, these entries no longer match
-                    ' the nm that RemoveMenu computes.
-                    Tool.SetAttribute("executefile", nm)
+                    ' the sDllPath that RemoveMenu computes.
+                    Tool.SetAttribute("executefile", sDllPath)
                     Tool.SetAttribute("executetype", ".NET")
                     Tool.SetAttribute("readonly", "false")
                     Category.AppendChild(Tool)
@@ -258,8 +258,8 @@ Public Class DLLC3DDLLCommands
     Private Shared Function RemoveMenu() As String
 
         Try
-            Dim nm As String
-            nm = System.Reflection.Assembly.GetExecutingAssembly.Location
+            Dim sDllPath As String
+            sDllPath = System.Reflection.Assembly.GetExecutingAssembly.Location
 
             Dim Erro As String = ""
             Dim CivilInstallPath As String
@@ -287,7 +287,7 @@ Public Class DLLC3DDLLCommands
             Dim Parent As Xml.XmlNode
             ' Replace maps a C3DMENU.EXE path to C3DDLL.DLL. The match is case-sensitive, and a
             ' path that is already the DLL's path is left unchanged.
-            XMLList = XmDoc.SelectNodes("ToolBox/RootCategory/Category/Tool[@executefile='" & nm.Replace("C3DMENU.EXE", "C3DDLL.DLL") & "']")
+            XMLList = XmDoc.SelectNodes("ToolBox/RootCategory/Category/Tool[@executefile='" & sDllPath.Replace("C3DMENU.EXE", "C3DDLL.DLL") & "']")
 
             Dim i As Integer = 0
             If XMLList.Count > 0 Then
