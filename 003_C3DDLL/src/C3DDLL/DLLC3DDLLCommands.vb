@@ -166,7 +166,7 @@ Public Class DLLC3DDLLCommands
 
                 XMLList = XmDoc.SelectNodes("ToolBox/RootCategory")
                 ' When several RootCategory nodes exist, the new category goes under the last one.
-                CType(XMLList.Item(XMLList.Count - 1), Xml.XmlElement).AppendChild(Category)
+                XMLList.Item(XMLList.Count - 1).AppendChild(Category)
 
                 ' Menu(6) gives seven slots, 0 to 6, matching the loop bound below. Each macroname
                 ' must name a public Shared method of this class.
@@ -377,7 +377,7 @@ Public Class DLLC3DDLLCommands
             ' These point at the document active now. Switching drawings requires another
             ' InitCivil3D call.
             g_oAeccDoc = g_oCivilApp.ActiveDocument
-            g_oAeccDb = CType(g_oCivilApp.ActiveDocument, Autodesk.AutoCAD.Interop.IAcadDocument).Database
+            g_oAeccDb = g_oCivilApp.ActiveDocument.Database
             ' The corridors of the Nota de Serviço dialog come from the roadway document.
             g_oCivilRoadwayApp = mRoadApp
             g_oRoadwayDocument = g_oCivilRoadwayApp.ActiveDocument
