@@ -122,16 +122,16 @@ Module DataExtractorNotaDeServico
     Function excluiViewports(nome As String)
         On Error Resume Next
 
-        Dim aps As AcadApplication = AcadUtils.Application.AcadApplication
-        Dim numViewports = aps.ActiveDocument.PaperSpace.Count
+        Dim oAcadApp As AcadApplication = AcadUtils.Application.AcadApplication
+        Dim numViewports = oAcadApp.ActiveDocument.PaperSpace.Count
 
-        aps.ActiveDocument.ActiveLayout = aps.ActiveDocument.Layouts.Item(nome)
-        aps.ActiveDocument.ActiveSpace = AcActiveSpace.acPaperSpace
-        aps.ActiveDocument.ActiveLayer.Lock = False
+        oAcadApp.ActiveDocument.ActiveLayout = oAcadApp.ActiveDocument.Layouts.Item(nome)
+        oAcadApp.ActiveDocument.ActiveSpace = AcActiveSpace.acPaperSpace
+        oAcadApp.ActiveDocument.ActiveLayer.Lock = False
         For j = 1 To numViewports - 1
-            aps.ActiveDocument.MSpace = True
-            aps.ActiveDocument.ActiveSpace = AcActiveSpace.acPaperSpace
-            aps.ActiveDocument.ActivePViewport.Delete()
+            oAcadApp.ActiveDocument.MSpace = True
+            oAcadApp.ActiveDocument.ActiveSpace = AcActiveSpace.acPaperSpace
+            oAcadApp.ActiveDocument.ActivePViewport.Delete()
         Next
 
     End Function
@@ -156,11 +156,11 @@ Module DataExtractorNotaDeServico
 
         oSampleLines = oSampleLineGroups.SampleLines
 
-        Dim documentos = AcadUtils.Application.AcadApplication.ActiveDocument
-        Dim oApp2 As Autodesk.AECC.Interop.UiLand.AeccApplication
-        oApp2 = DLLC3DDLLCommands.oApp.GetInterfaceObject("AeccXUiLand.AeccApplication.13.2")
+        Dim oDocumento = AcadUtils.Application.AcadApplication.ActiveDocument
+        Dim oCivilApp As Autodesk.AECC.Interop.UiLand.AeccApplication
+        oCivilApp = DLLC3DDLLCommands.oApp.GetInterfaceObject("AeccXUiLand.AeccApplication.13.2")
         Dim oDoc As Autodesk.AECC.Interop.UiLand.AeccDocument
-        oDoc = oApp2.ActiveDocument
+        oDoc = oCivilApp.ActiveDocument
         ' Cleared at the start so entries from an earlier run do not remain.
         g_oSlopeStakeData.RemoveAll()
 
@@ -176,20 +176,20 @@ Module DataExtractorNotaDeServico
         Dim xmin2, ymin2 As Object
         Dim mins, maxs, nomeTextoTrecho As String
 
-        Dim vistas1 As Integer
+        Dim qtdeVistas As Integer
         Dim oSectionView As AeccSectionView
 
-        Dim x_min, y_min As Object
+        Dim zoomMin, zoomMax As Object
         Dim xmax1, ymax1, xmax2, ymax2, x_max, y_max As Object
 
         Dim insertPoint(2) As Double
-        Dim rotation, scaleFator As Double
+        Dim rotation, escalaBloco As Double
 
         Dim sheetWidth As Double = 297  'obtem a largura do papel em mm
         Dim sheetHeight As Double = 210 'obtem a altura do papel em mm
 
         Dim rightMargin, topMargin, bottomMargin, leftMargin As Double
-        Dim xOrdenantePanorama, yOrdenantePanorama, xTrecho, yTrecho, xEstaca, yEstaca, xTituloProjeto, yTituloProjeto, xPontoEstaca, yPontoEstaca, xScale, yScale, soma As Double
+        Dim xOrdenantePanorama, yOrdenantePanorama, xTrecho, yTrecho, xEstaca, yEstaca, xTituloProjeto, yTituloProjeto, xPontoEstaca, yPontoEstaca, xScale, yScale, larguraSecao As Double
 
         Dim viewPort As AcadPViewport
         Dim insertPointVP(2) As Double
@@ -201,9 +201,9 @@ Module DataExtractorNotaDeServico
         Dim x_y As Integer = 0
         Dim cor_contador As Integer = 0
 
-        vistas1 = oSampleLineGroups.SampleLines.Count
+        qtdeVistas = oSampleLineGroups.SampleLines.Count
 
-        Dim xmin1, ymin1, valorPonto1, valorPonto2 As Object
+        Dim xmin1, ymin1, xOrigemSecao, yOrigemSecao As Object
 
         Dim contaSampleLine As Integer = 0
         Dim contLayout As Integer
@@ -213,17 +213,17 @@ Module DataExtractorNotaDeServico
 
         Dim maxVerticalAxis, minVerticalAxis As Double
 
-        Dim tableCols, tableRows As Long
+        Dim nLinhasTabela, nColunasTabela As Long
         Dim table_Height, table_Width As Double
         Dim tabela, tabelaTerreno As AcadTable
         Dim textoEstacaTabela, textoEstaca, textoTrecho, textoTitulo, textoEscala, textoPontoEstaca As AcadMText
 
-        Dim linha_tabelaAutocad, contador23, coluna_tabelaExcel, numero_pontos As Integer
+        Dim colunaCelula, linhaCelula, colunaMatriz, numero_pontos As Integer
         Dim linhaSecao, deslocamento As Integer
         Dim primeiraIteracao As Boolean
         Dim raioCirculo As Double
         Dim passo1, passo2, passo3, passo4 As Boolean
-        Dim final_Contador20, numeroPonto As Integer
+        Dim colunaFinal, numeroPonto As Integer
         Dim pontoInicial, pontoFinal, pontoX, pontoY As Object
         Dim linhaTabela As Integer
 
@@ -232,18 +232,18 @@ Module DataExtractorNotaDeServico
             If oSampleLine.Station >= stationStart And oSampleLine.Station <= stationEnd Then
 
                 If oSampleLines.Item(0).SectionViews.Count > 0 Then oSampleLines.Item(0).SectionViews.Item(0).GetBoundingBox(xmin2, ymin2)
-                vistas1 = oSampleLines.Item(contaSampleLine).SectionViews.Count
+                qtdeVistas = oSampleLines.Item(contaSampleLine).SectionViews.Count
                 oSampleLine.GetBoundingBox(xmin1, ymin1)
 
-                valorPonto1 = matrizPontoCota(linhaMatriz, 190)
-                valorPonto2 = matrizPontoCota(linhaMatriz, 191)
+                xOrigemSecao = matrizPontoCota(linhaMatriz, 190)
+                yOrigemSecao = matrizPontoCota(linhaMatriz, 191)
 
                 ' A sample line in range with no section views gets no sheet; the next one does.
-                If vistas1 = 0 Then
+                If qtdeVistas = 0 Then
                     GoTo ProxSecao
                 End If
 
-                soma = matrizPontoCota(linhaMatriz, 194) + (-1 * matrizPontoCota(linhaMatriz, 195))
+                larguraSecao = matrizPontoCota(linhaMatriz, 194) + (-1 * matrizPontoCota(linhaMatriz, 195))
 
                 layoutExiste = False
                 nomeLayout = oSampleLine.Name
@@ -251,16 +251,16 @@ Module DataExtractorNotaDeServico
                 Dim linhaCota As AcadLine
                 Dim circulo As AcadCircle
                 Dim pontoTextoCota As AcadMText
-                Dim lineOffset, lineElevation, circleCenter, textoCota, LineVert As Object
+                Dim lineOffset, lineElevation, circleCenter, posicaoTexto, LineVert As Object
                 Dim minimoY, maximoY As Double
 
                 ' A layout named after the sample line, bare or with the prefix as an earlier run
                 ' named it, is drawn on again. Otherwise a new layout named prefix_sampleLine is
                 ' added.
-                For contLayout = 0 To documentos.Layouts.count - 1
-                    If documentos.Layouts(contLayout).Name = nomeLayout Or documentos.Layouts(contLayout).Name = txtPrefixo & "_" & nomeLayout Then
+                For contLayout = 0 To oDocumento.Layouts.count - 1
+                    If oDocumento.Layouts(contLayout).Name = nomeLayout Or oDocumento.Layouts(contLayout).Name = txtPrefixo & "_" & nomeLayout Then
                         layoutExiste = True
-                        oLayout = documentos.Layouts(contLayout)
+                        oLayout = oDocumento.Layouts(contLayout)
                         nomeLayout = oLayout.Name
                         Exit For
                     End If
@@ -268,35 +268,35 @@ Module DataExtractorNotaDeServico
 
                 If Not layoutExiste Then
                     nomeLayout = txtPrefixo & "_" & nomeLayout
-                    oLayout = documentos.Layouts.Add(nomeLayout)
+                    oLayout = oDocumento.Layouts.Add(nomeLayout)
                 End If
 
-                documentos.Layouts(nomeLayout).ConfigName = "DWF6 ePlot.pc3"
-                nomeMidia = documentos.Layouts(nomeLayout).CanonicalMediaName
-                nomeMidia = documentos.Layouts(nomeLayout).ConfigName
+                oDocumento.Layouts(nomeLayout).ConfigName = "DWF6 ePlot.pc3"
+                nomeMidia = oDocumento.Layouts(nomeLayout).CanonicalMediaName
+                nomeMidia = oDocumento.Layouts(nomeLayout).ConfigName
 
                 ' Any plot rotation of the sheet's layout other than 90 degrees is set to 90
                 ' degrees, with a regeneration after each change.
                 If oLayout.PlotRotation = AcPlotRotation.ac0degrees Then
                     oLayout.PlotRotation = AcPlotRotation.ac90degrees
-                    documentos.Regen(AcRegenType.acAllViewports)
+                    oDocumento.Regen(AcRegenType.acAllViewports)
                 End If
 
                 If oLayout.PlotRotation = AcPlotRotation.ac180degrees Then
                     oLayout.PlotRotation = AcPlotRotation.ac90degrees
-                    documentos.Regen(AcRegenType.acAllViewports)
+                    oDocumento.Regen(AcRegenType.acAllViewports)
                 End If
 
                 If oLayout.PlotRotation = AcPlotRotation.ac270degrees Then
                     oLayout.PlotRotation = AcPlotRotation.ac90degrees
-                    documentos.Regen(AcRegenType.acAllViewports)
+                    oDocumento.Regen(AcRegenType.acAllViewports)
                 End If
 
                 oLayout.Document.Activate()
 
                 excluiViewports(nomeLayout)
 
-                documentos.Layouts(nomeLayout).GetPaperMargins(minMargins, maxMargins)
+                oDocumento.Layouts(nomeLayout).GetPaperMargins(minMargins, maxMargins)
 
                 rightMargin = maxMargins(1)
                 bottomMargin = maxMargins(1)
@@ -311,15 +311,15 @@ Module DataExtractorNotaDeServico
                 insertPoint(2) = 0
 
                 rotation = 0
-                scaleFator = 1
+                escalaBloco = 1
 
-                If documentos.ActiveSpace = AcActiveSpace.acModelSpace Then
-                    documentos.ModelSpace.InsertBlock(insertPoint, nomeTemplate, scaleFator, scaleFator, scaleFator, rotation)
+                If oDocumento.ActiveSpace = AcActiveSpace.acModelSpace Then
+                    oDocumento.ModelSpace.InsertBlock(insertPoint, nomeTemplate, escalaBloco, escalaBloco, escalaBloco, rotation)
                 Else
-                    documentos.PaperSpace.InsertBlock(insertPoint, nomeTemplate, scaleFator, scaleFator, scaleFator, rotation)
+                    oDocumento.PaperSpace.InsertBlock(insertPoint, nomeTemplate, escalaBloco, escalaBloco, escalaBloco, rotation)
                 End If
 
-                documentos.Regen(AcRegenType.acAllViewports)
+                oDocumento.Regen(AcRegenType.acAllViewports)
 
                 ' Text and viewport positions are offsets from the title block insertion point and
                 ' follow that block's geometry. A different template needs new offsets here.
@@ -338,7 +338,7 @@ Module DataExtractorNotaDeServico
 
                 oSectionView = oSampleLine.SectionViews.Item(0)
 
-                documentos.ActiveSpace = AcActiveSpace.acPaperSpace
+                oDocumento.ActiveSpace = AcActiveSpace.acPaperSpace
 
                 larguraViewport = 270
                 alturaViewport = 140.5
@@ -351,7 +351,7 @@ Module DataExtractorNotaDeServico
                 insertPointVP(2) = 0
 
                 'criando viewport
-                viewPort = documentos.PaperSpace.AddPViewport(insertPointVP, larguraViewport, alturaViewport)
+                viewPort = oDocumento.PaperSpace.AddPViewport(insertPointVP, larguraViewport, alturaViewport)
 
                 Dim viewCenter(2) As Double
                 viewCenter(0) = 1
@@ -362,35 +362,35 @@ Module DataExtractorNotaDeServico
 
                 ' Model space has to be entered through the viewport before ActivePViewport and
                 ' CustomScale refer to it.
-                documentos.MSpace = True
+                oDocumento.MSpace = True
                 viewPort.Document.Activate()
 
-                ' soma is column 194 minus column 195. Each range sets a viewport scale and its
+                ' larguraSecao is column 194 minus column 195. Each range sets a viewport scale and its
                 ' printed label as a pair, so change both together. Above 180 the widest, 1:1000,
                 ' is taken.
-                If soma <= 50 Then
+                If larguraSecao <= 50 Then
                     scaleEstaca = 5
                     scaleTexto = "1:200"
-                ElseIf (soma > 50) And (soma <= 120) Then
+                ElseIf (larguraSecao > 50) And (larguraSecao <= 120) Then
                     scaleEstaca = 2
                     scaleTexto = "1:500"
-                ElseIf (soma > 120) And (soma <= 180) Then
+                ElseIf (larguraSecao > 120) And (larguraSecao <= 180) Then
                     scaleEstaca = 4 / 3
                     scaleTexto = "1:750"
-                ElseIf soma > 180 Then
+                ElseIf larguraSecao > 180 Then
                     scaleEstaca = 1
                     scaleTexto = "1:1000"
                 End If
 
                 oLayout.Document.Activate()
-                documentos.MSpace = True
+                oDocumento.MSpace = True
 
-                documentos.ActivePViewport.CustomScale = scaleEstaca
-                documentos.MSpace = True
-                documentos.Regen(AcRegenType.acActiveViewport)
+                oDocumento.ActivePViewport.CustomScale = scaleEstaca
+                oDocumento.MSpace = True
+                oDocumento.Regen(AcRegenType.acActiveViewport)
 
-                documentos.MSpace = True
-                documentos.ActiveSpace = AcActiveSpace.acPaperSpace
+                oDocumento.MSpace = True
+                oDocumento.ActiveSpace = AcActiveSpace.acPaperSpace
 
                 oSectionView = oSampleLine.SectionViews.Item(0)
 
@@ -399,30 +399,30 @@ Module DataExtractorNotaDeServico
 
                 ' The bounding box only supplies the two corner arrays. Both are replaced with
                 ' window corners from the matrix columns before zooming.
-                oSectionView.GetBoundingBox(x_min, y_min)
+                oSectionView.GetBoundingBox(zoomMin, zoomMax)
 
-                x_min(0) = matrizPontoCota(linhaMatriz, 190) + matrizPontoCota(linhaMatriz, 203) + matrizPontoCota(linhaMatriz, 195)
-                x_min(1) = matrizPontoCota(linhaMatriz, 191) + (matrizPontoCota(linhaMatriz, 196) - matrizPontoCota(linhaMatriz, 202))
+                zoomMin(0) = matrizPontoCota(linhaMatriz, 190) + matrizPontoCota(linhaMatriz, 203) + matrizPontoCota(linhaMatriz, 195)
+                zoomMin(1) = matrizPontoCota(linhaMatriz, 191) + (matrizPontoCota(linhaMatriz, 196) - matrizPontoCota(linhaMatriz, 202))
 
-                y_min(0) = matrizPontoCota(linhaMatriz, 192) - matrizPontoCota(linhaMatriz, 203) + matrizPontoCota(linhaMatriz, 194)
-                y_min(1) = matrizPontoCota(linhaMatriz, 193) - (matrizPontoCota(linhaMatriz, 201) - matrizPontoCota(linhaMatriz, 197))
+                zoomMax(0) = matrizPontoCota(linhaMatriz, 192) - matrizPontoCota(linhaMatriz, 203) + matrizPontoCota(linhaMatriz, 194)
+                zoomMax(1) = matrizPontoCota(linhaMatriz, 193) - (matrizPontoCota(linhaMatriz, 201) - matrizPontoCota(linhaMatriz, 197))
 
                 ' Zooming changes the viewport scale, so the custom scale is applied again
                 ' afterwards and the display is then locked to keep it.
-                oApp2.ZoomWindow(x_min, y_min)
+                oCivilApp.ZoomWindow(zoomMin, zoomMax)
 
-                documentos.ActivePViewport.CustomScale = scaleEstaca
+                oDocumento.ActivePViewport.CustomScale = scaleEstaca
 
-                documentos.ActivePViewport.DisplayLocked = True
+                oDocumento.ActivePViewport.DisplayLocked = True
 
                 'Desenhar tabelas e textos
 
                 Dim TablePoint(2) As Double
 
-                documentos.ActiveSpace = AcActiveSpace.acPaperSpace
-                documentos.MSpace = False
-                tableCols = 4
-                tableRows = matrizPontoCota(linhaMatriz, 198)
+                oDocumento.ActiveSpace = AcActiveSpace.acPaperSpace
+                oDocumento.MSpace = False
+                nLinhasTabela = 4
+                nColunasTabela = matrizPontoCota(linhaMatriz, 198)
                 table_Height = 1
                 table_Width = 36
 
@@ -430,69 +430,69 @@ Module DataExtractorNotaDeServico
                 TablePoint(1) = insertPoint(1) + 44.5
                 TablePoint(2) = 0
 
-                tabela = documentos.PaperSpace.AddTable(TablePoint, tableCols, tableRows, table_Height, table_Width)
+                tabela = oDocumento.PaperSpace.AddTable(TablePoint, nLinhasTabela, nColunasTabela, table_Height, table_Width)
 
                 ' Removes the first row AddTable creates, so the table ends with one row fewer
-                ' than tableRows.
+                ' than nLinhasTabela.
                 tabela.DeleteRows(0, 1)
                 ' Scaling about the insertion point shrinks the table to a quarter, so a 36-unit
                 ' column becomes 9. Row heights are then set directly to 2.25.
                 tabela.ScaleEntity(TablePoint, 0.25)
-                documentos.Regen(AcRegenType.acAllViewports)
+                oDocumento.Regen(AcRegenType.acAllViewports)
 
                 numero_pontos = 1
-                linha_tabelaAutocad = 0
-                contador23 = 0
-                coluna_tabelaExcel = 0
+                colunaCelula = 0
+                linhaCelula = 0
+                colunaMatriz = 0
                 mult = matrizPontoCota(linhaMatriz, 198) * 2
-                coluna_tabelaExcel = mult - 1
+                colunaMatriz = mult - 1
 
                 ' The loop variable is also advanced inside the body, so each pass consumes one
                 ' offset/elevation pair. With column 198 = 5, mult is 10 and passes start at
                 ' columns 0, 2, 4, 6 and 8.
-                For coluna_tabelaExcel = 0 To mult - 1
-                    contador23 = 0
+                For colunaMatriz = 0 To mult - 1
+                    linhaCelula = 0
                     'numero de estaca do trecho
-                    tabela.SetCellValue(contador23, linha_tabelaAutocad, numero_pontos)
-                    tabela.SetCellTextHeight(contador23, linha_tabelaAutocad, 1.5)
-                    tabela.SetCellTextStyle(contador23, linha_tabelaAutocad, "ARIAL")
-                    tabela.SetAlignment(contador23 + 1, AcCellAlignment.acTopRight)
-                    tabela.SetCellGridVisibility(contador23, linha_tabelaAutocad, -1, False)
+                    tabela.SetCellValue(linhaCelula, colunaCelula, numero_pontos)
+                    tabela.SetCellTextHeight(linhaCelula, colunaCelula, 1.5)
+                    tabela.SetCellTextStyle(linhaCelula, colunaCelula, "ARIAL")
+                    tabela.SetAlignment(linhaCelula + 1, AcCellAlignment.acTopRight)
+                    tabela.SetCellGridVisibility(linhaCelula, colunaCelula, -1, False)
                     tabela.RowHeight = 2.25
-                    contador23 = contador23 + 1
+                    linhaCelula = linhaCelula + 1
                     numero_pontos = numero_pontos + 1
 
                     'Ponto 1 do perfil do projeto
-                    tabela.SetCellValue(contador23, linha_tabelaAutocad, Format((-1 * matrizPontoCota(linhaMatriz, coluna_tabelaExcel)), "#0.000"))
-                    tabela.SetCellTextHeight(contador23, linha_tabelaAutocad, 1.5)
-                    tabela.SetCellTextStyle(contador23, linha_tabelaAutocad, "ARIAL")
-                    tabela.SetAlignment(contador23, AcCellAlignment.acTopRight)
-                    tabela.SetCellGridVisibility(contador23, linha_tabelaAutocad, -1, False)
+                    tabela.SetCellValue(linhaCelula, colunaCelula, Format((-1 * matrizPontoCota(linhaMatriz, colunaMatriz)), "#0.000"))
+                    tabela.SetCellTextHeight(linhaCelula, colunaCelula, 1.5)
+                    tabela.SetCellTextStyle(linhaCelula, colunaCelula, "ARIAL")
+                    tabela.SetAlignment(linhaCelula, AcCellAlignment.acTopRight)
+                    tabela.SetCellGridVisibility(linhaCelula, colunaCelula, -1, False)
                     tabela.RowHeight = 2.25
-                    contador23 = contador23 + 1
+                    linhaCelula = linhaCelula + 1
 
                     'Ponto 2 do perfil do projeto
-                    tabela.SetCellValue(contador23, linha_tabelaAutocad, Format(matrizPontoCota(linhaMatriz, coluna_tabelaExcel + 1), "#0.000"))
-                    tabela.SetCellTextHeight(contador23, linha_tabelaAutocad, 1.5)
-                    tabela.SetCellTextStyle(contador23, linha_tabelaAutocad, "ARIAL")
-                    tabela.SetCellGridVisibility(contador23, linha_tabelaAutocad, -1, False)
+                    tabela.SetCellValue(linhaCelula, colunaCelula, Format(matrizPontoCota(linhaMatriz, colunaMatriz + 1), "#0.000"))
+                    tabela.SetCellTextHeight(linhaCelula, colunaCelula, 1.5)
+                    tabela.SetCellTextStyle(linhaCelula, colunaCelula, "ARIAL")
+                    tabela.SetCellGridVisibility(linhaCelula, colunaCelula, -1, False)
                     tabela.RowHeight = 2.25
-                    tabela.SetAlignment(contador23, AcCellAlignment.acTopRight)
-                    linha_tabelaAutocad = linha_tabelaAutocad + 1
-                    coluna_tabelaExcel = coluna_tabelaExcel + 1
+                    tabela.SetAlignment(linhaCelula, AcCellAlignment.acTopRight)
+                    colunaCelula = colunaCelula + 1
+                    colunaMatriz = colunaMatriz + 1
                 Next
 
                 ' The last point number is replaced with 33, the same label the last marker gets
                 ' in model space, so change both together.
-                tabela.SetCellValue(0, linha_tabelaAutocad - 1, 33)
+                tabela.SetCellValue(0, colunaCelula - 1, 33)
 
-                documentos.Regen(AcRegenType.acAllViewports)
+                oDocumento.Regen(AcRegenType.acAllViewports)
 
                 TablePoint(0) = insertPoint(0) + 40
                 TablePoint(1) = insertPoint(1) + 18.5
                 TablePoint(2) = 0
 
-                textoEstacaTabela = documentos.PaperSpace.AddMText(TablePoint, 33, "")
+                textoEstacaTabela = oDocumento.PaperSpace.AddMText(TablePoint, 33, "")
                 textoEstacaTabela.Height = 1.5
                 textoEstacaTabela.StyleName = "ARIAL"
                 ' The station text comes from the alignment of the corridor's first baseline, not
@@ -504,7 +504,7 @@ Module DataExtractorNotaDeServico
                 TablePoint(1) = yTrecho
                 TablePoint(2) = 0
 
-                textoTrecho = documentos.PaperSpace.AddMText(TablePoint, 17, Format(matrizPontoCota(linhaMatriz, 200), "#0.000"))
+                textoTrecho = oDocumento.PaperSpace.AddMText(TablePoint, 17, Format(matrizPontoCota(linhaMatriz, 200), "#0.000"))
                 textoTrecho.Height = 1.5
                 textoTrecho.StyleName = "ARIAL"
                 textoTrecho.AttachmentPoint = AcAttachmentPoint.acAttachmentPointMiddleRight
@@ -513,7 +513,7 @@ Module DataExtractorNotaDeServico
                 TablePoint(1) = yEstaca
                 TablePoint(2) = 0
 
-                textoEstaca = documentos.PaperSpace.AddMText(TablePoint, 17, Format(matrizPontoCota(linhaMatriz, 205), "#0.000"))
+                textoEstaca = oDocumento.PaperSpace.AddMText(TablePoint, 17, Format(matrizPontoCota(linhaMatriz, 205), "#0.000"))
                 textoEstaca.Height = 1.5
                 textoEstaca.StyleName = "ARIAL"
                 textoEstaca.AttachmentPoint = AcAttachmentPoint.acAttachmentPointMiddleRight
@@ -522,7 +522,7 @@ Module DataExtractorNotaDeServico
                 TablePoint(1) = yTituloProjeto
                 TablePoint(2) = 0
 
-                textoTitulo = documentos.PaperSpace.AddMText(TablePoint, 70, txtTituloProjeto)
+                textoTitulo = oDocumento.PaperSpace.AddMText(TablePoint, 70, txtTituloProjeto)
                 textoTitulo.Height = 1.5
                 textoTitulo.StyleName = "ARIAL"
                 textoTitulo.AttachmentPoint = AcAttachmentPoint.acAttachmentPointMiddleCenter
@@ -531,7 +531,7 @@ Module DataExtractorNotaDeServico
                 TablePoint(1) = yPontoEstaca
                 TablePoint(2) = 0
 
-                textoPontoEstaca = documentos.PaperSpace.AddMText(TablePoint, 47.9643, txtTrecho)
+                textoPontoEstaca = oDocumento.PaperSpace.AddMText(TablePoint, 47.9643, txtTrecho)
                 textoPontoEstaca.Height = 1.5
                 textoPontoEstaca.StyleName = "ARIAL"
                 textoPontoEstaca.AttachmentPoint = AcAttachmentPoint.acAttachmentPointMiddleCenter
@@ -540,7 +540,7 @@ Module DataExtractorNotaDeServico
                 TablePoint(1) = yScale
                 TablePoint(2) = 0
 
-                textoEscala = documentos.PaperSpace.AddMText(TablePoint, 16, scaleTexto)
+                textoEscala = oDocumento.PaperSpace.AddMText(TablePoint, 16, scaleTexto)
                 textoEscala.Height = 2
                 textoEscala.StyleName = "ARIAL"
                 textoEscala.AttachmentPoint = AcAttachmentPoint.acAttachmentPointMiddleCenter
@@ -551,8 +551,8 @@ Module DataExtractorNotaDeServico
                 TablePoint(1) = 20.5
                 TablePoint(2) = 0
 
-                tableCols = 4
-                tableRows = matrizPontoCota(linhaMatriz, 199)
+                nLinhasTabela = 4
+                nColunasTabela = matrizPontoCota(linhaMatriz, 199)
                 table_Height = 1
                 table_Width = 36
 
@@ -560,53 +560,53 @@ Module DataExtractorNotaDeServico
                 TablePoint(1) = insertPoint(1) + 33.5
                 TablePoint(2) = 0
 
-                tabelaTerreno = documentos.PaperSpace.AddTable(TablePoint, tableCols, tableRows, table_Height, table_Width)
+                tabelaTerreno = oDocumento.PaperSpace.AddTable(TablePoint, nLinhasTabela, nColunasTabela, table_Height, table_Width)
 
                 tabelaTerreno.DeleteRows(0, 1)
                 tabelaTerreno.ScaleEntity(TablePoint, 0.25)
 
                 numero_pontos = 1
-                linha_tabelaAutocad = 0
-                contador23 = 0
-                coluna_tabelaExcel = 0
+                colunaCelula = 0
+                linhaCelula = 0
+                colunaMatriz = 0
                 multTerreno = matrizPontoCota(linhaMatriz, 199) * 2
                 vistas2 = mult + 2
 
                 ' Terrain pairs start two columns after the last design pair. Example: with 5
                 ' design points (column 198 = 5), the design pairs use columns 0 to 9 and terrain
                 ' reading starts at column 12.
-                For coluna_tabelaExcel = matrizPontoCota(linhaMatriz, 198) * 2 + 2 To multTerreno + mult + 2 - 1
-                    contador23 = 0
-                    tabelaTerreno.SetCellValue(contador23, linha_tabelaAutocad, numero_pontos)
-                    tabelaTerreno.SetCellTextHeight(contador23, linha_tabelaAutocad, 1.5)
-                    tabelaTerreno.SetCellTextStyle(contador23, linha_tabelaAutocad, "ARIAL")
-                    tabelaTerreno.SetAlignment(contador23 + 1, AcCellAlignment.acTopRight)
-                    tabelaTerreno.SetCellGridVisibility(contador23, linha_tabelaAutocad, -1, False)
+                For colunaMatriz = matrizPontoCota(linhaMatriz, 198) * 2 + 2 To multTerreno + mult + 2 - 1
+                    linhaCelula = 0
+                    tabelaTerreno.SetCellValue(linhaCelula, colunaCelula, numero_pontos)
+                    tabelaTerreno.SetCellTextHeight(linhaCelula, colunaCelula, 1.5)
+                    tabelaTerreno.SetCellTextStyle(linhaCelula, colunaCelula, "ARIAL")
+                    tabelaTerreno.SetAlignment(linhaCelula + 1, AcCellAlignment.acTopRight)
+                    tabelaTerreno.SetCellGridVisibility(linhaCelula, colunaCelula, -1, False)
                     tabelaTerreno.RowHeight = 2.25
-                    contador23 = contador23 + 1
+                    linhaCelula = linhaCelula + 1
                     numero_pontos = numero_pontos + 1
 
                     'Ponto 1 do perfil do terreno
-                    tabelaTerreno.SetCellValue(contador23, linha_tabelaAutocad, Format(matrizPontoCota(linhaMatriz, coluna_tabelaExcel), "#0.000"))
-                    tabelaTerreno.SetCellTextHeight(contador23, linha_tabelaAutocad, 1.5)
-                    tabelaTerreno.SetCellTextStyle(contador23, linha_tabelaAutocad, "ARIAL")
-                    tabelaTerreno.SetAlignment(contador23, AcCellAlignment.acTopRight)
-                    tabelaTerreno.SetCellGridVisibility(contador23, linha_tabelaAutocad, -1, False)
+                    tabelaTerreno.SetCellValue(linhaCelula, colunaCelula, Format(matrizPontoCota(linhaMatriz, colunaMatriz), "#0.000"))
+                    tabelaTerreno.SetCellTextHeight(linhaCelula, colunaCelula, 1.5)
+                    tabelaTerreno.SetCellTextStyle(linhaCelula, colunaCelula, "ARIAL")
+                    tabelaTerreno.SetAlignment(linhaCelula, AcCellAlignment.acTopRight)
+                    tabelaTerreno.SetCellGridVisibility(linhaCelula, colunaCelula, -1, False)
                     tabelaTerreno.RowHeight = 2.25
-                    coluna_tabelaExcel = coluna_tabelaExcel + 1
-                    contador23 = contador23 + 1
+                    colunaMatriz = colunaMatriz + 1
+                    linhaCelula = linhaCelula + 1
 
                     'Ponto 2 do perfil do terreno
-                    tabelaTerreno.SetCellValue(contador23, linha_tabelaAutocad, Format(matrizPontoCota(linhaMatriz, coluna_tabelaExcel), "#0.000"))
-                    tabelaTerreno.SetCellTextHeight(contador23, linha_tabelaAutocad, 1.5)
-                    tabelaTerreno.SetCellTextStyle(contador23, linha_tabelaAutocad, "ARIAL")
-                    tabelaTerreno.SetCellGridVisibility(contador23, linha_tabelaAutocad, -1, False)
+                    tabelaTerreno.SetCellValue(linhaCelula, colunaCelula, Format(matrizPontoCota(linhaMatriz, colunaMatriz), "#0.000"))
+                    tabelaTerreno.SetCellTextHeight(linhaCelula, colunaCelula, 1.5)
+                    tabelaTerreno.SetCellTextStyle(linhaCelula, colunaCelula, "ARIAL")
+                    tabelaTerreno.SetCellGridVisibility(linhaCelula, colunaCelula, -1, False)
                     tabelaTerreno.RowHeight = 2.25
-                    tabelaTerreno.SetAlignment(contador23, AcCellAlignment.acTopRight)
-                    linha_tabelaAutocad = linha_tabelaAutocad + 1
+                    tabelaTerreno.SetAlignment(linhaCelula, AcCellAlignment.acTopRight)
+                    colunaCelula = colunaCelula + 1
                 Next
 
-                tabelaTerreno.SetCellValue(0, linha_tabelaAutocad - 1, 33)
+                tabelaTerreno.SetCellValue(0, colunaCelula - 1, 33)
 
                 linhaSecao = contaSampleLine
                 passo1 = False
@@ -618,10 +618,10 @@ Module DataExtractorNotaDeServico
                 raioCirculo = 0.5
 
                 'PROJETO
-                final_Contador20 = matrizPontoCota(linhaMatriz, 198) * 2
+                colunaFinal = matrizPontoCota(linhaMatriz, 198) * 2
                 numeroPonto = 1
 
-                For coluna_tabelaExcel = 0 To final_Contador20 - 1
+                For colunaMatriz = 0 To colunaFinal - 1
 
                     ' Leader lengths cycle 2, -5, 5, -2 and then repeat, so successive markers
                     ' alternate above and below their points at two heights. The flags are not
@@ -644,12 +644,12 @@ Module DataExtractorNotaDeServico
                         deslocamento = -2
                     End If
 
-                    valorPonto1 = Nothing
-                    valorPonto2 = Nothing
+                    xOrigemSecao = Nothing
+                    yOrigemSecao = Nothing
 
-                    pontoX = matrizPontoCota(linhaSecao, coluna_tabelaExcel)
-                    coluna_tabelaExcel = coluna_tabelaExcel + 1
-                    pontoY = matrizPontoCota(linhaSecao, coluna_tabelaExcel)
+                    pontoX = matrizPontoCota(linhaSecao, colunaMatriz)
+                    colunaMatriz = colunaMatriz + 1
+                    pontoY = matrizPontoCota(linhaSecao, colunaMatriz)
 
                     minimoY = oSampleLines.Item(contaSampleLine).SectionViews.Item(0).ElevationMin
                     maximoY = oSampleLines.Item(contaSampleLine).SectionViews.Item(0).ElevationMax
@@ -665,27 +665,27 @@ Module DataExtractorNotaDeServico
                     lineElevation(0) = matrizPontoCota(linhaMatriz, 192)
                     lineElevation(1) = matrizPontoCota(linhaMatriz, 193)
 
-                    valorPonto1 = matrizPontoCota(linhaMatriz, 190) + (-1 * matrizPontoCota(linhaMatriz, 204))
-                    valorPonto2 = matrizPontoCota(linhaMatriz, 191)
+                    xOrigemSecao = matrizPontoCota(linhaMatriz, 190) + (-1 * matrizPontoCota(linhaMatriz, 204))
+                    yOrigemSecao = matrizPontoCota(linhaMatriz, 191)
 
                     ' Marker x is column 190 minus column 204 plus the point offset. Marker y is
                     ' column 191 plus the point elevation measured from the view's minimum
                     ' elevation. Example: elevation 102.3 with ElevationMin 100 puts the point 2.3
                     ' units above column 191.
-                    pontoInicial(0) = valorPonto1 + pontoX
-                    pontoInicial(1) = valorPonto2 + (pontoY - minimoY)
+                    pontoInicial(0) = xOrigemSecao + pontoX
+                    pontoInicial(1) = yOrigemSecao + (pontoY - minimoY)
                     pontoInicial(2) = 0
 
-                    pontoFinal(0) = valorPonto1 + pontoX
-                    pontoFinal(1) = valorPonto2 + (pontoY - minimoY) + deslocamento
+                    pontoFinal(0) = xOrigemSecao + pontoX
+                    pontoFinal(1) = yOrigemSecao + (pontoY - minimoY) + deslocamento
                     pontoFinal(2) = 0
 
-                    linhaCota = documentos.ModelSpace.AddLine(pontoInicial, pontoFinal)
+                    linhaCota = oDocumento.ModelSpace.AddLine(pontoInicial, pontoFinal)
 
-                    oSampleLine.SectionViews.Item(0).GetBoundingBox(circleCenter, textoCota)
+                    oSampleLine.SectionViews.Item(0).GetBoundingBox(circleCenter, posicaoTexto)
 
-                    circleCenter(0) = valorPonto1 + pontoX
-                    circleCenter(1) = valorPonto2 + (pontoY - minimoY) + deslocamento
+                    circleCenter(0) = xOrigemSecao + pontoX
+                    circleCenter(1) = yOrigemSecao + (pontoY - minimoY) + deslocamento
                     circleCenter(2) = 0
 
                     ' The circle centre sits one radius (0.5) past the leader end, so the circle
@@ -698,26 +698,26 @@ Module DataExtractorNotaDeServico
                     End If
 
                     'Criar circulo no ponto
-                    circulo = documentos.ModelSpace.AddCircle(circleCenter, raioCirculo)
+                    circulo = oDocumento.ModelSpace.AddCircle(circleCenter, raioCirculo)
 
-                    textoCota(0) = valorPonto1 + pontoX
-                    textoCota(1) = valorPonto2 + (pontoY - minimoY) + deslocamento
-                    textoCota(2) = 0
+                    posicaoTexto(0) = xOrigemSecao + pontoX
+                    posicaoTexto(1) = yOrigemSecao + (pontoY - minimoY) + deslocamento
+                    posicaoTexto(2) = 0
 
-                    textoCota(0) = circleCenter(0) - 0.25
+                    posicaoTexto(0) = circleCenter(0) - 0.25
                     If deslocamento > 0 Then
-                        textoCota(1) = circleCenter(1) + 0.25
+                        posicaoTexto(1) = circleCenter(1) + 0.25
                     Else
-                        textoCota(1) = circleCenter(1) + 0.25
+                        posicaoTexto(1) = circleCenter(1) + 0.25
                     End If
 
                     ' The loop variable was already advanced to the elevation column, so this test
                     ' matches the last pair. That marker gets "33", and the others count up from
                     ' 1.
-                    If coluna_tabelaExcel = final_Contador20 - 1 Then
-                        pontoTextoCota = documentos.ModelSpace.AddMText(textoCota, 0.5, "33")
+                    If colunaMatriz = colunaFinal - 1 Then
+                        pontoTextoCota = oDocumento.ModelSpace.AddMText(posicaoTexto, 0.5, "33")
                     Else
-                        pontoTextoCota = documentos.ModelSpace.AddMText(textoCota, 0.5, numeroPonto)
+                        pontoTextoCota = oDocumento.ModelSpace.AddMText(posicaoTexto, 0.5, numeroPonto)
                         numeroPonto = numeroPonto + 1
                     End If
 
@@ -730,10 +730,10 @@ Module DataExtractorNotaDeServico
                 Next
 
                 'TERRENO
-                final_Contador20 = matrizPontoCota(linhaMatriz, 198) * 2 + 2 + matrizPontoCota(linhaMatriz, 199) * 2
+                colunaFinal = matrizPontoCota(linhaMatriz, 198) * 2 + 2 + matrizPontoCota(linhaMatriz, 199) * 2
                 numeroPonto = 1
 
-                For coluna_tabelaExcel = matrizPontoCota(linhaMatriz, 198) * 2 + 2 To final_Contador20 - 1
+                For colunaMatriz = matrizPontoCota(linhaMatriz, 198) * 2 + 2 To colunaFinal - 1
 
                     pontoInicial = Nothing
                     pontoFinal = Nothing
@@ -743,7 +743,7 @@ Module DataExtractorNotaDeServico
                     lineOffset = Nothing
                     lineElevation = Nothing
                     circleCenter = Nothing
-                    textoCota = Nothing
+                    posicaoTexto = Nothing
                     LineVert = Nothing
 
                     If Not passo1 And Not passo2 And Not passo3 And Not passo4 Then
@@ -763,12 +763,12 @@ Module DataExtractorNotaDeServico
                         deslocamento = -2
                     End If
 
-                    valorPonto1 = Nothing
-                    valorPonto2 = Nothing
+                    xOrigemSecao = Nothing
+                    yOrigemSecao = Nothing
 
-                    pontoX = matrizPontoCota(linhaSecao, coluna_tabelaExcel)
-                    coluna_tabelaExcel = coluna_tabelaExcel + 1
-                    pontoY = matrizPontoCota(linhaSecao, coluna_tabelaExcel)
+                    pontoX = matrizPontoCota(linhaSecao, colunaMatriz)
+                    colunaMatriz = colunaMatriz + 1
+                    pontoY = matrizPontoCota(linhaSecao, colunaMatriz)
 
                     minimoY = oSampleLines.Item(contaSampleLine).SectionViews.Item(0).ElevationMin
                     maximoY = oSampleLines.Item(contaSampleLine).SectionViews.Item(0).ElevationMax
@@ -781,25 +781,25 @@ Module DataExtractorNotaDeServico
                     lineElevation(0) = matrizPontoCota(linhaMatriz, 192)
                     lineElevation(1) = matrizPontoCota(linhaMatriz, 193)
 
-                    valorPonto1 = matrizPontoCota(linhaMatriz, 192) - matrizPontoCota(linhaMatriz, 203)
-                    valorPonto2 = matrizPontoCota(linhaMatriz, 191)
+                    xOrigemSecao = matrizPontoCota(linhaMatriz, 192) - matrizPontoCota(linhaMatriz, 203)
+                    yOrigemSecao = matrizPontoCota(linhaMatriz, 191)
 
                     oSampleLine.SectionViews.Item(0).GetBoundingBox(pontoInicial, pontoFinal)
 
-                    pontoInicial(0) = valorPonto1 + pontoX
-                    pontoInicial(1) = valorPonto2 + (pontoY - minimoY)
+                    pontoInicial(0) = xOrigemSecao + pontoX
+                    pontoInicial(1) = yOrigemSecao + (pontoY - minimoY)
                     pontoInicial(2) = 0
 
-                    pontoFinal(0) = valorPonto1 + pontoX
-                    pontoFinal(1) = valorPonto2 + (pontoY - minimoY) + deslocamento
+                    pontoFinal(0) = xOrigemSecao + pontoX
+                    pontoFinal(1) = yOrigemSecao + (pontoY - minimoY) + deslocamento
                     pontoFinal(2) = 0
 
-                    linhaCota = documentos.ModelSpace.AddLine(pontoInicial, pontoFinal)
+                    linhaCota = oDocumento.ModelSpace.AddLine(pontoInicial, pontoFinal)
 
-                    oSampleLine.SectionViews.Item(0).GetBoundingBox(circleCenter, textoCota)
+                    oSampleLine.SectionViews.Item(0).GetBoundingBox(circleCenter, posicaoTexto)
 
-                    circleCenter(0) = valorPonto1 + pontoX
-                    circleCenter(1) = valorPonto2 + (pontoY - minimoY) + deslocamento
+                    circleCenter(0) = xOrigemSecao + pontoX
+                    circleCenter(1) = yOrigemSecao + (pontoY - minimoY) + deslocamento
                     circleCenter(2) = 0
 
                     If deslocamento > 0 Then
@@ -809,23 +809,23 @@ Module DataExtractorNotaDeServico
                     End If
 
                     'CIRCULO
-                    circulo = documentos.ModelSpace.AddCircle(circleCenter, raioCirculo)
+                    circulo = oDocumento.ModelSpace.AddCircle(circleCenter, raioCirculo)
 
-                    textoCota(0) = valorPonto1 + pontoX
-                    textoCota(1) = valorPonto2 + (pontoY - minimoY) + deslocamento
-                    textoCota(2) = 0
+                    posicaoTexto(0) = xOrigemSecao + pontoX
+                    posicaoTexto(1) = yOrigemSecao + (pontoY - minimoY) + deslocamento
+                    posicaoTexto(2) = 0
 
-                    textoCota(0) = circleCenter(0) - 0.25
+                    posicaoTexto(0) = circleCenter(0) - 0.25
                     If deslocamento > 0 Then
-                        textoCota(1) = circleCenter(1) + 0.25
+                        posicaoTexto(1) = circleCenter(1) + 0.25
                     Else
-                        textoCota(1) = circleCenter(1) + 0.25
+                        posicaoTexto(1) = circleCenter(1) + 0.25
                     End If
 
-                    If coluna_tabelaExcel = final_Contador20 - 1 Then
-                        pontoTextoCota = documentos.ModelSpace.AddMText(textoCota, 0.5, "33")
+                    If colunaMatriz = colunaFinal - 1 Then
+                        pontoTextoCota = oDocumento.ModelSpace.AddMText(posicaoTexto, 0.5, "33")
                     Else
-                        pontoTextoCota = documentos.ModelSpace.AddMText(textoCota, 0.5, numeroPonto)
+                        pontoTextoCota = oDocumento.ModelSpace.AddMText(posicaoTexto, 0.5, numeroPonto)
                         numeroPonto = numeroPonto + 1
                     End If
 
@@ -835,7 +835,7 @@ Module DataExtractorNotaDeServico
 
                 Next
 
-                documentos.Regen(AcRegenType.acAllViewports)
+                oDocumento.Regen(AcRegenType.acAllViewports)
 
             End If
 

@@ -200,28 +200,28 @@ Public Module DataExtractorNotaDeServico
 
         Dim oAcadDocument As Object = acApp.AcadApplication.ActiveDocument
 
-        Dim oAcadApplication As Autodesk.AECC.Interop.UiLand.AeccApplication
-        oAcadApplication = DLLC3DDLLCommands.oApp.GetInterfaceObject("AeccXUiLand.AeccApplication.13.2")
+        Dim oCivilApp As Autodesk.AECC.Interop.UiLand.AeccApplication
+        oCivilApp = DLLC3DDLLCommands.oApp.GetInterfaceObject("AeccXUiLand.AeccApplication.13.2")
 
         Dim oAeccDocument As Autodesk.AECC.Interop.UiLand.AeccDocument
-        oAeccDocument = oAcadApplication.ActiveDocument
+        oAeccDocument = oCivilApp.ActiveDocument
 
         ' Shared slope-stake data is emptied at the start of each run.
         g_oSlopeStakeData.RemoveAll()
 
         Dim ptInsertBox3X, ptInsertBox3Y As Object
-        Dim zoomX, zoomY As Object
-        Dim dxf(2) As Double
+        Dim zoomMin, zoomMax As Object
+        Dim pontoInsercao(2) As Double
         Dim LayoutWidth As Double = 297
         Dim LayoutHeight As Double = 210
         Dim dxf2(2) As Double
         Dim AptView(2) As Double
-        Dim paperX, paperY As Object
+        Dim margemMin, margemMax As Object
 
         Dim scaleFactor As Double
         Dim escalaLayout As String
         Dim oPView As AcadPViewport
-        Dim layoutBottomPoint As Double
+        Dim larguraSecao As Double
         Dim aptViewport(2) As Double
 
         Dim larguraTelaLayout As Double
@@ -249,9 +249,9 @@ Public Module DataExtractorNotaDeServico
         Dim ponto07X, ponto07Y As Double
 
         Dim XINSERTBOX3, YINSERTBOX3 As Object
-        Dim totalDeparture09, stationFeature09 As Object
+        Dim xOrigemSecao, yOrigemSecao As Object
 
-        Dim xLayoutSechVoltaViewport As AcadLayout
+        Dim oLayoutFolha As AcadLayout
         Dim idx As Integer
         Dim cont As Integer = 0
 
@@ -267,14 +267,14 @@ Public Module DataExtractorNotaDeServico
 
                 oSampleLine.GetBoundingBox(XINSERTBOX3, YINSERTBOX3)
 
-                totalDeparture09 = matrizPontoCota(idx, 190)
-                stationFeature09 = matrizPontoCota(idx, 191)
+                xOrigemSecao = matrizPontoCota(idx, 190)
+                yOrigemSecao = matrizPontoCota(idx, 191)
 
                 If qtdeSectionViews = 0 Then
                     GoTo ProxSecao
                 Else
                     ' Column 194 minus column 195 selects the viewport scale below.
-                    layoutBottomPoint = matrizPontoCota(idx, 194) + (-1 * matrizPontoCota(idx, 195))
+                    larguraSecao = matrizPontoCota(idx, 194) + (-1 * matrizPontoCota(idx, 195))
 
                     Dim layoutName As String
 
@@ -286,8 +286,8 @@ Public Module DataExtractorNotaDeServico
                     For iLayout As Integer = 0 To oAcadDocument.Layouts.count() - 1
                         If oAcadDocument.Layouts(iLayout).Name = layoutName Or oAcadDocument.Layouts(iLayout).Name = txtPrefixo & "_" & layoutName Then
                             existeLayout = True
-                            xLayoutSechVoltaViewport = oAcadDocument.Layouts(iLayout)
-                            layoutName = xLayoutSechVoltaViewport.Name
+                            oLayoutFolha = oAcadDocument.Layouts(iLayout)
+                            layoutName = oLayoutFolha.Name
                             Exit For
                         End If
                     Next
@@ -295,7 +295,7 @@ Public Module DataExtractorNotaDeServico
                     If existeLayout = False Then
 
                         layoutName = txtPrefixo & "_" & layoutName
-                        xLayoutSechVoltaViewport = oAcadDocument.Layouts.Add(layoutName)
+                        oLayoutFolha = oAcadDocument.Layouts.Add(layoutName)
                     End If
 
                     '*********************
@@ -305,20 +305,20 @@ Public Module DataExtractorNotaDeServico
 
                     ' Any plot rotation of the sheet's layout other than 90 degrees is forced to 90
                     ' degrees, with a regen after each change.
-                    If xLayoutSechVoltaViewport.PlotRotation = AcPlotRotation.ac0degrees Then
-                        xLayoutSechVoltaViewport.PlotRotation = AcPlotRotation.ac90degrees
+                    If oLayoutFolha.PlotRotation = AcPlotRotation.ac0degrees Then
+                        oLayoutFolha.PlotRotation = AcPlotRotation.ac90degrees
                         oAcadDocument.Regen(AcRegenType.acActiveViewport)
                     End If
-                    If xLayoutSechVoltaViewport.PlotRotation = AcPlotRotation.ac180degrees Then
-                        xLayoutSechVoltaViewport.PlotRotation = AcPlotRotation.ac90degrees
+                    If oLayoutFolha.PlotRotation = AcPlotRotation.ac180degrees Then
+                        oLayoutFolha.PlotRotation = AcPlotRotation.ac90degrees
                         oAcadDocument.Regen(AcRegenType.acActiveViewport)
                     End If
-                    If xLayoutSechVoltaViewport.PlotRotation = AcPlotRotation.ac270degrees Then
-                        xLayoutSechVoltaViewport.PlotRotation = AcPlotRotation.ac90degrees
+                    If oLayoutFolha.PlotRotation = AcPlotRotation.ac270degrees Then
+                        oLayoutFolha.PlotRotation = AcPlotRotation.ac90degrees
                         oAcadDocument.Regen(AcRegenType.acActiveViewport)
                     End If
 
-                    xLayoutSechVoltaViewport.Document.Activate()
+                    oLayoutFolha.Document.Activate()
 
                     '<OBSERVAÇÃO>******************************************************************
                     '<Exclui Viewports do novo Layout. Isso se deve ao do acAllViewports que inclui
@@ -327,44 +327,44 @@ Public Module DataExtractorNotaDeServico
 
                     ' Margins depend on the plotter configuration, so they are read only after
                     ' ConfigName has been set above.
-                    oAcadDocument.Layouts(layoutName).GetPaperMargins(paperX, paperY)
+                    oAcadDocument.Layouts(layoutName).GetPaperMargins(margemMin, margemMax)
 
-                    Dim larguraSemMargem As Double = paperY(1)
-                    Dim larguraPapel As Double = paperY(1)
-                    Dim alturaSemMargem As Double = paperX(0)
-                    Dim alturaPapel As Double = paperY(0)
+                    Dim larguraSemMargem As Double = margemMax(1)
+                    Dim larguraPapel As Double = margemMax(1)
+                    Dim alturaSemMargem As Double = margemMin(0)
+                    Dim alturaPapel As Double = margemMax(0)
 
 
                     Dim rotation As Double
-                    Dim scaleFactory As Double
+                    Dim escalaBloco As Double
 
 
                     '1) Set coord da base do layout em relação ao (0,0) do espaço modelo
-                    dxf(0) = ((LayoutWidth - 280) / 2) - larguraSemMargem
-                    dxf(1) = ((LayoutHeight - 201) / 2) - alturaSemMargem
-                    dxf(2) = 0
+                    pontoInsercao(0) = ((LayoutWidth - 280) / 2) - larguraSemMargem
+                    pontoInsercao(1) = ((LayoutHeight - 201) / 2) - alturaSemMargem
+                    pontoInsercao(2) = 0
                     rotation = 0
-                    scaleFactory = 1
+                    escalaBloco = 1
 
                     ' The block goes into whichever space is active; excluiViewports last sets
                     ' paper space active.
                     If oAcadDocument.ActiveSpace = AcActiveSpace.acModelSpace Then
                         oAcadDocument.ModelSpace.InsertBlock(
-                                                        dxf,
+                                                        pontoInsercao,
                                                         nomeTemplate,
-                                                        scaleFactory,
-                                                        scaleFactory,
-                                                        scaleFactory,
+                                                        escalaBloco,
+                                                        escalaBloco,
+                                                        escalaBloco,
                                                         rotation
                                                        )
 
                     Else
                         oAcadDocument.PaperSpace.InsertBlock(
-                                                        dxf,
+                                                        pontoInsercao,
                                                         nomeTemplate,
-                                                        scaleFactory,
-                                                        scaleFactory,
-                                                        scaleFactory,
+                                                        escalaBloco,
+                                                        escalaBloco,
+                                                        escalaBloco,
                                                         rotation
                                                         )
 
@@ -373,23 +373,23 @@ Public Module DataExtractorNotaDeServico
                     oAcadDocument.Regen(AcRegenType.acActiveViewport)
 
                     'PONTOS PLAN04 ***********************************************************************
-                    ponto01X = dxf(0) + 5
-                    ponto01Y = dxf(1) + 48
+                    ponto01X = pontoInsercao(0) + 5
+                    ponto01Y = pontoInsercao(1) + 48
                     'PONTOS PLAN05 ***********************************************************************
-                    ponto02X = dxf(0) + 55.2937
-                    ponto02Y = dxf(1) + 11.8162
+                    ponto02X = pontoInsercao(0) + 55.2937
+                    ponto02Y = pontoInsercao(1) + 11.8162
                     'PONTOS PLAN06 ***********************************************************************
-                    ponto03X = dxf(0) + 55.2937
-                    ponto03Y = dxf(1) + 8.5
+                    ponto03X = pontoInsercao(0) + 55.2937
+                    ponto03Y = pontoInsercao(1) + 8.5
                     'PONTOS PLAN07 *********************************************************************** 
-                    ponto04X = dxf(0) + 141
-                    ponto04Y = dxf(1) + 10
+                    ponto04X = pontoInsercao(0) + 141
+                    ponto04Y = pontoInsercao(1) + 10
                     'PONTOS PLAN08 ***********************************************************************
-                    ponto05X = dxf(0) + 211
-                    ponto05Y = dxf(1) + 10
+                    ponto05X = pontoInsercao(0) + 211
+                    ponto05Y = pontoInsercao(1) + 10
                     'PONTOS PLAN09 ***********************************************************************
-                    ponto07X = dxf(0) + 259
-                    ponto07Y = dxf(1) + 9.5
+                    ponto07X = pontoInsercao(0) + 259
+                    ponto07Y = pontoInsercao(1) + 9.5
 
                     Dim scale(2) As Double
 
@@ -423,21 +423,21 @@ Public Module DataExtractorNotaDeServico
                     oPView.Document.Activate()
 
                     '' Compute Scale
-                    If layoutBottomPoint <= 50 Then
+                    If larguraSecao <= 50 Then
                         scaleFactor = 5
                         escalaLayout = "1:200"
-                    ElseIf layoutBottomPoint > 50 And layoutBottomPoint <= 120 Then
+                    ElseIf larguraSecao > 50 And larguraSecao <= 120 Then
                         scaleFactor = 2
                         escalaLayout = "1:500"
-                    ElseIf layoutBottomPoint > 120 And layoutBottomPoint <= 180 Then
+                    ElseIf larguraSecao > 120 And larguraSecao <= 180 Then
                         scaleFactor = 1.3333333333333333
                         escalaLayout = "1:750"
-                    ElseIf layoutBottomPoint > 180 Then
+                    ElseIf larguraSecao > 180 Then
                         scaleFactor = 1
                         escalaLayout = "1:1000"
                     End If
 
-                    xLayoutSechVoltaViewport.Document.Activate()
+                    oLayoutFolha.Document.Activate()
                     oAcadDocument.MSpace = True
                     oAcadDocument.ActivePViewport.CustomScale = scaleFactor
 
@@ -458,15 +458,15 @@ Public Module DataExtractorNotaDeServico
                     ' from matrizPontoCota: the first is (col190 + col203 + col195, col191 +
                     ' col196 - col202) and the second is (col192 - col203 + col194, col193 -
                     ' col201 + col197).
-                    oSectionView3.GetBoundingBox(zoomX, zoomY)
+                    oSectionView3.GetBoundingBox(zoomMin, zoomMax)
 
-                    zoomX(0) = matrizPontoCota(idx, 190) + matrizPontoCota(idx, 203) + matrizPontoCota(idx, 195)
-                    zoomX(1) = matrizPontoCota(idx, 191) + (matrizPontoCota(idx, 196) - matrizPontoCota(idx, 202))
+                    zoomMin(0) = matrizPontoCota(idx, 190) + matrizPontoCota(idx, 203) + matrizPontoCota(idx, 195)
+                    zoomMin(1) = matrizPontoCota(idx, 191) + (matrizPontoCota(idx, 196) - matrizPontoCota(idx, 202))
 
-                    zoomY(0) = matrizPontoCota(idx, 192) - matrizPontoCota(idx, 203) + matrizPontoCota(idx, 194)
-                    zoomY(1) = matrizPontoCota(idx, 193) - (matrizPontoCota(idx, 201) - matrizPontoCota(idx, 197))
+                    zoomMax(0) = matrizPontoCota(idx, 192) - matrizPontoCota(idx, 203) + matrizPontoCota(idx, 194)
+                    zoomMax(1) = matrizPontoCota(idx, 193) - (matrizPontoCota(idx, 201) - matrizPontoCota(idx, 197))
 
-                    oAcadApplication.ZoomWindow(zoomX, zoomY)
+                    oCivilApp.ZoomWindow(zoomMin, zoomMax)
 
                     ' ZoomWindow changes the viewport magnification, so the custom scale is set
                     ' again after it. The display is then locked so the scale stays fixed while
@@ -482,23 +482,23 @@ Public Module DataExtractorNotaDeServico
                     '##### AddTable
                     Dim nRows As Long
                     Dim nColumns As Long
-                    Dim dRadius As Double
-                    Dim dHeight As Double
+                    Dim dRowHeight As Double
+                    Dim dColWidth As Double
 
                     nRows = 4
                     ' Column 198 holds the number of points in the first group and sets this
                     ' table's column count; column 199 does the same for the second table.
                     nColumns = matrizPontoCota(idx, 198)
-                    dRadius = 1
-                    dHeight = 36
-                    aptTable(0) = dxf(0) + 42.5
-                    aptTable(1) = dxf(1) + 44.5
+                    dRowHeight = 1
+                    dColWidth = 36
+                    aptTable(0) = pontoInsercao(0) + 42.5
+                    aptTable(1) = pontoInsercao(1) + 44.5
                     aptTable(2) = 0
 
                     ' The first row is deleted and the table is scaled by 0.25 about its insertion
                     ' point, so the 36-wide columns become 9 wide. RowHeight is then set to 2.25
                     ' on every pass.
-                    Dim otable01 As AcadTable = oAcadDocument.PaperSpace.AddTable(aptTable, nRows, nColumns, dRadius, dHeight)
+                    Dim otable01 As AcadTable = oAcadDocument.PaperSpace.AddTable(aptTable, nRows, nColumns, dRowHeight, dColWidth)
                     otable01.DeleteRows(0, 1)
 
                     otable01.ScaleEntity(aptTable, 0.25)
@@ -510,17 +510,17 @@ Public Module DataExtractorNotaDeServico
                     Dim coluna, linha As Integer
                     linha = 0
                     coluna = 0
-                    Dim cont2 As Integer
-                    cont2 = 0
+                    Dim colunaMatriz As Integer
+                    colunaMatriz = 0
 
                     '######### VERIFICA QTDE
                     maxnColumns = matrizPontoCota(idx, 198) * 2
-                    cont2 = maxnColumns - 1
+                    colunaMatriz = maxnColumns - 1
 
-                    ' cont2 advances by two per pass (the For step plus the increment at the end)
-                    ' and reads the pair (cont2, cont2+1). With 3 in column 198, maxnColumns is 6
+                    ' colunaMatriz advances by two per pass (the For step plus the increment at the end)
+                    ' and reads the pair (colunaMatriz, colunaMatriz+1). With 3 in column 198, maxnColumns is 6
                     ' and the passes read (0,1), (2,3) and (4,5) into table columns 0 to 2.
-                    For cont2 = 0 To maxnColumns - 1
+                    For colunaMatriz = 0 To maxnColumns - 1
                         coluna = 0
                         ' SetCellValue takes the row first, so coluna picks the row and linha the
                         ' column. Each offset/elevation pair fills one table column: the point
@@ -536,7 +536,7 @@ Public Module DataExtractorNotaDeServico
                         stationNum = stationNum + 1
                         ' Offsets of this first group are printed with their sign flipped; the
                         ' second table prints its offsets as stored.
-                        otable01.SetCellValue(coluna, linha, Format(-1 * matrizPontoCota(idx, cont2), "#0.000"))
+                        otable01.SetCellValue(coluna, linha, Format(-1 * matrizPontoCota(idx, colunaMatriz), "#0.000"))
                         otable01.SetCellTextHeight(coluna, linha, 1.5)
                         otable01.SetCellTextStyle(coluna, linha, "ARIAL")
                         otable01.SetAlignment(coluna, AcCellAlignment.acTopRight)
@@ -544,7 +544,7 @@ Public Module DataExtractorNotaDeServico
                         otable01.RowHeight = 2.25
 
                         coluna = coluna + 1
-                        otable01.SetCellValue(coluna, linha, Format(matrizPontoCota(idx, cont2 + 1), "#0.000"))
+                        otable01.SetCellValue(coluna, linha, Format(matrizPontoCota(idx, colunaMatriz + 1), "#0.000"))
                         otable01.SetCellTextHeight(coluna, linha, 1.5)
                         otable01.SetCellTextStyle(coluna, linha, "ARIAL")
                         otable01.SetCellGridVisibility(coluna, linha, -1, False)
@@ -553,7 +553,7 @@ Public Module DataExtractorNotaDeServico
                         otable01.SetAlignment(coluna, AcCellAlignment.acTopRight)
 
                         linha = linha + 1
-                        cont2 = cont2 + 1
+                        colunaMatriz = colunaMatriz + 1
 
                     Next
                     ' Replaces the point number in the last column with 33, so the table matches
@@ -564,8 +564,8 @@ Public Module DataExtractorNotaDeServico
 
                     '######## INSERE TEXTOS
 
-                    aptTable(0) = dxf(0) + (42.5 - 2.5)
-                    aptTable(1) = dxf(1) + 18.5
+                    aptTable(0) = pontoInsercao(0) + (42.5 - 2.5)
+                    aptTable(1) = pontoInsercao(1) + 18.5
                     aptTable(2) = 0
                     Dim oTexto01 As AcadMText
 
@@ -640,13 +640,13 @@ Public Module DataExtractorNotaDeServico
                     '##### AddTable
                     nRows = 4
                     nColumns = matrizPontoCota(idx, 199)
-                    dRadius = 1
-                    dHeight = 36
-                    aptTable(0) = dxf(0) + 42.5
-                    aptTable(1) = dxf(1) + 33.5
+                    dRowHeight = 1
+                    dColWidth = 36
+                    aptTable(0) = pontoInsercao(0) + 42.5
+                    aptTable(1) = pontoInsercao(1) + 33.5
                     aptTable(2) = 0
 
-                    Dim otable02 As AcadTable = oAcadDocument.PaperSpace.AddTable(aptTable, nRows, nColumns, dRadius, dHeight)
+                    Dim otable02 As AcadTable = oAcadDocument.PaperSpace.AddTable(aptTable, nRows, nColumns, dRowHeight, dColWidth)
                     otable02.DeleteRows(0, 1)
 
                     otable02.ScaleEntity(aptTable, 0.25)
@@ -654,15 +654,15 @@ Public Module DataExtractorNotaDeServico
                     stationNum = 1
                     linha = 0
                     coluna = 0
-                    cont2 = 0
+                    colunaMatriz = 0
 
                     maxnColumns2 = matrizPontoCota(idx, 199) * 2
                     count = maxnColumns + 2
 
                     ' The second group starts two slots after the first. With 3 in column 198 its
-                    ' pairs begin at index 8, and indices 6 and 7 are not read. cont2 again
+                    ' pairs begin at index 8, and indices 6 and 7 are not read. colunaMatriz again
                     ' advances by two per pass.
-                    For cont2 = (matrizPontoCota(idx, 198) * 2) + 2 To maxnColumns2 + maxnColumns + 2 - 1
+                    For colunaMatriz = (matrizPontoCota(idx, 198) * 2) + 2 To maxnColumns2 + maxnColumns + 2 - 1
 
                         coluna = 0
                         otable02.SetCellValue(coluna, linha, stationNum)
@@ -674,16 +674,16 @@ Public Module DataExtractorNotaDeServico
 
                         coluna = coluna + 1
                         stationNum = stationNum + 1
-                        otable02.SetCellValue(coluna, linha, Format(matrizPontoCota(idx, cont2), "#0.000"))
+                        otable02.SetCellValue(coluna, linha, Format(matrizPontoCota(idx, colunaMatriz), "#0.000"))
                         otable02.SetCellTextHeight(coluna, linha, 1.5)
                         otable02.SetCellTextStyle(coluna, linha, "ARIAL")
                         otable02.SetAlignment(coluna, AcCellAlignment.acTopRight)
                         otable02.SetCellGridVisibility(coluna, linha, -1, False)
                         otable02.RowHeight = 2.25
 
-                        cont2 = cont2 + 1
+                        colunaMatriz = colunaMatriz + 1
                         coluna = coluna + 1
-                        otable02.SetCellValue(coluna, linha, Format(matrizPontoCota(idx, cont2), "#0.000"))
+                        otable02.SetCellValue(coluna, linha, Format(matrizPontoCota(idx, colunaMatriz), "#0.000"))
                         otable02.SetCellTextHeight(coluna, linha, 1.5)
                         otable02.SetCellTextStyle(coluna, linha, "ARIAL")
                         otable02.SetCellGridVisibility(coluna, linha, -1, False)
@@ -698,18 +698,18 @@ Public Module DataExtractorNotaDeServico
 
                     '######## Insere linhas de Leader
                     Dim idxsl As Integer = cont
-                    Dim idySampleLinesSLL, idxMatriz As Integer
-                    Dim colLeaderEsq, colLeaderDir As Object
+                    Dim colunaFinal, numeroLeader As Integer
+                    Dim offsetPonto, cotaPonto As Object
                     Dim leaderIniDer, leaderIniLeft, leaderFimDer, leaderFimLeft As Boolean
-                    Dim xRatio As Integer
-                    Dim ratioInit As Double
-                    Dim maxcol, minLeaderEsq As Double
+                    Dim comprimentoLeader As Integer
+                    Dim raioLeader As Double
+                    Dim elevacaoMaxima, elevacaoMinima As Double
                     Dim pontoLeaderIni, pontoLeaderFim As Object
                     Dim boxMin, boxMax As Object
-                    Dim paperX2, paperY2 As Object
+                    Dim centroCirculo, posicaoTexto As Object
                     Dim lineLeader As AcadLine
-                    Dim circleLEader As AcadCircle
-                    Dim Text1 As AcadMText
+                    Dim oCirculoLeader As AcadCircle
+                    Dim oTextoLeader As AcadMText
 
                     leaderIniDer = False
                     leaderIniLeft = False
@@ -717,13 +717,13 @@ Public Module DataExtractorNotaDeServico
                     leaderFimLeft = False
 
 
-                    xRatio = 5
-                    ratioInit = 0.5
+                    comprimentoLeader = 5
+                    raioLeader = 0.5
 
-                    idySampleLinesSLL = (matrizPontoCota(idx, 198) * 2)
-                    idxMatriz = 1
+                    colunaFinal = (matrizPontoCota(idx, 198) * 2)
+                    numeroLeader = 1
 
-                    For cont2 = 0 To (idySampleLinesSLL) - 1
+                    For colunaMatriz = 0 To (colunaFinal) - 1
 
                         ' Four-state cycle that gives leader lengths 2, -5, 5 and -2, then
                         ' repeats, so consecutive marks alternate above and below their points at
@@ -731,29 +731,29 @@ Public Module DataExtractorNotaDeServico
                         ' occur.
                         If Not leaderIniDer And Not leaderIniLeft And Not leaderFimDer And Not leaderFimLeft Then
                             leaderIniDer = True
-                            xRatio = 2
+                            comprimentoLeader = 2
                         ElseIf leaderIniDer And Not leaderIniLeft And Not leaderFimDer And Not leaderFimLeft Then
                             leaderFimLeft = True
-                            xRatio = -5
+                            comprimentoLeader = -5
                         ElseIf leaderIniDer And Not leaderIniLeft And Not leaderFimDer And leaderFimLeft Then
                             leaderIniLeft = True
-                            xRatio = 5
+                            comprimentoLeader = 5
                         ElseIf leaderIniDer And leaderIniLeft And Not leaderFimDer And leaderFimLeft Then
                             leaderIniDer = False
                             leaderIniLeft = False
                             leaderFimLeft = False
                             leaderFimDer = False
 
-                            xRatio = -2
+                            comprimentoLeader = -2
                         End If
-                        totalDeparture09 = Nothing
-                        stationFeature09 = Nothing
-                        colLeaderEsq = matrizPontoCota(idxsl, cont2)
-                        cont2 = cont2 + 1
-                        colLeaderDir = matrizPontoCota(idxsl, cont2)
+                        xOrigemSecao = Nothing
+                        yOrigemSecao = Nothing
+                        offsetPonto = matrizPontoCota(idxsl, colunaMatriz)
+                        colunaMatriz = colunaMatriz + 1
+                        cotaPonto = matrizPontoCota(idxsl, colunaMatriz)
 
-                        minLeaderEsq = oSampleLines.Item(cont).SectionViews.Item(0).ElevationMin
-                        maxcol = oSampleLines.Item(cont).SectionViews.Item(0).ElevationMax
+                        elevacaoMinima = oSampleLines.Item(cont).SectionViews.Item(0).ElevationMin
+                        elevacaoMaxima = oSampleLines.Item(cont).SectionViews.Item(0).ElevationMax
 
                         oSampleLine.SectionViews.Item(0).GetBoundingBox(boxMin, boxMax)
                         ' This call only supplies the two point arrays; every element used
@@ -767,108 +767,108 @@ Public Module DataExtractorNotaDeServico
 
                         ' Left-group marks take their x base from column 190 minus column 204; the
                         ' right-group loop uses column 192 minus column 203 instead.
-                        totalDeparture09 = matrizPontoCota(idx, 190) + (-1 * matrizPontoCota(idx, 204))
-                        stationFeature09 = matrizPontoCota(idx, 191)
+                        xOrigemSecao = matrizPontoCota(idx, 190) + (-1 * matrizPontoCota(idx, 204))
+                        yOrigemSecao = matrizPontoCota(idx, 191)
 
-                        pontoLeaderIni(0) = totalDeparture09 + colLeaderEsq
+                        pontoLeaderIni(0) = xOrigemSecao + offsetPonto
                         ' The elevation is placed relative to the section view's minimum elevation
                         ' and added to the y in column 191. With column 191 at 500, ElevationMin
                         ' at 100 and an elevation of 103.2, the leader starts at 503.2 and, with
-                        ' xRatio 2, ends at 505.2.
-                        pontoLeaderIni(1) = stationFeature09 + (colLeaderDir - minLeaderEsq)
+                        ' comprimentoLeader 2, ends at 505.2.
+                        pontoLeaderIni(1) = yOrigemSecao + (cotaPonto - elevacaoMinima)
                         pontoLeaderIni(2) = 0
 
-                        pontoLeaderFim(0) = totalDeparture09 + colLeaderEsq
-                        pontoLeaderFim(1) = stationFeature09 + (colLeaderDir - minLeaderEsq) + xRatio
+                        pontoLeaderFim(0) = xOrigemSecao + offsetPonto
+                        pontoLeaderFim(1) = yOrigemSecao + (cotaPonto - elevacaoMinima) + comprimentoLeader
                         pontoLeaderFim(2) = 0
 
                         lineLeader = oAcadDocument.ModelSpace.AddLine(pontoLeaderIni, pontoLeaderFim)
 
-                        oSampleLine.SectionViews.Item(0).GetBoundingBox(paperX2, paperY2)
+                        oSampleLine.SectionViews.Item(0).GetBoundingBox(centroCirculo, posicaoTexto)
 
-                        paperX2(0) = totalDeparture09 + colLeaderEsq
-                        paperX2(1) = stationFeature09 + (colLeaderDir - minLeaderEsq) + xRatio
-                        paperX2(2) = 0
-                        ' The circle of radius ratioInit (0.5) is centred 0.5 past the leader end
+                        centroCirculo(0) = xOrigemSecao + offsetPonto
+                        centroCirculo(1) = yOrigemSecao + (cotaPonto - elevacaoMinima) + comprimentoLeader
+                        centroCirculo(2) = 0
+                        ' The circle of radius raioLeader (0.5) is centred 0.5 past the leader end
                         ' in the leader's direction, so it touches the line end. An end at 505.2
                         ' puts the centre at 505.7.
-                        If xRatio > 0 Then
-                            paperX2(1) = pontoLeaderFim(1) + 0.5
+                        If comprimentoLeader > 0 Then
+                            centroCirculo(1) = pontoLeaderFim(1) + 0.5
                         Else
-                            paperX2(1) = pontoLeaderFim(1) - 0.5
+                            centroCirculo(1) = pontoLeaderFim(1) - 0.5
                         End If
 
-                        circleLEader = oAcadDocument.ModelSpace.AddCircle(paperX2, ratioInit)
+                        oCirculoLeader = oAcadDocument.ModelSpace.AddCircle(centroCirculo, raioLeader)
 
-                        paperY2(0) = totalDeparture09 + colLeaderEsq
-                        paperY2(1) = stationFeature09 + (colLeaderDir - minLeaderEsq) + xRatio
-                        paperY2(2) = 0
+                        posicaoTexto(0) = xOrigemSecao + offsetPonto
+                        posicaoTexto(1) = yOrigemSecao + (cotaPonto - elevacaoMinima) + comprimentoLeader
+                        posicaoTexto(2) = 0
 
                         ' The number sits 0.25 left of and 0.25 above the circle centre on both
                         ' branches.
-                        paperY2(0) = paperX2(0) - 0.25
-                        If xRatio > 0 Then
-                            paperY2(1) = paperX2(1) + 0.25
+                        posicaoTexto(0) = centroCirculo(0) - 0.25
+                        If comprimentoLeader > 0 Then
+                            posicaoTexto(1) = centroCirculo(1) + 0.25
                         Else
-                            paperY2(1) = paperX2(1) + 0.25
+                            posicaoTexto(1) = centroCirculo(1) + 0.25
                         End If
 
-                        ' After the in-loop increment, cont2 is the elevation index of the pair,
-                        ' so idySampleLinesSLL - 1 is reached only on the final pair, which is
+                        ' After the in-loop increment, colunaMatriz is the elevation index of the pair,
+                        ' so colunaFinal - 1 is reached only on the final pair, which is
                         ' labelled 33. The other pairs are numbered 1, 2, 3 in order.
-                        If cont2 = (idySampleLinesSLL) - 1 Then
-                            Text1 = oAcadDocument.ModelSpace.AddMText(paperY2, 0.5, "33")
+                        If colunaMatriz = (colunaFinal) - 1 Then
+                            oTextoLeader = oAcadDocument.ModelSpace.AddMText(posicaoTexto, 0.5, "33")
                         Else
-                            Text1 = oAcadDocument.ModelSpace.AddMText(paperY2, 0.5, idxMatriz)
-                            idxMatriz = idxMatriz + 1
+                            oTextoLeader = oAcadDocument.ModelSpace.AddMText(posicaoTexto, 0.5, numeroLeader)
+                            numeroLeader = numeroLeader + 1
                         End If
 
-                        Text1.Height = 0.5
-                        Text1.StyleName = "ARIAL"
-                        Text1.AttachmentPoint = AcAttachmentPoint.acAttachmentPointMiddleCenter
+                        oTextoLeader.Height = 0.5
+                        oTextoLeader.StyleName = "ARIAL"
+                        oTextoLeader.AttachmentPoint = AcAttachmentPoint.acAttachmentPointMiddleCenter
                     Next
 
-                    idySampleLinesSLL = (matrizPontoCota(idx, 198) * 2) + 2 + (matrizPontoCota(idx, 199) * 2)
+                    colunaFinal = (matrizPontoCota(idx, 198) * 2) + 2 + (matrizPontoCota(idx, 199) * 2)
 
-                    idxMatriz = 1
-                    For cont2 = ((matrizPontoCota(idx, 198) * 2) + 2) To (idySampleLinesSLL) - 1
+                    numeroLeader = 1
+                    For colunaMatriz = ((matrizPontoCota(idx, 198) * 2) + 2) To (colunaFinal) - 1
                         pontoLeaderIni = Nothing
                         pontoLeaderFim = Nothing
-                        colLeaderEsq = Nothing
-                        colLeaderDir = Nothing
+                        offsetPonto = Nothing
+                        cotaPonto = Nothing
                         boxMin = Nothing
                         boxMax = Nothing
-                        paperX2 = Nothing
-                        paperY2 = Nothing
+                        centroCirculo = Nothing
+                        posicaoTexto = Nothing
 
                         ' The flags are not reset between the two leader loops, so the right-hand
                         ' marks continue the cycle from wherever the left-hand marks stopped.
                         If Not leaderIniDer And Not leaderIniLeft And Not leaderFimDer And Not leaderFimLeft Then
                             leaderIniDer = True
-                            xRatio = 2
+                            comprimentoLeader = 2
                         ElseIf leaderIniDer And Not leaderIniLeft And Not leaderFimDer And Not leaderFimLeft Then
                             leaderFimLeft = True
-                            xRatio = -5
+                            comprimentoLeader = -5
                         ElseIf leaderIniDer And Not leaderIniLeft And Not leaderFimDer And leaderFimLeft Then
                             leaderIniLeft = True
-                            xRatio = 5
+                            comprimentoLeader = 5
                         ElseIf leaderIniDer And leaderIniLeft And Not leaderFimDer And leaderFimLeft Then
                             leaderIniDer = False
                             leaderIniLeft = False
                             leaderFimLeft = False
                             leaderFimDer = False
 
-                            xRatio = -2
+                            comprimentoLeader = -2
                         End If
 
-                        totalDeparture09 = Nothing
-                        stationFeature09 = Nothing
-                        colLeaderEsq = matrizPontoCota(idxsl, cont2)
-                        cont2 = cont2 + 1
-                        colLeaderDir = matrizPontoCota(idxsl, cont2)
+                        xOrigemSecao = Nothing
+                        yOrigemSecao = Nothing
+                        offsetPonto = matrizPontoCota(idxsl, colunaMatriz)
+                        colunaMatriz = colunaMatriz + 1
+                        cotaPonto = matrizPontoCota(idxsl, colunaMatriz)
 
-                        minLeaderEsq = oSampleLines.Item(cont).SectionViews.Item(0).ElevationMin
-                        maxcol = oSampleLines.Item(cont).SectionViews.Item(0).ElevationMax
+                        elevacaoMinima = oSampleLines.Item(cont).SectionViews.Item(0).ElevationMin
+                        elevacaoMaxima = oSampleLines.Item(cont).SectionViews.Item(0).ElevationMax
 
                         oSampleLine.SectionViews.Item(0).GetBoundingBox(boxMin, boxMax)
 
@@ -877,54 +877,54 @@ Public Module DataExtractorNotaDeServico
                         boxMax(0) = matrizPontoCota(idx, 192)
                         boxMax(1) = matrizPontoCota(idx, 193)
 
-                        totalDeparture09 = (matrizPontoCota(idx, 192) - matrizPontoCota(idx, 203))
-                        stationFeature09 = (matrizPontoCota(idx, 191))
+                        xOrigemSecao = (matrizPontoCota(idx, 192) - matrizPontoCota(idx, 203))
+                        yOrigemSecao = (matrizPontoCota(idx, 191))
 
                         oSampleLine.SectionViews.Item(0).GetBoundingBox(pontoLeaderIni, pontoLeaderFim)
 
-                        pontoLeaderIni(0) = totalDeparture09 + colLeaderEsq
-                        pontoLeaderIni(1) = stationFeature09 + (colLeaderDir - minLeaderEsq)
+                        pontoLeaderIni(0) = xOrigemSecao + offsetPonto
+                        pontoLeaderIni(1) = yOrigemSecao + (cotaPonto - elevacaoMinima)
                         pontoLeaderIni(2) = 0
 
-                        pontoLeaderFim(0) = totalDeparture09 + colLeaderEsq
-                        pontoLeaderFim(1) = stationFeature09 + (colLeaderDir - minLeaderEsq) + xRatio
+                        pontoLeaderFim(0) = xOrigemSecao + offsetPonto
+                        pontoLeaderFim(1) = yOrigemSecao + (cotaPonto - elevacaoMinima) + comprimentoLeader
                         pontoLeaderFim(2) = 0
 
                         lineLeader = oAcadDocument.ModelSpace.AddLine(pontoLeaderIni, pontoLeaderFim)
 
-                        oSampleLine.SectionViews.Item(0).GetBoundingBox(paperX2, paperY2)
+                        oSampleLine.SectionViews.Item(0).GetBoundingBox(centroCirculo, posicaoTexto)
 
-                        paperX2(0) = totalDeparture09 + colLeaderEsq
-                        paperX2(1) = stationFeature09 + (colLeaderDir - minLeaderEsq) + xRatio
-                        paperX2(2) = 0
-                        If xRatio > 0 Then
-                            paperX2(1) = pontoLeaderFim(1) + 0.5
+                        centroCirculo(0) = xOrigemSecao + offsetPonto
+                        centroCirculo(1) = yOrigemSecao + (cotaPonto - elevacaoMinima) + comprimentoLeader
+                        centroCirculo(2) = 0
+                        If comprimentoLeader > 0 Then
+                            centroCirculo(1) = pontoLeaderFim(1) + 0.5
                         Else
-                            paperX2(1) = pontoLeaderFim(1) - 0.5
+                            centroCirculo(1) = pontoLeaderFim(1) - 0.5
                         End If
 
-                        circleLEader = oAcadDocument.ModelSpace.AddCircle(paperX2, ratioInit)
+                        oCirculoLeader = oAcadDocument.ModelSpace.AddCircle(centroCirculo, raioLeader)
 
-                        paperY2(0) = totalDeparture09 + colLeaderEsq
-                        paperY2(1) = stationFeature09 + (colLeaderDir - minLeaderEsq) + xRatio
-                        paperY2(2) = 0
+                        posicaoTexto(0) = xOrigemSecao + offsetPonto
+                        posicaoTexto(1) = yOrigemSecao + (cotaPonto - elevacaoMinima) + comprimentoLeader
+                        posicaoTexto(2) = 0
 
-                        paperY2(0) = paperX2(0) - 0.25
-                        If xRatio > 0 Then
-                            paperY2(1) = paperX2(1) + 0.25
+                        posicaoTexto(0) = centroCirculo(0) - 0.25
+                        If comprimentoLeader > 0 Then
+                            posicaoTexto(1) = centroCirculo(1) + 0.25
                         Else
-                            paperY2(1) = paperX2(1) + 0.25
+                            posicaoTexto(1) = centroCirculo(1) + 0.25
                         End If
 
-                        If cont2 = (idySampleLinesSLL) - 1 Then
-                            Text1 = oAcadDocument.ModelSpace.AddMText(paperY2, 0.5, "33")
+                        If colunaMatriz = (colunaFinal) - 1 Then
+                            oTextoLeader = oAcadDocument.ModelSpace.AddMText(posicaoTexto, 0.5, "33")
                         Else
-                            Text1 = oAcadDocument.ModelSpace.AddMText(paperY2, 0.5, idxMatriz)
-                            idxMatriz = idxMatriz + 1
+                            oTextoLeader = oAcadDocument.ModelSpace.AddMText(posicaoTexto, 0.5, numeroLeader)
+                            numeroLeader = numeroLeader + 1
                         End If
-                        Text1.Height = 0.5
-                        Text1.StyleName = "ARIAL"
-                        Text1.AttachmentPoint = AcAttachmentPoint.acAttachmentPointMiddleCenter
+                        oTextoLeader.Height = 0.5
+                        oTextoLeader.StyleName = "ARIAL"
+                        oTextoLeader.AttachmentPoint = AcAttachmentPoint.acAttachmentPointMiddleCenter
                     Next
 
                     oAcadDocument.Regen(AcRegenType.acActiveViewport)
@@ -979,20 +979,20 @@ ProxSecao:
     ''' </summary>
     Private Function GetEndColumInfo(ByVal last2Off As Double, ByVal last2Elev As Double, ByVal lastOff As Double, ByVal lastElev As Double)
         Dim slopeData(2)
-        Dim trans As Double
+        Dim desnivel As Double
 
-        trans = lastElev - last2Elev
+        desnivel = lastElev - last2Elev
         ' A drop gives F, and a rise or no change gives C: 100.00 to 98.40 yields "F1.60".
-        If trans < 0 Then
-            slopeData(0) = "F" + Format(Math.Abs(trans), "0.00")
+        If desnivel < 0 Then
+            slopeData(0) = "F" + Format(Math.Abs(desnivel), "0.00")
         Else
-            slopeData(0) = "C" + Format(trans, "0.00")
+            slopeData(0) = "C" + Format(desnivel, "0.00")
         End If
 
         ' The distance is the absolute offset difference, so offsets 12.0 and 15.5 give "@3.50".
         slopeData(1) = "@" + Format(Math.Abs(lastOff - last2Off), "0.00")
         ' The points are passed in reverse order, so the slope's rise is last2Elev minus lastElev,
-        ' the opposite sign of trans.
+        ' the opposite sign of desnivel.
         slopeData(2) = GetSlopeData(last2Off, lastOff, last2Elev, lastElev)
 
         GetEndColumInfo = slopeData
