@@ -149,13 +149,7 @@ Public Class frmNotaDeServico
 
     Private Sub HelpButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles HelpButton.Click
         Try
-            Dim Lngvalue As Long
-            Dim S As String
-
-            Lngvalue = 0
-            S = getReportsHelpFile()
-
-            ReportsHH_hWnd = ReportsHtmlHelp(Lngvalue, S, &HF, &H16A0)
+            ReportsHH_hWnd = ReportsHtmlHelp(0, getReportsHelpFile(), HH_HELP_CONTEXT, IDH_AECC_REPORTS_CREATE_PVI_STATION_AND_CURVE_REPORT)
 
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(ex.Message)
