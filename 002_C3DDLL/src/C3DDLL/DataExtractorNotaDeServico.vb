@@ -12,7 +12,7 @@ Namespace C3DDLL
 Module DataExtractorNotaDeServico
 
     Public matrizNSExcel(50, 50) As String
-    Public matriz2(50, 50) As String
+    Public matrizNSCompacta(50, 50) As String
 
     ''' <summary>
     ''' One row per sample line. Design offset/elevation pairs start at column 0, and their count is

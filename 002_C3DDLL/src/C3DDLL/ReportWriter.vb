@@ -23,7 +23,7 @@ Partial Public Module ReportWriter
    ''' </summary>
    Public matrizExcelLastCol1 As Integer = 0
    ''' <summary>
-   ''' Highest raw matriz2 index seen, not a column number; preencheExcel adds 1 before use.
+   ''' Highest raw matrizNSCompacta index seen, not a column number; preencheExcel adds 1 before use.
    ''' </summary>
    Public matrizExcelLastCol2 As Integer = 0
 
@@ -946,16 +946,16 @@ Partial Public Module ReportWriter
       Dim cc_ndaylight As Integer
       Dim k_neg As Integer
 
-      DataExtractorNotaDeServico.matriz2(0, 0) = "Pto."
-      DataExtractorNotaDeServico.matriz2(1, 0) = "Dist"
-      DataExtractorNotaDeServico.matriz2(2, 0) = "Cota"
+      DataExtractorNotaDeServico.matrizNSCompacta(0, 0) = "Pto."
+      DataExtractorNotaDeServico.matrizNSCompacta(1, 0) = "Dist"
+      DataExtractorNotaDeServico.matrizNSCompacta(2, 0) = "Cota"
       e1 = 0
       Dim i As Integer
       i = 1
       ' Each of the three rows is compacted separately. A column is skipped only when all three
       ' rows are empty there, so every row drops the same columns and they stay aligned.
       ' contaColuna restarts per row and ends as the count of kept columns. Example: columns 0..5
-      ' with 2 and 4 blank keep 0, 1, 3 and 5 as matriz2 columns 1..4, and contaColuna = 4.
+      ' with 2 and 4 blank keep 0, 1, 3 and 5 as matrizNSCompacta columns 1..4, and contaColuna = 4.
       Do Until e1 > 2
 
          k1 = 0
@@ -967,7 +967,7 @@ Partial Public Module ReportWriter
             If DataExtractorNotaDeServico.matrizNSExcel(0, k1) = "" And DataExtractorNotaDeServico.matrizNSExcel(1, k1) = "" And DataExtractorNotaDeServico.matrizNSExcel(2, k1) = "" Then
                k1 = k1 + 1
             Else
-               DataExtractorNotaDeServico.matriz2(e1, i) = DataExtractorNotaDeServico.matrizNSExcel(e1, k1)
+               DataExtractorNotaDeServico.matrizNSCompacta(e1, i) = DataExtractorNotaDeServico.matrizNSExcel(e1, k1)
                k1 = k1 + 1
                i = i + 1
                DataExtractorNotaDeServico.contaColuna = DataExtractorNotaDeServico.contaColuna + 1
@@ -985,26 +985,26 @@ Partial Public Module ReportWriter
       ' while "1,5m" would sort as 1.
       Do Until k1 <= 1
          For l1 = 1 To k1 - 1
-            m2 = DataExtractorNotaDeServico.matriz2(1, l1)
+            m2 = DataExtractorNotaDeServico.matrizNSCompacta(1, l1)
             p1 = Len(m2)
             d1 = Mid(m2, 1, p1 - 1)
             g1 = Val(d1)
 
-            m2 = DataExtractorNotaDeServico.matriz2(1, l1 + 1)
+            m2 = DataExtractorNotaDeServico.matrizNSCompacta(1, l1 + 1)
             p1 = Len(m2)
             d1 = Mid(m2, 1, p1 - 1)
             g2 = Val(d1)
 
             If g1 > g2 Then
-               e2 = DataExtractorNotaDeServico.matriz2(0, l1)
-               e3 = DataExtractorNotaDeServico.matriz2(1, l1)
-               e4 = DataExtractorNotaDeServico.matriz2(2, l1)
-               DataExtractorNotaDeServico.matriz2(0, l1) = DataExtractorNotaDeServico.matriz2(0, l1 + 1)
-               DataExtractorNotaDeServico.matriz2(1, l1) = DataExtractorNotaDeServico.matriz2(1, l1 + 1)
-               DataExtractorNotaDeServico.matriz2(2, l1) = DataExtractorNotaDeServico.matriz2(2, l1 + 1)
-               DataExtractorNotaDeServico.matriz2(0, l1 + 1) = e2
-               DataExtractorNotaDeServico.matriz2(1, l1 + 1) = e3
-               DataExtractorNotaDeServico.matriz2(2, l1 + 1) = e4
+               e2 = DataExtractorNotaDeServico.matrizNSCompacta(0, l1)
+               e3 = DataExtractorNotaDeServico.matrizNSCompacta(1, l1)
+               e4 = DataExtractorNotaDeServico.matrizNSCompacta(2, l1)
+               DataExtractorNotaDeServico.matrizNSCompacta(0, l1) = DataExtractorNotaDeServico.matrizNSCompacta(0, l1 + 1)
+               DataExtractorNotaDeServico.matrizNSCompacta(1, l1) = DataExtractorNotaDeServico.matrizNSCompacta(1, l1 + 1)
+               DataExtractorNotaDeServico.matrizNSCompacta(2, l1) = DataExtractorNotaDeServico.matrizNSCompacta(2, l1 + 1)
+               DataExtractorNotaDeServico.matrizNSCompacta(0, l1 + 1) = e2
+               DataExtractorNotaDeServico.matrizNSCompacta(1, l1 + 1) = e3
+               DataExtractorNotaDeServico.matrizNSCompacta(2, l1 + 1) = e4
             End If
          Next
          k1 = k1 - 1
@@ -1014,8 +1014,8 @@ Partial Public Module ReportWriter
 
       ' arruma "Davilingt" Para "Offset"
       Do Until linha <= 0
-         If DataExtractorNotaDeServico.matriz2(0, linha) = "Daylight" Then
-            DataExtractorNotaDeServico.matriz2(0, linha) = "OFFSET"
+         If DataExtractorNotaDeServico.matrizNSCompacta(0, linha) = "Daylight" Then
+            DataExtractorNotaDeServico.matrizNSCompacta(0, linha) = "OFFSET"
          End If
          linha = linha - 1
       Loop
@@ -1036,17 +1036,17 @@ Partial Public Module ReportWriter
          ' The count-1 test comes before the count-0 test so one column cannot be taken as both
          ' the first and the second OFFSET. Only the first two OFFSET columns are recorded.
          ' cc_ndaylight and cc_ndaylight2 stay -1 when absent.
-         If DataExtractorNotaDeServico.matriz2(0, k1) = "OFFSET" And controleOffset = 1 Then
+         If DataExtractorNotaDeServico.matrizNSCompacta(0, k1) = "OFFSET" And controleOffset = 1 Then
             cc_ndaylight2 = k1
             controleOffset = controleOffset + 1
          End If
 
-         If DataExtractorNotaDeServico.matriz2(0, k1) = "OFFSET" And controleOffset = 0 Then
+         If DataExtractorNotaDeServico.matrizNSCompacta(0, k1) = "OFFSET" And controleOffset = 0 Then
             cc_ndaylight = k1
             controleOffset = controleOffset + 1
          End If
 
-         cdist = DataExtractorNotaDeServico.matriz2(1, k1)
+         cdist = DataExtractorNotaDeServico.matrizNSCompacta(1, k1)
          cdistlen = Len(cdist)
          cdistvalor = Mid(cdist, 1, cdistlen - 1)
          g1 = Val(cdistvalor)
@@ -1059,23 +1059,23 @@ Partial Public Module ReportWriter
          ' Only the literal "0m" marks the centreline; "0.0m" does not. The sort puts zero after
          ' all negatives, so resetting k_neg here keeps the k_neg block below from running when an
          ' EIXO exists.
-         If DataExtractorNotaDeServico.matriz2(1, k1) = "0m" Then
+         If DataExtractorNotaDeServico.matrizNSCompacta(1, k1) = "0m" Then
             controle7 = k1
-            DataExtractorNotaDeServico.matriz2(0, k1) = "EIXO"
+            DataExtractorNotaDeServico.matrizNSCompacta(0, k1) = "EIXO"
             k_neg = -1
          End If
 
          ' The unit suffix is cut only after the "0m" test above, which needs the suffix still
          ' present.
-         cdist = DataExtractorNotaDeServico.matriz2(1, k1)
+         cdist = DataExtractorNotaDeServico.matrizNSCompacta(1, k1)
          cdistlen = Len(cdist)
          cdistvalor = Mid(cdist, 1, cdistlen - 1)
-         DataExtractorNotaDeServico.matriz2(1, k1) = cdistvalor
+         DataExtractorNotaDeServico.matrizNSCompacta(1, k1) = cdistvalor
 
-         cdist = DataExtractorNotaDeServico.matriz2(2, k1)
+         cdist = DataExtractorNotaDeServico.matrizNSCompacta(2, k1)
          cdistlen = Len(cdist)
          cdistvalor = Mid(cdist, 1, cdistlen - 1)
-         DataExtractorNotaDeServico.matriz2(2, k1) = cdistvalor
+         DataExtractorNotaDeServico.matrizNSCompacta(2, k1) = cdistvalor
 
 
       Next
@@ -1089,12 +1089,12 @@ Partial Public Module ReportWriter
          If cc_ndaylight > 0 And cc_ndaylight2 > 0 Then
             e1 = controle7 - cc_ndaylight - 1
             For e = cc_ndaylight + 1 To controle7 - 1
-               DataExtractorNotaDeServico.matriz2(0, e) = CStr(e1)
+               DataExtractorNotaDeServico.matrizNSCompacta(0, e) = CStr(e1)
                e1 = e1 - 1
             Next
             e1 = 1
             For e = controle7 + 1 To cc_ndaylight2 - 1
-               DataExtractorNotaDeServico.matriz2(0, e) = CStr(e1)
+               DataExtractorNotaDeServico.matrizNSCompacta(0, e) = CStr(e1)
                e1 = e1 + 1
             Next
          End If
@@ -1104,10 +1104,10 @@ Partial Public Module ReportWriter
             e1 = controle7 - 1
             For e = 1 To DataExtractorNotaDeServico.contaColuna
                If e <> controle7 Then
-                  DataExtractorNotaDeServico.matriz2(0, e) = CStr(e1)
+                  DataExtractorNotaDeServico.matrizNSCompacta(0, e) = CStr(e1)
                End If
                If e = controle7 Then
-                  DataExtractorNotaDeServico.matriz2(0, e) = "EIXO"
+                  DataExtractorNotaDeServico.matrizNSCompacta(0, e) = "EIXO"
                End If
                If e < controle7 Then
                   e1 = e1 - 1
@@ -1127,12 +1127,12 @@ Partial Public Module ReportWriter
          If cc_ndaylight > 0 And cc_ndaylight > controle7 And cc_ndaylight2 < 0 Then
             e1 = controle7 - 1
             For e = 1 To controle7 - 1
-               DataExtractorNotaDeServico.matriz2(0, e) = CStr(e1)
+               DataExtractorNotaDeServico.matrizNSCompacta(0, e) = CStr(e1)
                e1 = e1 - 1
             Next
             e1 = 1
             For e = controle7 + 1 To cc_ndaylight - 1
-               DataExtractorNotaDeServico.matriz2(0, e) = CStr(e1)
+               DataExtractorNotaDeServico.matrizNSCompacta(0, e) = CStr(e1)
                e1 = e1 + 1
             Next
 
@@ -1142,12 +1142,12 @@ Partial Public Module ReportWriter
          If cc_ndaylight > 0 And cc_ndaylight < controle7 And cc_ndaylight2 < 0 Then
             e1 = controle7 - cc_ndaylight - 1
             For e = cc_ndaylight + 1 To controle7 - 1
-               DataExtractorNotaDeServico.matriz2(0, e) = CStr(e1)
+               DataExtractorNotaDeServico.matrizNSCompacta(0, e) = CStr(e1)
                e1 = e1 - 1
             Next
             e1 = 1
             For e = controle7 + 1 To DataExtractorNotaDeServico.contaColuna
-               DataExtractorNotaDeServico.matriz2(0, e) = CStr(e1)
+               DataExtractorNotaDeServico.matrizNSCompacta(0, e) = CStr(e1)
                e1 = e1 + 1
             Next
          End If
@@ -1162,12 +1162,12 @@ Partial Public Module ReportWriter
             ' This loop runs one column past k_neg and gives that column 0. The next loop
             ' overwrites it with 1.
             For e = cc_ndaylight + 1 To k_neg + 1
-               DataExtractorNotaDeServico.matriz2(0, e) = CStr(e1)
+               DataExtractorNotaDeServico.matrizNSCompacta(0, e) = CStr(e1)
                e1 = e1 - 1
             Next
             e1 = 1
             For e = k_neg + 1 To cc_ndaylight2 - 1
-               DataExtractorNotaDeServico.matriz2(0, e) = CStr(e1)
+               DataExtractorNotaDeServico.matrizNSCompacta(0, e) = CStr(e1)
                e1 = e1 + 1
             Next
          End If
@@ -1176,19 +1176,19 @@ Partial Public Module ReportWriter
          If cc_ndaylight < 0 And cc_ndaylight2 < 0 Then
             e1 = k_neg
             For e = 1 To k_neg
-               DataExtractorNotaDeServico.matriz2(0, e) = CStr(e1)
+               DataExtractorNotaDeServico.matrizNSCompacta(0, e) = CStr(e1)
                e1 = e1 - 1
             Next
             e1 = 1
             For e = k_neg + 1 To DataExtractorNotaDeServico.contaColuna
-               DataExtractorNotaDeServico.matriz2(0, e) = CStr(e1)
+               DataExtractorNotaDeServico.matrizNSCompacta(0, e) = CStr(e1)
                e1 = e1 + 1
             Next
          End If
          If cc_ndaylight > 0 And cc_ndaylight > k_neg And cc_ndaylight2 < 0 Then
             e1 = k_neg
             For e = 1 To cc_ndaylight - 1
-               DataExtractorNotaDeServico.matriz2(0, e) = CStr(e1)
+               DataExtractorNotaDeServico.matrizNSCompacta(0, e) = CStr(e1)
                If e < k_neg Then e1 = e1 - 1
                If e > k_neg Then e1 = e1 + 1
             Next
@@ -1197,12 +1197,12 @@ Partial Public Module ReportWriter
          If cc_ndaylight > 0 And cc_ndaylight < k_neg And cc_ndaylight2 < 0 Then
             e1 = k_neg - cc_ndaylight
             For e = cc_ndaylight + 1 To k_neg
-               DataExtractorNotaDeServico.matriz2(0, e) = CStr(e1)
+               DataExtractorNotaDeServico.matrizNSCompacta(0, e) = CStr(e1)
                e1 = e1 - 1
             Next
             e1 = 1
             For e = k_neg + 1 To DataExtractorNotaDeServico.contaColuna
-               DataExtractorNotaDeServico.matriz2(0, e) = CStr(e1)
+               DataExtractorNotaDeServico.matrizNSCompacta(0, e) = CStr(e1)
                e1 = e1 + 1
             Next
          End If
@@ -1221,9 +1221,9 @@ Partial Public Module ReportWriter
       Do Until e1 > 2
          k1 = 0
          Do While k1 < DataExtractorNotaDeServico.contaColuna + 1
-            ' matriz2 column k1 goes to buffer column k1 + 1, so the Pto., Dist and Cota labels
+            ' matrizNSCompacta column k1 goes to buffer column k1 + 1, so the Pto., Dist and Cota labels
             ' land in sheet column 1.
-            matrizExcel(local_Lastrow + e1, k1 + 1, 0) = DataExtractorNotaDeServico.matriz2(e1, k1)
+            matrizExcel(local_Lastrow + e1, k1 + 1, 0) = DataExtractorNotaDeServico.matrizNSCompacta(e1, k1)
             If e1 = 0 Then
                matrizExcel(local_Lastrow + e1, k1 + 1, 1) = "E"
             End If

@@ -66,7 +66,7 @@ Public Module DataExtractorNotaDeServico
     ''' Declared bounds are inclusive, so these arrays are 51 by 51.
     ''' </summary>
     Public matrizNSExcel(50, 50) As String
-    Public matriz2(50, 50) As String
+    Public matrizNSCompacta(50, 50) As String
 
     Public g_oSlopeStakeData As New Scripting.Dictionary
 

@@ -22,7 +22,7 @@ Public Module ReportWriter
     Public matrizExcelLastLin As Long = 0
     ''' <summary>
     ''' matrizExcelLastCol1 is the rightmost EIXO column over all tables; matrizExcelLastCol2 is the
-    ''' widest table, counted as a matriz2 index.
+    ''' widest table, counted as a matrizNSCompacta index.
     ''' </summary>
     Public matrizExcelLastCol1 As Integer = 0
     Public matrizExcelLastCol2 As Integer = 0
@@ -1527,7 +1527,7 @@ Public Module ReportWriter
         Dim stTexto As String
         Dim txLen As Integer
 
-        DataExtractorNotaDeServico.matriz2(0, 0) = "Pto." : DataExtractorNotaDeServico.matriz2(1, 0) = "Dist" : DataExtractorNotaDeServico.matriz2(2, 0) = "Cota"
+        DataExtractorNotaDeServico.matrizNSCompacta(0, 0) = "Pto." : DataExtractorNotaDeServico.matrizNSCompacta(1, 0) = "Dist" : DataExtractorNotaDeServico.matrizNSCompacta(2, 0) = "Cota"
         sidepos = 1
         For master = 0 To 2 'Pto. Dist Cota
             p2 = 0
@@ -1536,15 +1536,15 @@ Public Module ReportWriter
             ' equals the count of the other passes because the same rule skips the same columns
             ' for every row.
             DataExtractorNotaDeServico.contaColuna = 0
-            ' Compacts matrizNSExcel into matriz2, dropping every column whose Pto., Dist and Cota
-            ' cells are all empty. After this, matriz2 columns 1..contaColuna hold only filled
+            ' Compacts matrizNSExcel into matrizNSCompacta, dropping every column whose Pto., Dist and Cota
+            ' cells are all empty. After this, matrizNSCompacta columns 1..contaColuna hold only filled
             ' points. The skip test does not depend on master, so all three passes keep the same
             ' columns.
             While p2 < UBound(arrData)
                 If DataExtractorNotaDeServico.matrizNSExcel(0, p2) = "" And DataExtractorNotaDeServico.matrizNSExcel(1, p2) = "" And DataExtractorNotaDeServico.matrizNSExcel(2, p2) = "" Then
                     p2 = p2 + 1
                 Else
-                    DataExtractorNotaDeServico.matriz2(master, sidepos) = DataExtractorNotaDeServico.matrizNSExcel(master, p2)
+                    DataExtractorNotaDeServico.matrizNSCompacta(master, sidepos) = DataExtractorNotaDeServico.matrizNSExcel(master, p2)
                     p2 = p2 + 1
                     sidepos = sidepos + 1
                     DataExtractorNotaDeServico.contaColuna = DataExtractorNotaDeServico.contaColuna + 1
@@ -1560,7 +1560,7 @@ Public Module ReportWriter
         ' "0m" end up as "-3.5m", "0m", "2m".
         While p2 > 1
             For p3 = 1 To p2 - 1
-                stTexto = DataExtractorNotaDeServico.matriz2(1, p3)
+                stTexto = DataExtractorNotaDeServico.matrizNSCompacta(1, p3)
                 txLen = Len(stTexto)
                 ' Drops the last character, the unit suffix, before Val; Val reads "." as the
                 ' decimal point, so "-3.5m" gives -3.5. Mid$ rejects a negative length, so an
@@ -1568,22 +1568,22 @@ Public Module ReportWriter
                 stTexto = Mid$(stTexto, 1, txLen - 1)
                 numerico = Val(stTexto)
                 '--------------------------------------
-                stTexto = DataExtractorNotaDeServico.matriz2(1, p3 + 1)
+                stTexto = DataExtractorNotaDeServico.matrizNSCompacta(1, p3 + 1)
                 txLen = Len(stTexto)
                 stTexto = Mid$(stTexto, 1, txLen - 1)
                 Dim numerico2 As Double
                 numerico2 = Val(stTexto)
                 If numerico > numerico2 Then
-                    Dim t0 As String = DataExtractorNotaDeServico.matriz2(0, p3)
-                    Dim t1 As String = DataExtractorNotaDeServico.matriz2(1, p3)
-                    Dim t2 As String = DataExtractorNotaDeServico.matriz2(2, p3)
+                    Dim t0 As String = DataExtractorNotaDeServico.matrizNSCompacta(0, p3)
+                    Dim t1 As String = DataExtractorNotaDeServico.matrizNSCompacta(1, p3)
+                    Dim t2 As String = DataExtractorNotaDeServico.matrizNSCompacta(2, p3)
 
-                    DataExtractorNotaDeServico.matriz2(0, p3) = DataExtractorNotaDeServico.matriz2(0, p3 + 1)
-                    DataExtractorNotaDeServico.matriz2(1, p3) = DataExtractorNotaDeServico.matriz2(1, p3 + 1)
-                    DataExtractorNotaDeServico.matriz2(2, p3) = DataExtractorNotaDeServico.matriz2(2, p3 + 1)
-                    DataExtractorNotaDeServico.matriz2(0, p3 + 1) = t0
-                    DataExtractorNotaDeServico.matriz2(1, p3 + 1) = t1
-                    DataExtractorNotaDeServico.matriz2(2, p3 + 1) = t2
+                    DataExtractorNotaDeServico.matrizNSCompacta(0, p3) = DataExtractorNotaDeServico.matrizNSCompacta(0, p3 + 1)
+                    DataExtractorNotaDeServico.matrizNSCompacta(1, p3) = DataExtractorNotaDeServico.matrizNSCompacta(1, p3 + 1)
+                    DataExtractorNotaDeServico.matrizNSCompacta(2, p3) = DataExtractorNotaDeServico.matrizNSCompacta(2, p3 + 1)
+                    DataExtractorNotaDeServico.matrizNSCompacta(0, p3 + 1) = t0
+                    DataExtractorNotaDeServico.matrizNSCompacta(1, p3 + 1) = t1
+                    DataExtractorNotaDeServico.matrizNSCompacta(2, p3 + 1) = t2
 
                 End If
             Next p3
@@ -1596,8 +1596,8 @@ Public Module ReportWriter
         ' as the ends of the section. Column 0 holds the row labels and is never touched by this
         ' loop.
         While p2 > 0
-            If DataExtractorNotaDeServico.matriz2(0, p2) = "Daylight" Then
-                DataExtractorNotaDeServico.matriz2(0, p2) = "OFFSET"
+            If DataExtractorNotaDeServico.matrizNSCompacta(0, p2) = "Daylight" Then
+                DataExtractorNotaDeServico.matrizNSCompacta(0, p2) = "OFFSET"
             End If
 
             p2 = p2 - 1
@@ -1615,17 +1615,17 @@ Public Module ReportWriter
         ' the second comes before the test for the first, so one column cannot satisfy both in the
         ' same pass. Because of the sort, ContaOFFSET is the left one when both exist.
         For h = 1 To DataExtractorNotaDeServico.contaColuna
-            If DataExtractorNotaDeServico.matriz2(0, h) = "OFFSET" And contaNumeroOFFSET = 1 Then
+            If DataExtractorNotaDeServico.matrizNSCompacta(0, h) = "OFFSET" And contaNumeroOFFSET = 1 Then
                 ContaOFFSET1 = h
                 contaNumeroOFFSET = contaNumeroOFFSET + 1
             End If
 
-            If DataExtractorNotaDeServico.matriz2(0, h) = "OFFSET" And contaNumeroOFFSET = 0 Then
+            If DataExtractorNotaDeServico.matrizNSCompacta(0, h) = "OFFSET" And contaNumeroOFFSET = 0 Then
                 ContaOFFSET = h
                 contaNumeroOFFSET = contaNumeroOFFSET + 1
             End If
 
-            stTexto = DataExtractorNotaDeServico.matriz2(1, h) : txLen = Len(stTexto) : stTexto = Mid$(stTexto, 1, txLen - 1)
+            stTexto = DataExtractorNotaDeServico.matrizNSCompacta(1, h) : txLen = Len(stTexto) : stTexto = Mid$(stTexto, 1, txLen - 1)
             ' Keeps the last column with a negative distance. After the ascending sort, that is
             ' the left-side point nearest the axis.
             If Val(stTexto) < 0 Then
@@ -1635,18 +1635,18 @@ Public Module ReportWriter
             ' This has to run before the suffix is stripped below, because it matches "0m" with
             ' its unit. A point at exactly zero distance becomes EIXO and sets SinalNegativo back
             ' to -1, so the second numbering block is skipped.
-            If DataExtractorNotaDeServico.matriz2(1, h) = "0m" Then
+            If DataExtractorNotaDeServico.matrizNSCompacta(1, h) = "0m" Then
                 posicaoEixo = h
-                DataExtractorNotaDeServico.matriz2(0, h) = "EIXO"
+                DataExtractorNotaDeServico.matrizNSCompacta(0, h) = "EIXO"
                 SinalNegativo = -1
             End If
 
-            ' From here on, the Dist and Cota rows of matriz2 hold bare numbers without the unit
+            ' From here on, the Dist and Cota rows of matrizNSCompacta hold bare numbers without the unit
             ' suffix; the Pto. row keeps its text.
-            stTexto = DataExtractorNotaDeServico.matriz2(1, h) : txLen = Len(stTexto) : stTexto = Mid$(stTexto, 1, txLen - 1)
-            DataExtractorNotaDeServico.matriz2(1, h) = stTexto
-            stTexto = DataExtractorNotaDeServico.matriz2(2, h) : txLen = Len(stTexto) : stTexto = Mid$(stTexto, 1, txLen - 1)
-            DataExtractorNotaDeServico.matriz2(2, h) = stTexto
+            stTexto = DataExtractorNotaDeServico.matrizNSCompacta(1, h) : txLen = Len(stTexto) : stTexto = Mid$(stTexto, 1, txLen - 1)
+            DataExtractorNotaDeServico.matrizNSCompacta(1, h) = stTexto
+            stTexto = DataExtractorNotaDeServico.matrizNSCompacta(2, h) : txLen = Len(stTexto) : stTexto = Mid$(stTexto, 1, txLen - 1)
+            DataExtractorNotaDeServico.matrizNSCompacta(2, h) = stTexto
 
 
         Next h
@@ -1662,12 +1662,12 @@ Public Module ReportWriter
                 ' 1, 2. The OFFSET columns keep their label.
                 master = posicaoEixo - ContaOFFSET - 1
                 For p2 = ContaOFFSET + 1 To posicaoEixo - 1
-                    DataExtractorNotaDeServico.matriz2(0, p2) = master
+                    DataExtractorNotaDeServico.matrizNSCompacta(0, p2) = master
                     master = master - 1
                 Next p2
                 master = 1
                 For p2 = posicaoEixo + 1 To ContaOFFSET1 - 1
-                    DataExtractorNotaDeServico.matriz2(0, p2) = master
+                    DataExtractorNotaDeServico.matrizNSCompacta(0, p2) = master
                     master = master + 1
                 Next p2
 
@@ -1679,10 +1679,10 @@ Public Module ReportWriter
                 master = posicaoEixo - 1
                 For p2 = 1 To DataExtractorNotaDeServico.contaColuna
                     If p2 <> posicaoEixo Then
-                        DataExtractorNotaDeServico.matriz2(0, p2) = master
+                        DataExtractorNotaDeServico.matrizNSCompacta(0, p2) = master
                     End If
                     If p2 = posicaoEixo Then
-                        DataExtractorNotaDeServico.matriz2(0, p2) = "EIXO"
+                        DataExtractorNotaDeServico.matrizNSCompacta(0, p2) = "EIXO"
                     End If
                     If p2 < posicaoEixo Then
                         master = master - 1
@@ -1702,12 +1702,12 @@ Public Module ReportWriter
                 ' numbered, and the right-side numbering stops just before the OFFSET column.
                 master = posicaoEixo - 1
                 For p2 = 1 To posicaoEixo - 1
-                    DataExtractorNotaDeServico.matriz2(0, p2) = master
+                    DataExtractorNotaDeServico.matrizNSCompacta(0, p2) = master
                     master = master - 1
                 Next p2
                 master = 1
                 For p2 = posicaoEixo + 1 To ContaOFFSET - 1
-                    DataExtractorNotaDeServico.matriz2(0, p2) = master
+                    DataExtractorNotaDeServico.matrizNSCompacta(0, p2) = master
                     master = master + 1
                 Next p2
             End If
@@ -1718,12 +1718,12 @@ Public Module ReportWriter
                 ' down to 1 at the axis; right numbering runs to the last column.
                 master = posicaoEixo - ContaOFFSET - 1
                 For p2 = ContaOFFSET + 1 To posicaoEixo - 1
-                    DataExtractorNotaDeServico.matriz2(0, p2) = master
+                    DataExtractorNotaDeServico.matrizNSCompacta(0, p2) = master
                     master = master - 1
                 Next p2
                 master = 1
                 For p2 = posicaoEixo + 1 To DataExtractorNotaDeServico.contaColuna
-                    DataExtractorNotaDeServico.matriz2(0, p2) = master
+                    DataExtractorNotaDeServico.matrizNSCompacta(0, p2) = master
                     master = master + 1
                 Next p2
             End If
@@ -1739,12 +1739,12 @@ Public Module ReportWriter
                 ' the label the first loop gave that column, leaving it at 1.
                 master = SinalNegativo - ContaOFFSET
                 For p2 = ContaOFFSET + 1 To SinalNegativo + 1
-                    DataExtractorNotaDeServico.matriz2(0, p2) = master
+                    DataExtractorNotaDeServico.matrizNSCompacta(0, p2) = master
                     master = master - 1
                 Next p2
                 master = 1
                 For p2 = SinalNegativo + 1 To ContaOFFSET1 - 1
-                    DataExtractorNotaDeServico.matriz2(0, p2) = master
+                    DataExtractorNotaDeServico.matrizNSCompacta(0, p2) = master
                     master = master + 1
                 Next p2
 
@@ -1756,12 +1756,12 @@ Public Module ReportWriter
                 ' 1, 1, 2.
                 master = SinalNegativo
                 For p2 = 1 To SinalNegativo
-                    DataExtractorNotaDeServico.matriz2(0, p2) = master
+                    DataExtractorNotaDeServico.matrizNSCompacta(0, p2) = master
                     master = master - 1
                 Next p2
                 master = 1
                 For p2 = SinalNegativo + 1 To DataExtractorNotaDeServico.contaColuna
-                    DataExtractorNotaDeServico.matriz2(0, p2) = master
+                    DataExtractorNotaDeServico.matrizNSCompacta(0, p2) = master
                     master = master + 1
                 Next p2
             End If
@@ -1773,7 +1773,7 @@ Public Module ReportWriter
                 ' labels 2, 1, 1, 2.
                 master = SinalNegativo
                 For p2 = 1 To ContaOFFSET - 1
-                    DataExtractorNotaDeServico.matriz2(0, p2) = master
+                    DataExtractorNotaDeServico.matrizNSCompacta(0, p2) = master
                     If p2 < SinalNegativo Then
                         master = master - 1
                     End If
@@ -1789,12 +1789,12 @@ Public Module ReportWriter
                 ' 1, and the columns after them 1, 2, and so on.
                 master = SinalNegativo - ContaOFFSET
                 For p2 = ContaOFFSET + 1 To SinalNegativo
-                    DataExtractorNotaDeServico.matriz2(0, p2) = master
+                    DataExtractorNotaDeServico.matrizNSCompacta(0, p2) = master
                     master = master - 1
                 Next p2
                 master = 1
                 For p2 = SinalNegativo + 1 To DataExtractorNotaDeServico.contaColuna
-                    DataExtractorNotaDeServico.matriz2(0, p2) = master
+                    DataExtractorNotaDeServico.matrizNSCompacta(0, p2) = master
                     master = master + 1
                 Next p2
             End If
@@ -1815,14 +1815,14 @@ Public Module ReportWriter
 
         Dim i, maximoColunas As Integer
         maximoColunas = 0
-        ' Copies matriz2 columns 0..contaColuna one column to the right, so the row labels Pto.,
+        ' Copies matrizNSCompacta columns 0..contaColuna one column to the right, so the row labels Pto.,
         ' Dist and Cota land in column 1. matrizExcelLastCol1 becomes the rightmost column holding
-        ' EIXO across all tables built so far, and matrizExcelLastCol2 the largest matriz2 index
+        ' EIXO across all tables built so far, and matrizExcelLastCol2 the largest matrizNSCompacta index
         ' seen.
         For j = 0 To 2
             i = 0
             While i < DataExtractorNotaDeServico.contaColuna + 1
-                matrizExcel(local_Lastrow + j, i + 1, 0) = DataExtractorNotaDeServico.matriz2(j, i)
+                matrizExcel(local_Lastrow + j, i + 1, 0) = DataExtractorNotaDeServico.matrizNSCompacta(j, i)
                 ' Tag "E" marks the point-number row, which gets the integer format in
                 ' preencheCells.
                 If j = 0 Then matrizExcel(local_Lastrow + j, i + 1, 1) = "E"
@@ -1913,7 +1913,7 @@ Public Module ReportWriter
     Private Sub preencheExcel(ByRef xlWorkSheet As Excel.Worksheet)
         ' sidepos is not reset per row. The Dist and Cota rows hold no EIXO and reuse the shift
         ' found on the Pto. row above them. matrizExcelLastCol2 is raised by one first because it
-        ' held a matriz2 index, while matrizExcel columns sit one to the right.
+        ' held a matrizNSCompacta index, while matrizExcel columns sit one to the right.
         Dim lin As Long = 0, i As Integer = 0, sidepos As Integer = 0, col As Integer = 0
         'situacao 1 : preencher eixo=MAIOR i E CALCULAR DESLOCAMENTO = OFFSET ESQ MAIOR EIXO - MAIOR I 
         matrizExcelLastCol2 = matrizExcelLastCol2 + 1
