@@ -251,7 +251,7 @@ Module DataExtractorNotaDeServico
                 Dim linhaCota As AcadLine
                 Dim circulo As AcadCircle
                 Dim pontoTextoCota As AcadMText
-                Dim lineOffset, lineElevation, circleCenter, posicaoTexto, LineVert As Object
+                Dim cantoMinSecao, cantoMaxSecao, circleCenter, posicaoTexto, LineVert As Object
                 Dim minimoY, maximoY As Double
 
                 ' A layout named after the sample line, bare or with the prefix as an earlier run
@@ -656,14 +656,14 @@ Module DataExtractorNotaDeServico
 
                     ' These bounding box calls only supply point arrays; the elements used are
                     ' overwritten below.
-                    oSampleLine.SectionViews.Item(0).GetBoundingBox(lineOffset, lineElevation)
+                    oSampleLine.SectionViews.Item(0).GetBoundingBox(cantoMinSecao, cantoMaxSecao)
                     oSampleLine.SectionViews.Item(0).GetBoundingBox(pontoInicial, pontoFinal)
 
-                    lineOffset(0) = matrizPontoCota(linhaMatriz, 190)
-                    lineOffset(1) = matrizPontoCota(linhaMatriz, 191)
+                    cantoMinSecao(0) = matrizPontoCota(linhaMatriz, 190)
+                    cantoMinSecao(1) = matrizPontoCota(linhaMatriz, 191)
 
-                    lineElevation(0) = matrizPontoCota(linhaMatriz, 192)
-                    lineElevation(1) = matrizPontoCota(linhaMatriz, 193)
+                    cantoMaxSecao(0) = matrizPontoCota(linhaMatriz, 192)
+                    cantoMaxSecao(1) = matrizPontoCota(linhaMatriz, 193)
 
                     xOrigemSecao = matrizPontoCota(linhaMatriz, 190) + (-1 * matrizPontoCota(linhaMatriz, 204))
                     yOrigemSecao = matrizPontoCota(linhaMatriz, 191)
@@ -740,8 +740,8 @@ Module DataExtractorNotaDeServico
                     pontoX = Nothing
                     pontoY = Nothing
                     linhaTabela = 0
-                    lineOffset = Nothing
-                    lineElevation = Nothing
+                    cantoMinSecao = Nothing
+                    cantoMaxSecao = Nothing
                     circleCenter = Nothing
                     posicaoTexto = Nothing
                     LineVert = Nothing
@@ -773,13 +773,13 @@ Module DataExtractorNotaDeServico
                     minimoY = oSampleLines.Item(contaSampleLine).SectionViews.Item(0).ElevationMin
                     maximoY = oSampleLines.Item(contaSampleLine).SectionViews.Item(0).ElevationMax
 
-                    oSampleLine.SectionViews.Item(0).GetBoundingBox(lineOffset, lineElevation)
+                    oSampleLine.SectionViews.Item(0).GetBoundingBox(cantoMinSecao, cantoMaxSecao)
 
-                    lineOffset(0) = matrizPontoCota(linhaMatriz, 190)
-                    lineOffset(1) = matrizPontoCota(linhaMatriz, 191)
+                    cantoMinSecao(0) = matrizPontoCota(linhaMatriz, 190)
+                    cantoMinSecao(1) = matrizPontoCota(linhaMatriz, 191)
 
-                    lineElevation(0) = matrizPontoCota(linhaMatriz, 192)
-                    lineElevation(1) = matrizPontoCota(linhaMatriz, 193)
+                    cantoMaxSecao(0) = matrizPontoCota(linhaMatriz, 192)
+                    cantoMaxSecao(1) = matrizPontoCota(linhaMatriz, 193)
 
                     xOrigemSecao = matrizPontoCota(linhaMatriz, 192) - matrizPontoCota(linhaMatriz, 203)
                     yOrigemSecao = matrizPontoCota(linhaMatriz, 191)

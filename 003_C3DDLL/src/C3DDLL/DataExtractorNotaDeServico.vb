@@ -705,7 +705,7 @@ Public Module DataExtractorNotaDeServico
                     Dim raioLeader As Double
                     Dim elevacaoMaxima, elevacaoMinima As Double
                     Dim pontoLeaderIni, pontoLeaderFim As Object
-                    Dim boxMin, boxMax As Object
+                    Dim cantoMinSecao, cantoMaxSecao As Object
                     Dim centroCirculo, posicaoTexto As Object
                     Dim lineLeader As AcadLine
                     Dim oCirculoLeader As AcadCircle
@@ -755,15 +755,15 @@ Public Module DataExtractorNotaDeServico
                         elevacaoMinima = oSampleLines.Item(cont).SectionViews.Item(0).ElevationMin
                         elevacaoMaxima = oSampleLines.Item(cont).SectionViews.Item(0).ElevationMax
 
-                        oSampleLine.SectionViews.Item(0).GetBoundingBox(boxMin, boxMax)
+                        oSampleLine.SectionViews.Item(0).GetBoundingBox(cantoMinSecao, cantoMaxSecao)
                         ' This call only supplies the two point arrays; every element used
                         ' afterwards is overwritten from matrizPontoCota.
                         oSampleLine.SectionViews.Item(0).GetBoundingBox(pontoLeaderIni, pontoLeaderFim)
 
-                        boxMin(0) = matrizPontoCota(idx, 190)
-                        boxMin(1) = matrizPontoCota(idx, 191)
-                        boxMax(0) = matrizPontoCota(idx, 192)
-                        boxMax(1) = matrizPontoCota(idx, 193)
+                        cantoMinSecao(0) = matrizPontoCota(idx, 190)
+                        cantoMinSecao(1) = matrizPontoCota(idx, 191)
+                        cantoMaxSecao(0) = matrizPontoCota(idx, 192)
+                        cantoMaxSecao(1) = matrizPontoCota(idx, 193)
 
                         ' Left-group marks take their x base from column 190 minus column 204; the
                         ' right-group loop uses column 192 minus column 203 instead.
@@ -836,8 +836,8 @@ Public Module DataExtractorNotaDeServico
                         pontoLeaderFim = Nothing
                         offsetPonto = Nothing
                         cotaPonto = Nothing
-                        boxMin = Nothing
-                        boxMax = Nothing
+                        cantoMinSecao = Nothing
+                        cantoMaxSecao = Nothing
                         centroCirculo = Nothing
                         posicaoTexto = Nothing
 
@@ -870,12 +870,12 @@ Public Module DataExtractorNotaDeServico
                         elevacaoMinima = oSampleLines.Item(cont).SectionViews.Item(0).ElevationMin
                         elevacaoMaxima = oSampleLines.Item(cont).SectionViews.Item(0).ElevationMax
 
-                        oSampleLine.SectionViews.Item(0).GetBoundingBox(boxMin, boxMax)
+                        oSampleLine.SectionViews.Item(0).GetBoundingBox(cantoMinSecao, cantoMaxSecao)
 
-                        boxMin(0) = matrizPontoCota(idx, 190)
-                        boxMin(1) = matrizPontoCota(idx, 191)
-                        boxMax(0) = matrizPontoCota(idx, 192)
-                        boxMax(1) = matrizPontoCota(idx, 193)
+                        cantoMinSecao(0) = matrizPontoCota(idx, 190)
+                        cantoMinSecao(1) = matrizPontoCota(idx, 191)
+                        cantoMaxSecao(0) = matrizPontoCota(idx, 192)
+                        cantoMaxSecao(1) = matrizPontoCota(idx, 193)
 
                         xOrigemSecao = (matrizPontoCota(idx, 192) - matrizPontoCota(idx, 203))
                         yOrigemSecao = (matrizPontoCota(idx, 191))
