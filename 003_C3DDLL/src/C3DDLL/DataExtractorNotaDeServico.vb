@@ -79,7 +79,7 @@ Public Module DataExtractorNotaDeServico
         Dim sString As String
         Dim oSettingsCoordinate As AeccSettingsCoordinate
 
-        oSettingsCoordinate = CObj(DLLC3DDLLCommands.g_oAeccDb).AeccRoadDb.Settings.SectionSettings.AmbientSettings.CoordinateSettings
+        oSettingsCoordinate = DLLC3DDLLCommands.g_oAeccDb.AeccRoadDb.Settings.SectionSettings.AmbientSettings.CoordinateSettings
 
         sString = FormatDistance(dDis,
                                     oSettingsCoordinate.Unit.Value,
