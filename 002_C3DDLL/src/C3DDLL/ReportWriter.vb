@@ -37,7 +37,7 @@ Partial Public Module ReportWriter
    Public mesclaDados2(10000, 25) As String
    Public estilos(5) As estilo
    ''' <summary>
-   ''' Next sheet row for service-note blocks. WriteOneTableRow2 advances it by 5 per station.
+   ''' Next sheet row for service-note blocks. WriteStationTable advances it by 5 per station.
    ''' </summary>
    Public local_Lastrow As Long = 0
 
@@ -906,13 +906,13 @@ Partial Public Module ReportWriter
    End Function
 
    ''' <summary>
-   ''' Copies arrData into row controle2 of matrizNSExcel from column 1, dropping its first and last
+   ''' Copies arrData into row linhaNS of matrizNSExcel from column 1, dropping its first and last
    ''' elements. With bounds 0..5, elements 1..4 fill columns 1..4.
    ''' </summary>
-   Private Sub WriteOneTableRow(arrData As Object, controle2 As Integer)
+   Private Sub WriteOneTableRow(arrData As Object, linhaNS As Integer)
       Dim linha As Integer
       Dim coluna As Integer
-      linha = controle2
+      linha = linhaNS
       coluna = 1
       For iRow = LBound(arrData) + 1 To UBound(arrData) - 1
          DataExtractorNotaDeServico.matrizNSExcel(linha, coluna) = arrData(iRow)
@@ -928,7 +928,7 @@ Partial Public Module ReportWriter
    ''' into matrizExcel at local_Lastrow. Distance and elevation strings carry a one-character
    ''' suffix that is cut off. An empty string there makes Mid throw ArgumentException.
    ''' </summary>
-   Private Sub WriteOneTableRow2(arrData As Object, controle2 As Integer, estaca As String)
+   Private Sub WriteStationTable(arrData As Object, linhaNS As Integer, estaca As String)
       Dim linha As Integer
 
       Dim e1 As Long
@@ -1362,7 +1362,7 @@ Partial Public Module ReportWriter
       ' A second increment, so merges and borders reach one column past the last filled one.
       matrizExcelLastCol2 = matrizExcelLastCol2 + 1
 
-      ' Walks the block layout written by WriteOneTableRow2. A "D" row is a station header whose
+      ' Walks the block layout written by WriteStationTable. A "D" row is a station header whose
       ' columns from 3 onward are merged. A "B" row starts a four-row box: the station row plus
       ' the Pto., Dist and Cota rows. After a box the scan jumps 4 rows to the blank spacer row,
       ' which then advances by 1.

@@ -1459,7 +1459,7 @@ Public Module ReportWriter
             xlWorkSheet = xlWorkBook.Worksheets.Item(1)
             PreencheEstilos()
 
-            ' local_Lastrow is the write position shared with WriteOneTableRow2, which moves it
+            ' local_Lastrow is the write position shared with WriteStationTable, which moves it
             ' down five rows per table.
             local_Lastrow = lastrow
             lastrow = lastrow + 2
@@ -1500,14 +1500,14 @@ Public Module ReportWriter
     End Function
 
     ''' <summary>
-    ''' Copies arrData without its first and last element into row controle2 of matrizNSExcel,
+    ''' Copies arrData without its first and last element into row linhaNS of matrizNSExcel,
     ''' starting at column 1; column 0 is left for the row label. Example: bounds 0..5 copy elements
     ''' 1..4 into columns 1..4.
     ''' </summary>
-    Private Sub WriteOneTableRow(ByVal arrData As Object, ByVal controle2 As Integer)
+    Private Sub WriteOneTableRow(ByVal arrData As Object, ByVal linhaNS As Integer)
         Dim j As Integer, sidepos As Integer
         Dim p3 As Integer
-        j = controle2
+        j = linhaNS
         sidepos = 1
         For p3 = LBound(arrData) + 1 To UBound(arrData) - 1
             DataExtractorNotaDeServico.matrizNSExcel(j, sidepos) = arrData(p3)
@@ -1520,7 +1520,7 @@ Public Module ReportWriter
     ''' elevation). The steps are: compact, sort by distance, label points relative to the axis,
     ''' then copy with layout tags and advance local_Lastrow by five rows.
     ''' </summary>
-    Private Sub WriteOneTableRow2(ByVal arrData As Object, ByVal controle2 As Integer, ByVal estaca As String)
+    Private Sub WriteStationTable(ByVal arrData As Object, ByVal linhaNS As Integer, ByVal estaca As String)
         Dim j As Integer, master As Integer, sidepos As Integer
         Dim p2 As Integer, p3 As Integer
         Dim numerico As Double

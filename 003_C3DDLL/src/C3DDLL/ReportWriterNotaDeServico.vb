@@ -10,7 +10,7 @@ Partial Module ReportWriter
     ''' <summary>
     ''' One station's table: the points of its g_oSlopeStakeData entry, left side then right side,
     ''' go to the Pto., Dist and Cota rows of matrizNSExcel (code, then offset and elevation with
-    ''' the unit suffix "m"); WriteOneTableRow2 then sorts, numbers and places them under the
+    ''' the unit suffix "m"); WriteStationTable then sorts, numbers and places them under the
     ''' station's text. matrizNSExcel is emptied first, so no column of an earlier station stays.
     ''' </summary>
     Private Sub AppendSingleTable(ByVal oCorridor As AeccCorridor, ByVal station As Double, ByRef xlWorkSheet As Excel.Worksheet)
@@ -35,7 +35,7 @@ Partial Module ReportWriter
         WriteOneTableRow(arrPto, 0)
         WriteOneTableRow(arrDist, 1)
         WriteOneTableRow(arrCota, 2)
-        WriteOneTableRow2(DataExtractorNotaDeServico.matrizNSExcel, 3, oCorridor.Baselines.Item(0).Alignment.GetStationStringWithEquations(station))
+        WriteStationTable(DataExtractorNotaDeServico.matrizNSExcel, 3, oCorridor.Baselines.Item(0).Alignment.GetStationStringWithEquations(station))
     End Sub
 
 End Module
