@@ -939,12 +939,12 @@ Partial Public Module ReportWriter
       Dim g1 As Double
       Dim g2 As Double
       Dim d1 As String
-      Dim controle7 As Integer
+      Dim colunaEixo As Integer
       Dim e2 As String
       Dim e3 As String
       Dim e4 As String
-      Dim cc_ndaylight As Integer
-      Dim k_neg As Integer
+      Dim colunaOffset As Integer
+      Dim colunaNegativa As Integer
 
       DataExtractorNotaDeServico.matrizNSCompacta(0, 0) = "Pto."
       DataExtractorNotaDeServico.matrizNSCompacta(1, 0) = "Dist"
@@ -1020,9 +1020,9 @@ Partial Public Module ReportWriter
          linha = linha - 1
       Loop
 
-      cc_ndaylight = -1
-      Dim cc_ndaylight2 As Integer
-      cc_ndaylight2 = -1
+      colunaOffset = -1
+      Dim colunaOffset2 As Integer
+      colunaOffset2 = -1
 
       Dim cdist As String
       Dim cdistvalor As String
@@ -1030,19 +1030,19 @@ Partial Public Module ReportWriter
 
       Dim controleOffset As Integer
 
-      controle7 = -1
+      colunaEixo = -1
 
       For k1 = 1 To DataExtractorNotaDeServico.contaColuna
          ' The count-1 test comes before the count-0 test so one column cannot be taken as both
          ' the first and the second OFFSET. Only the first two OFFSET columns are recorded.
-         ' cc_ndaylight and cc_ndaylight2 stay -1 when absent.
+         ' colunaOffset and colunaOffset2 stay -1 when absent.
          If DataExtractorNotaDeServico.matrizNSCompacta(0, k1) = "OFFSET" And controleOffset = 1 Then
-            cc_ndaylight2 = k1
+            colunaOffset2 = k1
             controleOffset = controleOffset + 1
          End If
 
          If DataExtractorNotaDeServico.matrizNSCompacta(0, k1) = "OFFSET" And controleOffset = 0 Then
-            cc_ndaylight = k1
+            colunaOffset = k1
             controleOffset = controleOffset + 1
          End If
 
@@ -1052,17 +1052,17 @@ Partial Public Module ReportWriter
          g1 = Val(cdistvalor)
 
 
-         ' After the sort, k_neg ends as the last negative column. k_neg starts at 0, so "k_neg >
+         ' After the sort, colunaNegativa ends as the last negative column. colunaNegativa starts at 0, so "colunaNegativa >
          ' 0" below means at least one negative distance was seen.
-         If g1 < 0 Then k_neg = k1
+         If g1 < 0 Then colunaNegativa = k1
 
          ' Only the literal "0m" marks the centreline; "0.0m" does not. The sort puts zero after
-         ' all negatives, so resetting k_neg here keeps the k_neg block below from running when an
+         ' all negatives, so resetting colunaNegativa here keeps the colunaNegativa block below from running when an
          ' EIXO exists.
          If DataExtractorNotaDeServico.matrizNSCompacta(1, k1) = "0m" Then
-            controle7 = k1
+            colunaEixo = k1
             DataExtractorNotaDeServico.matrizNSCompacta(0, k1) = "EIXO"
-            k_neg = -1
+            colunaNegativa = -1
          End If
 
          ' The unit suffix is cut only after the "0m" test above, which needs the suffix still
@@ -1082,41 +1082,41 @@ Partial Public Module ReportWriter
 
       ' Point names are replaced with sequence numbers counting out from the centreline. OFFSET
       ' columns keep their name, and so do points beyond an OFFSET.
-      If controle7 > 0 Then
+      If colunaEixo > 0 Then
 
          ' Example: OFFSET at 2, EIXO at 6 and OFFSET at 9 give columns 3, 4, 5 the names 3, 2, 1,
          ' and columns 7, 8 the names 1, 2.
-         If cc_ndaylight > 0 And cc_ndaylight2 > 0 Then
-            e1 = controle7 - cc_ndaylight - 1
-            For e = cc_ndaylight + 1 To controle7 - 1
+         If colunaOffset > 0 And colunaOffset2 > 0 Then
+            e1 = colunaEixo - colunaOffset - 1
+            For e = colunaOffset + 1 To colunaEixo - 1
                DataExtractorNotaDeServico.matrizNSCompacta(0, e) = CStr(e1)
                e1 = e1 - 1
             Next
             e1 = 1
-            For e = controle7 + 1 To cc_ndaylight2 - 1
+            For e = colunaEixo + 1 To colunaOffset2 - 1
                DataExtractorNotaDeServico.matrizNSCompacta(0, e) = CStr(e1)
                e1 = e1 + 1
             Next
          End If
          ' With no OFFSET every column is numbered. For EIXO at 4 the names read 3, 2, 1, EIXO, 1,
          ' 2, ...
-         If cc_ndaylight < 0 And cc_ndaylight2 < 0 Then
-            e1 = controle7 - 1
+         If colunaOffset < 0 And colunaOffset2 < 0 Then
+            e1 = colunaEixo - 1
             For e = 1 To DataExtractorNotaDeServico.contaColuna
-               If e <> controle7 Then
+               If e <> colunaEixo Then
                   DataExtractorNotaDeServico.matrizNSCompacta(0, e) = CStr(e1)
                End If
-               If e = controle7 Then
+               If e = colunaEixo Then
                   DataExtractorNotaDeServico.matrizNSCompacta(0, e) = "EIXO"
                End If
-               If e < controle7 Then
+               If e < colunaEixo Then
                   e1 = e1 - 1
                End If
-               If e = controle7 Then
+               If e = colunaEixo Then
                   e1 = e1 + 1
                End If
 
-               If e > controle7 Then
+               If e > colunaEixo Then
                   e1 = e1 + 1
                End If
             Next
@@ -1124,14 +1124,14 @@ Partial Public Module ReportWriter
          End If
          ' One OFFSET right of centre: the left side is numbered down to 1 from column 1, and the
          ' right side counts up from 1 until the OFFSET.
-         If cc_ndaylight > 0 And cc_ndaylight > controle7 And cc_ndaylight2 < 0 Then
-            e1 = controle7 - 1
-            For e = 1 To controle7 - 1
+         If colunaOffset > 0 And colunaOffset > colunaEixo And colunaOffset2 < 0 Then
+            e1 = colunaEixo - 1
+            For e = 1 To colunaEixo - 1
                DataExtractorNotaDeServico.matrizNSCompacta(0, e) = CStr(e1)
                e1 = e1 - 1
             Next
             e1 = 1
-            For e = controle7 + 1 To cc_ndaylight - 1
+            For e = colunaEixo + 1 To colunaOffset - 1
                DataExtractorNotaDeServico.matrizNSCompacta(0, e) = CStr(e1)
                e1 = e1 + 1
             Next
@@ -1139,69 +1139,69 @@ Partial Public Module ReportWriter
          End If
          ' One OFFSET left of centre: the left side counts down to 1 after it, the right side up
          ' from 1 to the last column.
-         If cc_ndaylight > 0 And cc_ndaylight < controle7 And cc_ndaylight2 < 0 Then
-            e1 = controle7 - cc_ndaylight - 1
-            For e = cc_ndaylight + 1 To controle7 - 1
+         If colunaOffset > 0 And colunaOffset < colunaEixo And colunaOffset2 < 0 Then
+            e1 = colunaEixo - colunaOffset - 1
+            For e = colunaOffset + 1 To colunaEixo - 1
                DataExtractorNotaDeServico.matrizNSCompacta(0, e) = CStr(e1)
                e1 = e1 - 1
             Next
             e1 = 1
-            For e = controle7 + 1 To DataExtractorNotaDeServico.contaColuna
+            For e = colunaEixo + 1 To DataExtractorNotaDeServico.contaColuna
                DataExtractorNotaDeServico.matrizNSCompacta(0, e) = CStr(e1)
                e1 = e1 + 1
             Next
          End If
       End If
 
-      ' This block is used only when no "0m" column exists. k_neg, the last negative distance,
+      ' This block is used only when no "0m" column exists. colunaNegativa, the last negative distance,
       ' then stands in for the centre, and no point is named EIXO.
-      If k_neg > 0 And controle7 < 0 Then
+      If colunaNegativa > 0 And colunaEixo < 0 Then
 
-         If cc_ndaylight > 0 And cc_ndaylight2 > 0 Then
-            e1 = k_neg - cc_ndaylight
-            ' This loop runs one column past k_neg and gives that column 0. The next loop
+         If colunaOffset > 0 And colunaOffset2 > 0 Then
+            e1 = colunaNegativa - colunaOffset
+            ' This loop runs one column past colunaNegativa and gives that column 0. The next loop
             ' overwrites it with 1.
-            For e = cc_ndaylight + 1 To k_neg + 1
+            For e = colunaOffset + 1 To colunaNegativa + 1
                DataExtractorNotaDeServico.matrizNSCompacta(0, e) = CStr(e1)
                e1 = e1 - 1
             Next
             e1 = 1
-            For e = k_neg + 1 To cc_ndaylight2 - 1
+            For e = colunaNegativa + 1 To colunaOffset2 - 1
                DataExtractorNotaDeServico.matrizNSCompacta(0, e) = CStr(e1)
                e1 = e1 + 1
             Next
          End If
-         ' With no OFFSET, columns 1..k_neg are numbered k_neg down to 1 and the rest 1 upward.
+         ' With no OFFSET, columns 1..colunaNegativa are numbered colunaNegativa down to 1 and the rest 1 upward.
          ' The two points either side of the centre are therefore both 1.
-         If cc_ndaylight < 0 And cc_ndaylight2 < 0 Then
-            e1 = k_neg
-            For e = 1 To k_neg
+         If colunaOffset < 0 And colunaOffset2 < 0 Then
+            e1 = colunaNegativa
+            For e = 1 To colunaNegativa
                DataExtractorNotaDeServico.matrizNSCompacta(0, e) = CStr(e1)
                e1 = e1 - 1
             Next
             e1 = 1
-            For e = k_neg + 1 To DataExtractorNotaDeServico.contaColuna
+            For e = colunaNegativa + 1 To DataExtractorNotaDeServico.contaColuna
                DataExtractorNotaDeServico.matrizNSCompacta(0, e) = CStr(e1)
                e1 = e1 + 1
             Next
          End If
-         If cc_ndaylight > 0 And cc_ndaylight > k_neg And cc_ndaylight2 < 0 Then
-            e1 = k_neg
-            For e = 1 To cc_ndaylight - 1
+         If colunaOffset > 0 And colunaOffset > colunaNegativa And colunaOffset2 < 0 Then
+            e1 = colunaNegativa
+            For e = 1 To colunaOffset - 1
                DataExtractorNotaDeServico.matrizNSCompacta(0, e) = CStr(e1)
-               If e < k_neg Then e1 = e1 - 1
-               If e > k_neg Then e1 = e1 + 1
+               If e < colunaNegativa Then e1 = e1 - 1
+               If e > colunaNegativa Then e1 = e1 + 1
             Next
 
          End If
-         If cc_ndaylight > 0 And cc_ndaylight < k_neg And cc_ndaylight2 < 0 Then
-            e1 = k_neg - cc_ndaylight
-            For e = cc_ndaylight + 1 To k_neg
+         If colunaOffset > 0 And colunaOffset < colunaNegativa And colunaOffset2 < 0 Then
+            e1 = colunaNegativa - colunaOffset
+            For e = colunaOffset + 1 To colunaNegativa
                DataExtractorNotaDeServico.matrizNSCompacta(0, e) = CStr(e1)
                e1 = e1 - 1
             Next
             e1 = 1
-            For e = k_neg + 1 To DataExtractorNotaDeServico.contaColuna
+            For e = colunaNegativa + 1 To DataExtractorNotaDeServico.contaColuna
                DataExtractorNotaDeServico.matrizNSCompacta(0, e) = CStr(e1)
                e1 = e1 + 1
             Next

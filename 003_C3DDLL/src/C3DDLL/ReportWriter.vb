@@ -1604,24 +1604,24 @@ Public Module ReportWriter
         End While
 
         'seta codigo da estaca
-        Dim ContaOFFSET As Integer = -1
-        ' -1 means no such column. SinalNegativo starts at 0 by default, and the blocks below test
+        Dim colunaOffset As Integer = -1
+        ' -1 means no such column. colunaNegativa starts at 0 by default, and the blocks below test
         ' it with > 0, so both 0 and -1 mean not found.
-        Dim ContaOFFSET1 As Integer = -1, posicaoEixo As Integer = -1, SinalNegativo As Integer
+        Dim colunaOffset2 As Integer = -1, posicaoEixo As Integer = -1, colunaNegativa As Integer
         Dim contaNumeroOFFSET As Integer
         Dim h As Integer
 
-        ' The first OFFSET column goes to ContaOFFSET and the second to ContaOFFSET1. The test for
+        ' The first OFFSET column goes to colunaOffset and the second to colunaOffset2. The test for
         ' the second comes before the test for the first, so one column cannot satisfy both in the
-        ' same pass. Because of the sort, ContaOFFSET is the left one when both exist.
+        ' same pass. Because of the sort, colunaOffset is the left one when both exist.
         For h = 1 To DataExtractorNotaDeServico.contaColuna
             If DataExtractorNotaDeServico.matrizNSCompacta(0, h) = "OFFSET" And contaNumeroOFFSET = 1 Then
-                ContaOFFSET1 = h
+                colunaOffset2 = h
                 contaNumeroOFFSET = contaNumeroOFFSET + 1
             End If
 
             If DataExtractorNotaDeServico.matrizNSCompacta(0, h) = "OFFSET" And contaNumeroOFFSET = 0 Then
-                ContaOFFSET = h
+                colunaOffset = h
                 contaNumeroOFFSET = contaNumeroOFFSET + 1
             End If
 
@@ -1629,16 +1629,16 @@ Public Module ReportWriter
             ' Keeps the last column with a negative distance. After the ascending sort, that is
             ' the left-side point nearest the axis.
             If Val(stTexto) < 0 Then
-                SinalNegativo = h
+                colunaNegativa = h
             End If
 
             ' This has to run before the suffix is stripped below, because it matches "0m" with
-            ' its unit. A point at exactly zero distance becomes EIXO and sets SinalNegativo back
+            ' its unit. A point at exactly zero distance becomes EIXO and sets colunaNegativa back
             ' to -1, so the second numbering block is skipped.
             If DataExtractorNotaDeServico.matrizNSCompacta(1, h) = "0m" Then
                 posicaoEixo = h
                 DataExtractorNotaDeServico.matrizNSCompacta(0, h) = "EIXO"
-                SinalNegativo = -1
+                colunaNegativa = -1
             End If
 
             ' From here on, the Dist and Cota rows of matrizNSCompacta hold bare numbers without the unit
@@ -1655,25 +1655,25 @@ Public Module ReportWriter
 
         If posicaoEixo > 0 Then
             'situacao 1 : tem OFFSET direita e OFFSET esquerda
-            If ContaOFFSET > 0 And ContaOFFSET1 > 0 Then
+            If colunaOffset > 0 And colunaOffset2 > 0 Then
                 ' Points are numbered outward from the axis: descending to 1 next to it on the
-                ' left, ascending from 1 on the right. Example: ContaOFFSET = 1, posicaoEixo = 4,
-                ' ContaOFFSET1 = 7 gives columns 2, 3 the labels 2, 1 and columns 5, 6 the labels
+                ' left, ascending from 1 on the right. Example: colunaOffset = 1, posicaoEixo = 4,
+                ' colunaOffset2 = 7 gives columns 2, 3 the labels 2, 1 and columns 5, 6 the labels
                 ' 1, 2. The OFFSET columns keep their label.
-                master = posicaoEixo - ContaOFFSET - 1
-                For p2 = ContaOFFSET + 1 To posicaoEixo - 1
+                master = posicaoEixo - colunaOffset - 1
+                For p2 = colunaOffset + 1 To posicaoEixo - 1
                     DataExtractorNotaDeServico.matrizNSCompacta(0, p2) = master
                     master = master - 1
                 Next p2
                 master = 1
-                For p2 = posicaoEixo + 1 To ContaOFFSET1 - 1
+                For p2 = posicaoEixo + 1 To colunaOffset2 - 1
                     DataExtractorNotaDeServico.matrizNSCompacta(0, p2) = master
                     master = master + 1
                 Next p2
 
             End If
             'situacao 2 : não tem OFFSET direita e OFFSET esquerda
-            If ContaOFFSET < 0 And ContaOFFSET1 < 0 Then
+            If colunaOffset < 0 And colunaOffset2 < 0 Then
                 ' Example: posicaoEixo = 3 and contaColuna = 4 give columns 1..4 the labels 2, 1,
                 ' EIXO, 1.
                 master = posicaoEixo - 1
@@ -1697,7 +1697,7 @@ Public Module ReportWriter
             End If
 
             'situacao 3 : tem OFFSET direita mas não tem OFFSET esquerda
-            If ContaOFFSET > 0 And ContaOFFSET > posicaoEixo And ContaOFFSET1 < 0 Then
+            If colunaOffset > 0 And colunaOffset > posicaoEixo And colunaOffset2 < 0 Then
                 ' The only OFFSET lies right of the axis. Every column left of the axis is
                 ' numbered, and the right-side numbering stops just before the OFFSET column.
                 master = posicaoEixo - 1
@@ -1706,18 +1706,18 @@ Public Module ReportWriter
                     master = master - 1
                 Next p2
                 master = 1
-                For p2 = posicaoEixo + 1 To ContaOFFSET - 1
+                For p2 = posicaoEixo + 1 To colunaOffset - 1
                     DataExtractorNotaDeServico.matrizNSCompacta(0, p2) = master
                     master = master + 1
                 Next p2
             End If
 
             'situacao 4 : tem OFFSET esquerda mas não tem OFFSET direita
-            If ContaOFFSET > 0 And ContaOFFSET < posicaoEixo And ContaOFFSET1 < 0 Then
+            If colunaOffset > 0 And colunaOffset < posicaoEixo And colunaOffset2 < 0 Then
                 ' The only OFFSET lies left of the axis. Left numbering starts after it and counts
                 ' down to 1 at the axis; right numbering runs to the last column.
-                master = posicaoEixo - ContaOFFSET - 1
-                For p2 = ContaOFFSET + 1 To posicaoEixo - 1
+                master = posicaoEixo - colunaOffset - 1
+                For p2 = colunaOffset + 1 To posicaoEixo - 1
                     DataExtractorNotaDeServico.matrizNSCompacta(0, p2) = master
                     master = master - 1
                 Next p2
@@ -1731,19 +1731,19 @@ Public Module ReportWriter
         End If
 
         'caso o eixo seja positivo, o offset ficara negativo
-        If SinalNegativo > 0 And posicaoEixo < 0 Then
+        If colunaNegativa > 0 And posicaoEixo < 0 Then
             'situacao 1 : tem OFFSET direita e OFFSET esquerda
-            If ContaOFFSET > 0 And ContaOFFSET1 > 0 Then
-                ' No point sits exactly on the axis; it falls between SinalNegativo and
-                ' SinalNegativo + 1. The second loop starts at SinalNegativo + 1 and overwrites
+            If colunaOffset > 0 And colunaOffset2 > 0 Then
+                ' No point sits exactly on the axis; it falls between colunaNegativa and
+                ' colunaNegativa + 1. The second loop starts at colunaNegativa + 1 and overwrites
                 ' the label the first loop gave that column, leaving it at 1.
-                master = SinalNegativo - ContaOFFSET
-                For p2 = ContaOFFSET + 1 To SinalNegativo + 1
+                master = colunaNegativa - colunaOffset
+                For p2 = colunaOffset + 1 To colunaNegativa + 1
                     DataExtractorNotaDeServico.matrizNSCompacta(0, p2) = master
                     master = master - 1
                 Next p2
                 master = 1
-                For p2 = SinalNegativo + 1 To ContaOFFSET1 - 1
+                For p2 = colunaNegativa + 1 To colunaOffset2 - 1
                     DataExtractorNotaDeServico.matrizNSCompacta(0, p2) = master
                     master = master + 1
                 Next p2
@@ -1751,49 +1751,49 @@ Public Module ReportWriter
             End If
 
             'situacao 2 : não tem OFFSET direita e OFFSET esquerda
-            If ContaOFFSET < 0 And ContaOFFSET1 < 0 Then
-                ' Example: SinalNegativo = 2 and contaColuna = 4 give columns 1..4 the labels 2,
+            If colunaOffset < 0 And colunaOffset2 < 0 Then
+                ' Example: colunaNegativa = 2 and contaColuna = 4 give columns 1..4 the labels 2,
                 ' 1, 1, 2.
-                master = SinalNegativo
-                For p2 = 1 To SinalNegativo
+                master = colunaNegativa
+                For p2 = 1 To colunaNegativa
                     DataExtractorNotaDeServico.matrizNSCompacta(0, p2) = master
                     master = master - 1
                 Next p2
                 master = 1
-                For p2 = SinalNegativo + 1 To DataExtractorNotaDeServico.contaColuna
+                For p2 = colunaNegativa + 1 To DataExtractorNotaDeServico.contaColuna
                     DataExtractorNotaDeServico.matrizNSCompacta(0, p2) = master
                     master = master + 1
                 Next p2
             End If
 
             'situacao 3 : tem OFFSET direita mas não tem OFFSET esquerda
-            If ContaOFFSET > 0 And ContaOFFSET > SinalNegativo And ContaOFFSET1 < 0 Then
-                ' master only moves away from SinalNegativo; at p2 = SinalNegativo it stays the
-                ' same. Example: SinalNegativo = 2 and ContaOFFSET = 5 give columns 1..4 the
+            If colunaOffset > 0 And colunaOffset > colunaNegativa And colunaOffset2 < 0 Then
+                ' master only moves away from colunaNegativa; at p2 = colunaNegativa it stays the
+                ' same. Example: colunaNegativa = 2 and colunaOffset = 5 give columns 1..4 the
                 ' labels 2, 1, 1, 2.
-                master = SinalNegativo
-                For p2 = 1 To ContaOFFSET - 1
+                master = colunaNegativa
+                For p2 = 1 To colunaOffset - 1
                     DataExtractorNotaDeServico.matrizNSCompacta(0, p2) = master
-                    If p2 < SinalNegativo Then
+                    If p2 < colunaNegativa Then
                         master = master - 1
                     End If
-                    If p2 > SinalNegativo Then
+                    If p2 > colunaNegativa Then
                         master = master + 1
                     End If
                 Next p2
             End If
 
             'situacao 4 : tem OFFSET esquerda mas não tem OFFSET direita
-            If ContaOFFSET > 0 And ContaOFFSET < SinalNegativo And ContaOFFSET1 < 0 Then
-                ' Example: ContaOFFSET = 1 and SinalNegativo = 3 give columns 2, 3 the labels 2,
+            If colunaOffset > 0 And colunaOffset < colunaNegativa And colunaOffset2 < 0 Then
+                ' Example: colunaOffset = 1 and colunaNegativa = 3 give columns 2, 3 the labels 2,
                 ' 1, and the columns after them 1, 2, and so on.
-                master = SinalNegativo - ContaOFFSET
-                For p2 = ContaOFFSET + 1 To SinalNegativo
+                master = colunaNegativa - colunaOffset
+                For p2 = colunaOffset + 1 To colunaNegativa
                     DataExtractorNotaDeServico.matrizNSCompacta(0, p2) = master
                     master = master - 1
                 Next p2
                 master = 1
-                For p2 = SinalNegativo + 1 To DataExtractorNotaDeServico.contaColuna
+                For p2 = colunaNegativa + 1 To DataExtractorNotaDeServico.contaColuna
                     DataExtractorNotaDeServico.matrizNSCompacta(0, p2) = master
                     master = master + 1
                 Next p2
