@@ -933,16 +933,16 @@ Partial Public Module ReportWriter
 
       Dim e1 As Long
       Dim k1 As Long
-      Dim m2 As String
+      Dim sTextoDist As String
       Dim l1 As Integer
-      Dim p1 As Integer
-      Dim g1 As Double
-      Dim g2 As Double
-      Dim d1 As String
+      Dim nDistLen As Integer
+      Dim dDist As Double
+      Dim dDistSeguinte As Double
+      Dim sDistValor As String
       Dim colunaEixo As Integer
-      Dim e2 As String
-      Dim e3 As String
-      Dim e4 As String
+      Dim sTrocaPto As String
+      Dim sTrocaDist As String
+      Dim sTrocaCota As String
       Dim colunaOffset As Integer
       Dim colunaNegativa As Integer
 
@@ -985,26 +985,26 @@ Partial Public Module ReportWriter
       ' while "1,5m" would sort as 1.
       Do Until k1 <= 1
          For l1 = 1 To k1 - 1
-            m2 = DataExtractorNotaDeServico.matrizNSCompacta(1, l1)
-            p1 = Len(m2)
-            d1 = Mid(m2, 1, p1 - 1)
-            g1 = Val(d1)
+            sTextoDist = DataExtractorNotaDeServico.matrizNSCompacta(1, l1)
+            nDistLen = Len(sTextoDist)
+            sDistValor = Mid(sTextoDist, 1, nDistLen - 1)
+            dDist = Val(sDistValor)
 
-            m2 = DataExtractorNotaDeServico.matrizNSCompacta(1, l1 + 1)
-            p1 = Len(m2)
-            d1 = Mid(m2, 1, p1 - 1)
-            g2 = Val(d1)
+            sTextoDist = DataExtractorNotaDeServico.matrizNSCompacta(1, l1 + 1)
+            nDistLen = Len(sTextoDist)
+            sDistValor = Mid(sTextoDist, 1, nDistLen - 1)
+            dDistSeguinte = Val(sDistValor)
 
-            If g1 > g2 Then
-               e2 = DataExtractorNotaDeServico.matrizNSCompacta(0, l1)
-               e3 = DataExtractorNotaDeServico.matrizNSCompacta(1, l1)
-               e4 = DataExtractorNotaDeServico.matrizNSCompacta(2, l1)
+            If dDist > dDistSeguinte Then
+               sTrocaPto = DataExtractorNotaDeServico.matrizNSCompacta(0, l1)
+               sTrocaDist = DataExtractorNotaDeServico.matrizNSCompacta(1, l1)
+               sTrocaCota = DataExtractorNotaDeServico.matrizNSCompacta(2, l1)
                DataExtractorNotaDeServico.matrizNSCompacta(0, l1) = DataExtractorNotaDeServico.matrizNSCompacta(0, l1 + 1)
                DataExtractorNotaDeServico.matrizNSCompacta(1, l1) = DataExtractorNotaDeServico.matrizNSCompacta(1, l1 + 1)
                DataExtractorNotaDeServico.matrizNSCompacta(2, l1) = DataExtractorNotaDeServico.matrizNSCompacta(2, l1 + 1)
-               DataExtractorNotaDeServico.matrizNSCompacta(0, l1 + 1) = e2
-               DataExtractorNotaDeServico.matrizNSCompacta(1, l1 + 1) = e3
-               DataExtractorNotaDeServico.matrizNSCompacta(2, l1 + 1) = e4
+               DataExtractorNotaDeServico.matrizNSCompacta(0, l1 + 1) = sTrocaPto
+               DataExtractorNotaDeServico.matrizNSCompacta(1, l1 + 1) = sTrocaDist
+               DataExtractorNotaDeServico.matrizNSCompacta(2, l1 + 1) = sTrocaCota
             End If
          Next
          k1 = k1 - 1
@@ -1049,12 +1049,12 @@ Partial Public Module ReportWriter
          cdist = DataExtractorNotaDeServico.matrizNSCompacta(1, k1)
          cdistlen = Len(cdist)
          cdistvalor = Mid(cdist, 1, cdistlen - 1)
-         g1 = Val(cdistvalor)
+         dDist = Val(cdistvalor)
 
 
          ' After the sort, colunaNegativa ends as the last negative column. colunaNegativa starts at 0, so "colunaNegativa >
          ' 0" below means at least one negative distance was seen.
-         If g1 < 0 Then colunaNegativa = k1
+         If dDist < 0 Then colunaNegativa = k1
 
          ' Only the literal "0m" marks the centreline; "0.0m" does not. The sort puts zero after
          ' all negatives, so resetting colunaNegativa here keeps the colunaNegativa block below from running when an
