@@ -174,12 +174,12 @@ Public Module ReportWriter
             ' Keeps the assembly's folder; "/logotipo.jpg" is appended with a forward slash, which
             ' Windows file APIs accept like "\".
             caminho = caminho.Substring(0, caminho.LastIndexOf(IO.Path.DirectorySeparatorChar))
-            Dim logoPicExists As String = caminho & "/logotipo.jpg"
-            If File.Exists(logoPicExists) Then
+            Dim caminhoLogo As String = caminho & "/logotipo.jpg"
+            If File.Exists(caminhoLogo) Then
                 Dim shapes As Excel.Pictures
 
                 shapes = xlApp.ActiveSheet.Pictures
-                shapes.Insert(logoPicExists)
+                shapes.Insert(caminhoLogo)
 
                 ' Size scaled by 72/96: a height of 480 gives 360.
                 Dim mWidth As Double = shapes.Item(1).Width * 72 / 96
