@@ -307,7 +307,7 @@ Partial Public Module ReportWriter
 
          Dim iRow As Integer
          Dim iCol As Integer
-         Dim iTexto As String = ""
+         Dim sTitulo As String = ""
 
          With xlWorkSheet.Cells(lastrow, 1)
             .FormulaR1C1 = oProfile.Name
@@ -320,20 +320,20 @@ Partial Public Module ReportWriter
             For iRow = 1 To 5
                Select Case iRow
                   Case 1
-                     iTexto = " Curva Nº "
+                     sTitulo = " Curva Nº "
                   Case 2
-                     iTexto = " Ponto "
+                     sTitulo = " Ponto "
                   Case 3
-                     iTexto = " Estaca "
+                     sTitulo = " Estaca "
                   Case 4
-                     iTexto = " Cota "
+                     sTitulo = " Cota "
                   Case 5
-                     iTexto = " Declividade "
+                     sTitulo = " Declividade "
                End Select
                With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, iRow), xlWorkSheet.Cells(lastrow + 1, iRow))
                   .Interior.Color = RGB(211, 211, 211)
                   .Merge()
-                  .FormulaR1C1 = iTexto
+                  .FormulaR1C1 = sTitulo
                   .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
                   .Borders.Color = RGB(0, 0, 0)
                End With
@@ -412,12 +412,12 @@ Partial Public Module ReportWriter
                If rowspan > 0 Then
                   rowspan = rowspan - 1
                End If
-               Dim minhaCelula1 As Excel.Range = xlWorkSheet.Range(xlWorkSheet.Cells(lastrow + iRow, iCol + 1), xlWorkSheet.Cells(lastrow + iRow + rowspan, iCol + 1))
+               Dim celula As Excel.Range = xlWorkSheet.Range(xlWorkSheet.Cells(lastrow + iRow, iCol + 1), xlWorkSheet.Cells(lastrow + iRow + rowspan, iCol + 1))
                If rowspan > 0 Then
-                  minhaCelula1.Merge()
+                  celula.Merge()
                End If
 
-               With minhaCelula1
+               With celula
                   .FormulaR1C1 = DataExtractorAlinhamentoVertical.matrizDadosFinais(iRow, iCol)
                   .Font.Size = 10
                   .Font.Name = "Arial Unicode MS"
@@ -553,7 +553,7 @@ Partial Public Module ReportWriter
 
          Dim iRow As Integer
          Dim iCol As Integer
-         Dim iTexto As String = ""
+         Dim sTitulo As String = ""
 
          With xlWorkSheet.Cells(lastrow, 1)
             .FormulaR1C1 = "Alinhamento: " & oAlignment.Name
@@ -603,28 +603,28 @@ Partial Public Module ReportWriter
          For iRow = 5 To 13
             Select Case iRow
                Case 5
-                  iTexto = " CC "
+                  sTitulo = " CC "
                Case 6
-                  iTexto = " TE ou PC "
+                  sTitulo = " TE ou PC "
                Case 7
-                  iTexto = " EC "
+                  sTitulo = " EC "
                Case 8
-                  iTexto = " CE "
+                  sTitulo = " CE "
                Case 9
-                  iTexto = " ET ou PT "
+                  sTitulo = " ET ou PT "
                Case 10
-                  iTexto = " INICIAL/TE/PC "
+                  sTitulo = " INICIAL/TE/PC "
                Case 11
-                  iTexto = " EC "
+                  sTitulo = " EC "
                Case 12
-                  iTexto = " CE "
+                  sTitulo = " CE "
                Case 13
-                  iTexto = " ET/PT/FIM "
+                  sTitulo = " ET/PT/FIM "
             End Select
 
             With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow + 1, iRow), xlWorkSheet.Cells(lastrow + 1, iRow))
                .Interior.Color = RGB(211, 211, 211)
-               .FormulaR1C1 = iTexto
+               .FormulaR1C1 = sTitulo
                .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
                .Borders.Color = RGB(0, 0, 0)
             End With
@@ -646,12 +646,12 @@ Partial Public Module ReportWriter
                If rowspan > 0 Then
                   rowspan = rowspan - 1
                End If
-               Dim minhaCelula1 As Excel.Range = xlWorkSheet.Range(xlWorkSheet.Cells(lastrow + iRow, iCol + 1), xlWorkSheet.Cells(lastrow + iRow + rowspan, iCol + 1))
+               Dim celula As Excel.Range = xlWorkSheet.Range(xlWorkSheet.Cells(lastrow + iRow, iCol + 1), xlWorkSheet.Cells(lastrow + iRow + rowspan, iCol + 1))
                If rowspan > 0 Then
-                  minhaCelula1.Merge()
+                  celula.Merge()
                End If
 
-               With minhaCelula1
+               With celula
                   .FormulaR1C1 = DataExtractorAlinhamentoHorizontal.dadosfinais(iRow, iCol)
                   .Font.Size = 10
                   .Font.Name = "Arial Unicode MS"
@@ -660,7 +660,7 @@ Partial Public Module ReportWriter
                   Select Case iCol + 1
                      Case 1
                      Case 3, 5, 6, 7, 8, 9
-                        minhaCelula1.NumberFormat = "#.##0,0000"
+                        celula.NumberFormat = "#.##0,0000"
                   End Select
 
                End With
@@ -711,7 +711,7 @@ Partial Public Module ReportWriter
 
          Dim iRow As Integer
          Dim iCol As Integer
-         Dim iTexto As String = ""
+         Dim sTitulo As String = ""
 
          With xlWorkSheet.Cells(lastrow, 1)
             .FormulaR1C1 = "Alinhamento: " & oAlignment.Name
@@ -753,32 +753,32 @@ Partial Public Module ReportWriter
          For iRow = 3 To 13
             Select Case iRow
                Case 3
-                  iTexto = " Lc "
+                  sTitulo = " Lc "
                Case 4
-                  iTexto = " Ang. Espiral "
+                  sTitulo = " Ang. Espiral "
                Case 5
-                  iTexto = " Xc "
+                  sTitulo = " Xc "
                Case 6
-                  iTexto = " Yc "
+                  sTitulo = " Yc "
                Case 7
-                  iTexto = " TI "
+                  sTitulo = " TI "
                Case 8
-                  iTexto = " Tc "
+                  sTitulo = " Tc "
                Case 9
-                  iTexto = " Ts "
+                  sTitulo = " Ts "
                Case 10
-                  iTexto = " R "
+                  sTitulo = " R "
                Case 11
-                  iTexto = " Ac "
+                  sTitulo = " Ac "
                Case 12
-                  iTexto = " T "
+                  sTitulo = " T "
                Case 13
-                  iTexto = " D "
+                  sTitulo = " D "
             End Select
 
             With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow + 1, iRow), xlWorkSheet.Cells(lastrow + 1, iRow))
                .Interior.Color = RGB(211, 211, 211)
-               .FormulaR1C1 = iTexto
+               .FormulaR1C1 = sTitulo
                .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
                .Borders.Color = RGB(0, 0, 0)
             End With
@@ -800,12 +800,12 @@ Partial Public Module ReportWriter
                If rowspan > 0 Then
                   rowspan = rowspan - 1
                End If
-               Dim minhaCelula1 As Excel.Range = xlWorkSheet.Range(xlWorkSheet.Cells(lastrow + iRow, iCol + 1), xlWorkSheet.Cells(lastrow + iRow + rowspan, iCol + 1))
+               Dim celula As Excel.Range = xlWorkSheet.Range(xlWorkSheet.Cells(lastrow + iRow, iCol + 1), xlWorkSheet.Cells(lastrow + iRow + rowspan, iCol + 1))
                If rowspan > 0 Then
-                  minhaCelula1.Merge()
+                  celula.Merge()
                End If
 
-               With minhaCelula1
+               With celula
                   .FormulaR1C1 = DataExtractorAlinhamentoHorizontal.matrizFinalPE(iRow, iCol)
                   .Font.Size = 10
                   .Font.Name = "Arial Unicode MS"
@@ -868,7 +868,7 @@ Partial Public Module ReportWriter
          PreencheEstilos()
 
          Dim iRow As Integer
-         Dim iTexto As String = ""
+         Dim sTitulo As String = ""
          ' The first station block starts at the row passed in.
          local_Lastrow = lastrow
          lastrow = lastrow + 2
