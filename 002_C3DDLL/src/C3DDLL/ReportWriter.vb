@@ -170,7 +170,7 @@ Partial Public Module ReportWriter
          ' Without logotipo.jpg next to the assembly, the report is written with no logo.
          If IO.File.Exists(sImagem) = True Then
             With xlApp.ActiveSheet
-               Dim Pic As Excel.Pictures = CType(xlApp.ActiveSheet.Pictures, Excel.Pictures)
+               Dim Pic As Excel.Pictures = xlApp.ActiveSheet.Pictures
                Pic.Insert(sImagem)
                ' 72/96 is the 96-dpi pixel-to-point ratio. A height of 300 becomes 225, and the
                ' row gets 233.

@@ -1463,7 +1463,7 @@ Public Module ReportWriter
             ' down five rows per table.
             local_Lastrow = lastrow
             lastrow = lastrow + 2
-            Dim oAlignment As AeccAlignment = CType(oCorridor.Baselines().Item(0), AeccBaseline).Alignment
+            Dim oAlignment As AeccAlignment = oCorridor.Baselines().Item(0).Alignment
             DataExtractorNotaDeServico.ExtractDataNSCanal(oCorridor, oBaseline, oSampleLineGroup, stationStart, stationEnd, sCodeName)
             Dim i As Integer
             Dim stationNumber As Double
