@@ -39,7 +39,7 @@ Partial Public Module ReportWriter
    ''' <summary>
    ''' Next sheet row for service-note blocks. WriteStationTable advances it by 5 per station.
    ''' </summary>
-   Public local_Lastrow As Long = 0
+   Public matrizExcelLinha As Long = 0
 
    Private Sub PreencheEstilos()
       ' TITULO
@@ -870,7 +870,7 @@ Partial Public Module ReportWriter
          Dim iRow As Integer
          Dim sTitulo As String = ""
          ' The first station block starts at the row passed in.
-         local_Lastrow = lastrow
+         matrizExcelLinha = lastrow
          lastrow = lastrow + 2
          Dim oAlignment As AeccAlignment = oCorridor.Baselines(0).Alignment
          DataExtractorNotaDeServico.ExtractDataNSCanal(oCorridor, oBaseline, oSampleLineGroup, stationStart, stationEnd, sCodeName)
@@ -889,7 +889,7 @@ Partial Public Module ReportWriter
          preencheExcel(xlWorkSheet)
          xlApp.ActiveWindow.DisplayGridlines = False
 
-         Return local_Lastrow.ToString
+         Return matrizExcelLinha.ToString
       Catch ex As Exception
          Return ex.Message
       Finally
@@ -925,7 +925,7 @@ Partial Public Module ReportWriter
    ''' <summary>
    ''' Builds one station block of the service note from matrizNSExcel rows 0..2. It drops empty
    ''' columns, sorts by distance, and renames and numbers the points. It then copies the result
-   ''' into matrizExcel at local_Lastrow. Distance and elevation strings carry a one-character
+   ''' into matrizExcel at matrizExcelLinha. Distance and elevation strings carry a one-character
    ''' suffix that is cut off. An empty string there makes Mid throw ArgumentException.
    ''' </summary>
    Private Sub WriteStationTable(arrData As Object, linhaNS As Integer, estaca As String)
@@ -1211,11 +1211,11 @@ Partial Public Module ReportWriter
       DataExtractorNotaDeServico.matrizNSExcel(0, 0) = "Pto."
       DataExtractorNotaDeServico.matrizNSExcel(1, 0) = "Dist"
       DataExtractorNotaDeServico.matrizNSExcel(2, 0) = "Cota"
-      matrizExcel(local_Lastrow, 1, 0) = "Estaca:"
-      matrizExcel(local_Lastrow, 1, 1) = "C"
-      matrizExcel(local_Lastrow, 2, 0) = estaca.Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara)
-      matrizExcel(local_Lastrow, 2, 1) = "D"
-      local_Lastrow = local_Lastrow + 1
+      matrizExcel(matrizExcelLinha, 1, 0) = "Estaca:"
+      matrizExcel(matrizExcelLinha, 1, 1) = "C"
+      matrizExcel(matrizExcelLinha, 2, 0) = estaca.Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara)
+      matrizExcel(matrizExcelLinha, 2, 1) = "D"
+      matrizExcelLinha = matrizExcelLinha + 1
       Dim colLast As Integer = 0
       e1 = 0
       Do Until e1 > 2
@@ -1223,11 +1223,11 @@ Partial Public Module ReportWriter
          Do While k1 < DataExtractorNotaDeServico.contaColuna + 1
             ' matrizNSCompacta column k1 goes to buffer column k1 + 1, so the Pto., Dist and Cota labels
             ' land in sheet column 1.
-            matrizExcel(local_Lastrow + e1, k1 + 1, 0) = DataExtractorNotaDeServico.matrizNSCompacta(e1, k1)
+            matrizExcel(matrizExcelLinha + e1, k1 + 1, 0) = DataExtractorNotaDeServico.matrizNSCompacta(e1, k1)
             If e1 = 0 Then
-               matrizExcel(local_Lastrow + e1, k1 + 1, 1) = "E"
+               matrizExcel(matrizExcelLinha + e1, k1 + 1, 1) = "E"
             End If
-            If matrizExcel(local_Lastrow + e1, k1 + 1, 0) = "EIXO" Then
+            If matrizExcel(matrizExcelLinha + e1, k1 + 1, 0) = "EIXO" Then
                ' Stores the EIXO buffer column (k1 + 1), the anchor preencheExcel aligns stations
                ' to.
                If matrizExcelLastCol1 < k1 Then
@@ -1246,14 +1246,14 @@ Partial Public Module ReportWriter
 
       ' Tags the station row and its three data rows for the border pass in preencheExcel, which
       ' acts on the first of them.
-      For e1 = local_Lastrow - 1 To local_Lastrow + 2
+      For e1 = matrizExcelLinha - 1 To matrizExcelLinha + 2
          matrizExcel(e1, 0, 1) = "B"
       Next
 
-      ' Block layout: with local_Lastrow = 10 on entry, the station row is 10 and the data rows
+      ' Block layout: with matrizExcelLinha = 10 on entry, the station row is 10 and the data rows
       ' are 11 to 13. Row 14 stays blank, and the next station starts at 15.
-      local_Lastrow = local_Lastrow + 4
-      matrizExcelLastLin = local_Lastrow
+      matrizExcelLinha = matrizExcelLinha + 4
+      matrizExcelLastLin = matrizExcelLinha
    End Sub
 
    ''' <summary>

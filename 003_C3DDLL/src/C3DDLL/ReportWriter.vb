@@ -36,7 +36,7 @@ Public Module ReportWriter
     ''' <summary>
     ''' Next matrizExcel row to fill; it is also the value AppendReportNotaDeServicoCanal returns.
     ''' </summary>
-    Public local_Lastrow As Long = 0
+    Public matrizExcelLinha As Long = 0
 
     Public estilos(5) As estilo
 
@@ -1437,7 +1437,7 @@ Public Module ReportWriter
 
     ''' <summary>
     ''' Builds stake-out tables for every station key in g_oSlopeStakeData into matrizExcel and then
-    ''' writes them to the sheet. On success it returns local_Lastrow, the row after the last table,
+    ''' writes them to the sheet. On success it returns matrizExcelLinha, the row after the last table,
     ''' as text; on failure the exception message.
     ''' </summary>
     Public Function AppendReportNotaDeServicoCanal(ByVal oCorridor As AeccCorridor, ByVal oBaseline As AeccBaseline, ByVal oSampleLineGroup As AeccSampleLineGroup, ByVal stationStart As Double, ByVal stationEnd As Double, ByVal rptName As String, ByVal sCodeName As String, ByVal lastrow As Long) As String
@@ -1459,9 +1459,9 @@ Public Module ReportWriter
             xlWorkSheet = xlWorkBook.Worksheets.Item(1)
             PreencheEstilos()
 
-            ' local_Lastrow is the write position shared with WriteStationTable, which moves it
+            ' matrizExcelLinha is the write position shared with WriteStationTable, which moves it
             ' down five rows per table.
-            local_Lastrow = lastrow
+            matrizExcelLinha = lastrow
             lastrow = lastrow + 2
             Dim oAlignment As AeccAlignment = oCorridor.Baselines().Item(0).Alignment
             DataExtractorNotaDeServico.ExtractDataNSCanal(oCorridor, oBaseline, oSampleLineGroup, stationStart, stationEnd, sCodeName)
@@ -1479,7 +1479,7 @@ Public Module ReportWriter
             preencheExcel(xlWorkSheet)
 
             xlApp.ActiveWindow.DisplayGridlines = False
-            Return local_Lastrow.ToString
+            Return matrizExcelLinha.ToString
 
         Catch ex As Exception
 
@@ -1518,7 +1518,7 @@ Public Module ReportWriter
     ''' <summary>
     ''' Builds one station table in matrizExcel from matrizNSExcel rows 0..2 (point, distance,
     ''' elevation). The steps are: compact, sort by distance, label points relative to the axis,
-    ''' then copy with layout tags and advance local_Lastrow by five rows.
+    ''' then copy with layout tags and advance matrizExcelLinha by five rows.
     ''' </summary>
     Private Sub WriteStationTable(ByVal arrData As Object, ByVal linhaNS As Integer, ByVal estaca As String)
         Dim j As Integer, master As Integer, sidepos As Integer
@@ -1805,11 +1805,11 @@ Public Module ReportWriter
         DataExtractorNotaDeServico.matrizNSExcel(0, 0) = "Pto." : DataExtractorNotaDeServico.matrizNSExcel(1, 0) = "Dist" : DataExtractorNotaDeServico.matrizNSExcel(2, 0) = "Cota"
         ' Station row of each table. Tag "C" marks the "Estaca:" label and "D" the station text;
         ' preencheCells writes both at fixed columns 1 and 2, whatever the axis shift.
-        matrizExcel(local_Lastrow, 1, 0) = "Estaca:"
-        matrizExcel(local_Lastrow, 1, 1) = "C"
-        matrizExcel(local_Lastrow, 2, 0) = estaca.Replace(rplDe, rplPara)
-        matrizExcel(local_Lastrow, 2, 1) = "D"
-        local_Lastrow = local_Lastrow + 1
+        matrizExcel(matrizExcelLinha, 1, 0) = "Estaca:"
+        matrizExcel(matrizExcelLinha, 1, 1) = "C"
+        matrizExcel(matrizExcelLinha, 2, 0) = estaca.Replace(rplDe, rplPara)
+        matrizExcel(matrizExcelLinha, 2, 1) = "D"
+        matrizExcelLinha = matrizExcelLinha + 1
         'preencher matrizEIxo Excel
         'titulos primeira linha
 
@@ -1822,13 +1822,13 @@ Public Module ReportWriter
         For j = 0 To 2
             i = 0
             While i < DataExtractorNotaDeServico.contaColuna + 1
-                matrizExcel(local_Lastrow + j, i + 1, 0) = DataExtractorNotaDeServico.matrizNSCompacta(j, i)
+                matrizExcel(matrizExcelLinha + j, i + 1, 0) = DataExtractorNotaDeServico.matrizNSCompacta(j, i)
                 ' Tag "E" marks the point-number row, which gets the integer format in
                 ' preencheCells.
-                If j = 0 Then matrizExcel(local_Lastrow + j, i + 1, 1) = "E"
+                If j = 0 Then matrizExcel(matrizExcelLinha + j, i + 1, 1) = "E"
 
                 'coloca a variavel matrizExcelLastCol1
-                If (matrizExcel(local_Lastrow + j, i + 1, 0) = "EIXO") AndAlso (matrizExcelLastCol1 < i) Then matrizExcelLastCol1 = i + 1
+                If (matrizExcel(matrizExcelLinha + j, i + 1, 0) = "EIXO") AndAlso (matrizExcelLastCol1 < i) Then matrizExcelLastCol1 = i + 1
                 'coloca a variavel matrizExcelLastCol2
                 If matrizExcelLastCol2 < i Then matrizExcelLastCol2 = i
                 i = i + 1
@@ -1840,15 +1840,15 @@ Public Module ReportWriter
         Dim linha As Long
         ' Tags column 0 of the station row and the three data rows with "B", so preencheExcel
         ' draws one box around these four rows.
-        For linha = local_Lastrow - 1 To local_Lastrow + 2
+        For linha = matrizExcelLinha - 1 To matrizExcelLinha + 2
             matrizExcel(linha, 0, 1) = "B"
         Next linha
 
-        ' Example: local_Lastrow = 10 on entry puts the station in row 10 and data in rows 11..13;
+        ' Example: matrizExcelLinha = 10 on entry puts the station in row 10 and data in rows 11..13;
         ' the next table starts at 15, leaving row 14 blank. matrizExcel has rows only up to
-        ' 65535, so local_Lastrow must stay below that.
-        local_Lastrow = local_Lastrow + 4
-        matrizExcelLastLin = local_Lastrow
+        ' 65535, so matrizExcelLinha must stay below that.
+        matrizExcelLinha = matrizExcelLinha + 4
+        matrizExcelLastLin = matrizExcelLinha
 
     End Sub
 
