@@ -134,11 +134,11 @@ Public Module DataExtractorAlinhamentoHorizontal
         Dim oAngleSettings As AeccSettingsAngle
         Dim ret As String
         oAngleSettings = DLLC3DDLLCommands.g_oAeccDb.Settings.AlignmentSettings.AmbientSettings.AngleSettings
-        Dim oAngleUnitType As AeccAngleUnitType = CType(1, AeccAngleUnitType)
+        Dim oAngleUnitType As AeccAngleUnitType = AeccAngleUnitType.aeccAngleUnitDegree
         Dim nPrecision As Integer = 6
-        Dim oRoundingType As AeccRoundingType = CType(1, AeccRoundingType)
-        Dim oFormatType As AeccFormatType = CType(3, AeccFormatType)
-        Dim oSignType As AeccSignType = CType(1, AeccSignType)   'prefixozinho
+        Dim oRoundingType As AeccRoundingType = AeccRoundingType.aeccRoundingNormal
+        Dim oFormatType As AeccFormatType = AeccFormatType.aeccFormatDegreeMinuteSecond
+        Dim oSignType As AeccSignType = AeccSignType.aeccSignNegative   'prefixozinho
 
         ret = Formata.FormatAngle(dAngle, oAngleUnitType, nPrecision, oRoundingType,
                              oFormatType, oSignType)
@@ -151,7 +151,7 @@ Public Module DataExtractorAlinhamentoHorizontal
     Public Function ExtractDataPIAlinhHorizontal(ByVal oAlignment As AeccAlignment, ByVal stationStart As Double, ByVal stationEnd As Double) As Boolean
         Dim values(4)
         Dim stations As AeccAlignmentStations
-        stations = oAlignment.GetStations(CType(0, AeccStationType), 0, 0)
+        stations = oAlignment.GetStations(AeccStationType.aeccGeometryPoint, 0, 0)
         Dim oStationSettings As AeccSettingsStation
         oStationSettings = DLLC3DDLLCommands.g_oAeccDb.Settings.AlignmentSettings.AmbientSettings.StationSettings
 
@@ -163,7 +163,7 @@ Public Module DataExtractorAlinhamentoHorizontal
         'Se o alinhamento estiver criado e a extração de PIs puder ser feita, 
         'ñ serão extraídos os dados do Início deste caso, pois a tabela estará
         'vazia com exceção do Início e Fim do alinhamento
-        If oAlignment.PointLocationEx(station2, 0.0, 0.0, easting1, northing1, elevation1) = 0 Then
+        If oAlignment.PointLocationEx(station2, 0.0, 0.0, easting1, northing1, elevation1) = AeccAlignmentReturnValue.eOk Then
 
             ' Set only when PointLocationEx returns 0; otherwise values from an earlier run
             ' remain.
@@ -174,7 +174,7 @@ Public Module DataExtractorAlinhamentoHorizontal
         End If
 
         station2 = oAlignment.EndingStation
-        If oAlignment.PointLocationEx(station2, 0.0, 0.0, easting1, northing1, elevation1) = 0 Then
+        If oAlignment.PointLocationEx(station2, 0.0, 0.0, easting1, northing1, elevation1) = AeccAlignmentReturnValue.eOk Then
 
             fimAlinhamentoEstaca = oAlignment.EndingStation
             fimAlinhamentoNorte = northing1
@@ -196,7 +196,7 @@ Public Module DataExtractorAlinhamentoHorizontal
 
         Dim values(4)
         Dim stations As AeccAlignmentStations
-        stations = oAlignment.GetStations(CType(0, AeccStationType), 0, 0)
+        stations = oAlignment.GetStations(AeccStationType.aeccGeometryPoint, 0, 0)
         Dim oStationSettings As AeccSettingsStation
         oStationSettings = DLLC3DDLLCommands.g_oAeccDb.Settings.AlignmentSettings.AmbientSettings.StationSettings
 
@@ -208,7 +208,7 @@ Public Module DataExtractorAlinhamentoHorizontal
         'Se o alinhamento estiver criado e a extração de PIs puder ser feita, 
         'ñ serão extraídos os dados do Início deste caso, pois a tabela estará
         'vazia com exceção do Início e Fim do alinhamento
-        If oAlignment.PointLocationEx(station2, 0.0, 0.0, easting1, northing1, elevation1) = 0 Then
+        If oAlignment.PointLocationEx(station2, 0.0, 0.0, easting1, northing1, elevation1) = AeccAlignmentReturnValue.eOk Then
 
             inicioAlinhamentoEstaca = oAlignment.StartingStation
             inicioAlinhamentoNorte = northing1
@@ -217,7 +217,7 @@ Public Module DataExtractorAlinhamentoHorizontal
         End If
 
         station2 = oAlignment.EndingStation
-        If oAlignment.PointLocationEx(station2, 0.0, 0.0, easting1, northing1, elevation1) = 0 Then
+        If oAlignment.PointLocationEx(station2, 0.0, 0.0, easting1, northing1, elevation1) = AeccAlignmentReturnValue.eOk Then
 
             fimAlinhamentoEstaca = oAlignment.EndingStation
             fimAlinhamentoNorte = northing1
@@ -239,9 +239,9 @@ Public Module DataExtractorAlinhamentoHorizontal
 
         unit = DLLC3DDLLCommands.g_oAeccDb.Settings.DrawingSettings.AmbientSettings.DistanceSettings.Unit
 
-        If unit = CType(3, AeccCoordinateUnitType) Then
+        If unit = AeccCoordinateUnitType.aeccCoordinateUnitFoot Then
             distUnit = "Feet"
-        ElseIf unit = CType(1, AeccCoordinateUnitType) Then
+        ElseIf unit = AeccCoordinateUnitType.aeccCoordinateUnitMeter Then
             distUnit = "Meters"
         End If
 
@@ -254,7 +254,7 @@ Public Module DataExtractorAlinhamentoHorizontal
     Public Function ExtractDataPontosNotaveis(ByVal oAlignment As AeccAlignment, ByVal stationStart As Double, ByVal stationEnd As Double) As Boolean
         Dim values(4)
         Dim stations As AeccAlignmentStations
-        stations = oAlignment.GetStations(CType(0, AeccStationType), 0, 0)
+        stations = oAlignment.GetStations(AeccStationType.aeccGeometryPoint, 0, 0)
 
         Dim oStationSettings As AeccSettingsStation
         oStationSettings = DLLC3DDLLCommands.g_oAeccDb.Settings.AlignmentSettings.AmbientSettings.StationSettings
@@ -1177,7 +1177,7 @@ Public Module DataExtractorAlinhamentoHorizontal
     Public Function ExtractDataPontosNotaveisAlinhHorizontalComplementar(ByVal oAlignment As AeccAlignment, ByVal stationStart As Double, ByVal stationEnd As Double) As Boolean
         Dim values(4)
         Dim stations As AeccAlignmentStations
-        stations = oAlignment.GetStations(CType(0, AeccStationType), 0, 0)
+        stations = oAlignment.GetStations(AeccStationType.aeccGeometryPoint, 0, 0)
         Dim oStationSettings As AeccSettingsStation
         oStationSettings = DLLC3DDLLCommands.g_oAeccDb.Settings.AlignmentSettings.AmbientSettings.StationSettings
 
