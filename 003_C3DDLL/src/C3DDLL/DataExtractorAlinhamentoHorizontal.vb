@@ -76,43 +76,36 @@ Public Module DataExtractorAlinhamentoHorizontal
     ''' </summary>
     Public Function FormatCoordSettings(ByVal dDis As Double) As String
         Dim oCoordSettings As AeccSettingsCoordinate
-        Dim ret As String
 
         oCoordSettings = DLLC3DDLLCommands.g_oAeccDb.Settings.AlignmentSettings.AmbientSettings.CoordinateSettings
 
-        ret = Formata.FormatDistance(dDis, _
+        FormatCoordSettings = Formata.FormatDistance(dDis, _
                              oCoordSettings.Unit.Value, _
                              oCoordSettings.Precision.Value, _
                              oCoordSettings.Rounding.Value, _
                              oCoordSettings.Sign.Value, _
                              True)
-
-        FormatCoordSettings = ret
     End Function
 
     Public Function FormatDistSettings(ByVal dDis As Double) As String
         Dim oDistSettings As AeccSettingsDistance
-        Dim ret As String
 
         oDistSettings = DLLC3DDLLCommands.g_oAeccDb.Settings.AlignmentSettings.AmbientSettings.DistanceSettings
 
-        ret = Formata.FormatDistance(dDis, _
+        FormatDistSettings = Formata.FormatDistance(dDis, _
                              oDistSettings.Unit.Value, _
                              oDistSettings.Precision.Value, _
                              oDistSettings.Rounding.Value, _
                              oDistSettings.Sign.Value, _
                              True)
-
-        FormatDistSettings = ret
     End Function
 
     Public Function FormatDirSettings(ByVal dDirection As Double) As String
         Dim oDirectionSettings As AeccSettingsDirection
-        Dim ret As String
 
         oDirectionSettings = DLLC3DDLLCommands.g_oAeccDb.Settings.AlignmentSettings.AmbientSettings.DirectionSettings
 
-        ret = Formata.FormatDirection(dDirection, _
+        FormatDirSettings = Formata.FormatDirection(dDirection, _
                               oDirectionSettings.Unit.Value, _
                               oDirectionSettings.Precision.Value, _
                               oDirectionSettings.Rounding.Value, _
@@ -122,8 +115,6 @@ Public Module DataExtractorAlinhamentoHorizontal
                               oDirectionSettings.Sign.Value, _
                               oDirectionSettings.MeasurementType.Value, _
                               oDirectionSettings.BearingQuadrant.Value)
-
-        FormatDirSettings = ret
     End Function
 
     ''' <summary>
@@ -132,7 +123,6 @@ Public Module DataExtractorAlinhamentoHorizontal
     ''' </summary>
     Public Function FormatDirSettings2(ByVal dAngle As Double) As String
         Dim oAngleSettings As AeccSettingsAngle
-        Dim ret As String
         oAngleSettings = DLLC3DDLLCommands.g_oAeccDb.Settings.AlignmentSettings.AmbientSettings.AngleSettings
         Dim oAngleUnitType As AeccAngleUnitType = AeccAngleUnitType.aeccAngleUnitDegree
         Dim nPrecision As Integer = 6
@@ -140,9 +130,8 @@ Public Module DataExtractorAlinhamentoHorizontal
         Dim oFormatType As AeccFormatType = AeccFormatType.aeccFormatDegreeMinuteSecond
         Dim oSignType As AeccSignType = AeccSignType.aeccSignNegative   'prefixozinho
 
-        ret = Formata.FormatAngle(dAngle, oAngleUnitType, nPrecision, oRoundingType,
+        Return Formata.FormatAngle(dAngle, oAngleUnitType, nPrecision, oRoundingType,
                              oFormatType, oSignType)
-        Return ret
     End Function
 
     ''' <summary>
