@@ -138,7 +138,7 @@ Namespace C3DDLL
                                                   oDirSettings.BearingQuadrant.Value)
         End Function
 
-        Public Function FormatDirSettings2(ByVal dAngle As Double) As String
+        Public Function FormatAngleDMS(ByVal dAngle As Double) As String
 
             Dim oAngleSettings As AeccSettingsAngle
 
@@ -152,7 +152,7 @@ Namespace C3DDLL
             Dim oFormat As AeccFormatType = AeccFormatType.aeccFormatDegreeMinuteSecond
             Dim oSign As AeccSignType = AeccSignType.aeccSignNegative
 
-            FormatDirSettings2 = Formata.FormatAngle(dAngle, oAngleUnit, iPrecision, oRounding, oFormat, oSign)
+            FormatAngleDMS = Formata.FormatAngle(dAngle, oAngleUnit, iPrecision, oRounding, oFormat, oSign)
 
         End Function
 
@@ -646,8 +646,8 @@ Namespace C3DDLL
                         matrizAzimute(linhaAZM, 0) = tan.StartingStation
                         matrizAzimute(linhaAZM, 1) = tan.EndingStation
                         ' The direction is stored already formatted as text, in the fixed format
-                        ' of FormatDirSettings2.
-                        matrizAzimute(linhaAZM, 2) = FormatDirSettings2(tan.Direction)
+                        ' of FormatAngleDMS.
+                        matrizAzimute(linhaAZM, 2) = FormatAngleDMS(tan.Direction)
                         ' The PI at the tangent's end, which the merge hands to the row that starts
                         ' there (columns 15 and 16).
                         matrizAzimute(linhaAZM, 3) = tan.PINorthing
@@ -1549,7 +1549,7 @@ Namespace C3DDLL
                         matrizPontosExtras(linhaPontosExtras, 12) = arc.Delta
                         matrizPontosExtras(linhaPontosExtras, 13) = arc.ExternalTangent
                         matrizPontosExtras(linhaPontosExtras, 14) = arc.Length
-                        matrizPontosExtras(linhaPontosExtras, 23) = FormatDirSettings2(arc.DeflectedAngle)
+                        matrizPontosExtras(linhaPontosExtras, 23) = FormatAngleDMS(arc.DeflectedAngle)
 
                         linhaPontosExtras = linhaPontosExtras + 1
 
@@ -1614,7 +1614,7 @@ Namespace C3DDLL
                         matrizPontosExtras(linhaPontosExtras, 13) = scsGroup.Arc.ExternalTangent
                         matrizPontosExtras(linhaPontosExtras, 14) = scsGroup.Arc.Length
 
-                        matrizPontosExtras(linhaPontosExtras, 23) = FormatDirSettings2(scsGroup.Arc.DeflectedAngle)
+                        matrizPontosExtras(linhaPontosExtras, 23) = FormatAngleDMS(scsGroup.Arc.DeflectedAngle)
 
                         linhaPontosExtras = linhaPontosExtras + 1
 
@@ -1646,7 +1646,7 @@ Namespace C3DDLL
                         matrizPontosExtras(linhaPontosExtras, 13) = scGroup.ArcOut.ExternalTangent
                         matrizPontosExtras(linhaPontosExtras, 14) = scGroup.ArcOut.Length
 
-                        matrizPontosExtras(linhaPontosExtras, 23) = FormatDirSettings2(scGroup.ArcOut.DeflectedAngle)
+                        matrizPontosExtras(linhaPontosExtras, 23) = FormatAngleDMS(scGroup.ArcOut.DeflectedAngle)
 
                         linhaPontosExtras = linhaPontosExtras + 1
 
@@ -1677,7 +1677,7 @@ Namespace C3DDLL
                         matrizPontosExtras(linhaPontosExtras, 13) = csGroup.ArcIn.ExternalTangent
                         matrizPontosExtras(linhaPontosExtras, 14) = csGroup.ArcIn.Length
 
-                        matrizPontosExtras(linhaPontosExtras, 23) = FormatDirSettings2(csGroup.ArcIn.DeflectedAngle)
+                        matrizPontosExtras(linhaPontosExtras, 23) = FormatAngleDMS(csGroup.ArcIn.DeflectedAngle)
 
                         linhaPontosExtras = linhaPontosExtras + 1
 
@@ -1744,7 +1744,7 @@ Namespace C3DDLL
 
                     If matrizPontosExtras(i, 6) <> Nothing Then
 
-                        matrizFinalPE(linhaFinalPE, 3) = FormatDirSettings2(matrizPontosExtras(i, 6)).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara)
+                        matrizFinalPE(linhaFinalPE, 3) = FormatAngleDMS(matrizPontosExtras(i, 6)).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara)
 
                     Else
 
@@ -1835,7 +1835,7 @@ Namespace C3DDLL
 
                     If matrizPontosExtras(i, 18) <> Nothing Then
 
-                        matrizFinalPE(linhaFinalPE, 3) = FormatDirSettings2(matrizPontosExtras(i, 18)).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara)
+                        matrizFinalPE(linhaFinalPE, 3) = FormatAngleDMS(matrizPontosExtras(i, 18)).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara)
 
                     Else
 
@@ -1894,7 +1894,7 @@ Namespace C3DDLL
 
                     ' The curve cells sit on the first row of the pair with a span of 2.
                     matrizFinalPE(linhaFinalPE, 9) = matrizPontosExtras(i, 4)
-                    matrizFinalPE(linhaFinalPE, 10) = FormatDirSettings2(matrizPontosExtras(i, 12)).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara)
+                    matrizFinalPE(linhaFinalPE, 10) = FormatAngleDMS(matrizPontosExtras(i, 12)).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara)
                     matrizFinalPE(linhaFinalPE, 11) = matrizPontosExtras(i, 13)
                     matrizFinalPE(linhaFinalPE, 12) = matrizPontosExtras(i, 14)
 

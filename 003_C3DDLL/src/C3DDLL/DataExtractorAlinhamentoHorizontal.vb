@@ -121,7 +121,7 @@ Public Module DataExtractorAlinhamentoHorizontal
     ''' Formats with fixed unit, rounding, format and sign codes and 6 decimals, so the drawing's
     ''' angle settings do not change the result.
     ''' </summary>
-    Public Function FormatDirSettings2(ByVal dAngle As Double) As String
+    Public Function FormatAngleDMS(ByVal dAngle As Double) As String
         Dim oAngleSettings As AeccSettingsAngle
         oAngleSettings = DLLC3DDLLCommands.g_oAeccDb.Settings.AlignmentSettings.AmbientSettings.AngleSettings
         Dim oAngleUnitType As AeccAngleUnitType = AeccAngleUnitType.aeccAngleUnitDegree
@@ -146,28 +146,28 @@ Public Module DataExtractorAlinhamentoHorizontal
 
 
         ReDim g_oAlignDataArr2(stations.Count)
-        Dim station2 As Double = oAlignment.StartingStation
-        Dim northing1, easting1, elevation1 As Double
+        Dim endpointStation As Double = oAlignment.StartingStation
+        Dim endpointNorthing, endpointEasting, endpointElevation As Double
 
         'Se o alinhamento estiver criado e a extração de PIs puder ser feita, 
         'ñ serão extraídos os dados do Início deste caso, pois a tabela estará
         'vazia com exceção do Início e Fim do alinhamento
-        If oAlignment.PointLocationEx(station2, 0.0, 0.0, easting1, northing1, elevation1) = AeccAlignmentReturnValue.eOk Then
+        If oAlignment.PointLocationEx(endpointStation, 0.0, 0.0, endpointEasting, endpointNorthing, endpointElevation) = AeccAlignmentReturnValue.eOk Then
 
             ' Set only when PointLocationEx returns 0; otherwise values from an earlier run
             ' remain.
             inicioAlinhamentoEstaca = oAlignment.StartingStation
-            inicioAlinhamentoNorte = northing1
-            inicioAlinhamentoEste = easting1
+            inicioAlinhamentoNorte = endpointNorthing
+            inicioAlinhamentoEste = endpointEasting
 
         End If
 
-        station2 = oAlignment.EndingStation
-        If oAlignment.PointLocationEx(station2, 0.0, 0.0, easting1, northing1, elevation1) = AeccAlignmentReturnValue.eOk Then
+        endpointStation = oAlignment.EndingStation
+        If oAlignment.PointLocationEx(endpointStation, 0.0, 0.0, endpointEasting, endpointNorthing, endpointElevation) = AeccAlignmentReturnValue.eOk Then
 
             fimAlinhamentoEstaca = oAlignment.EndingStation
-            fimAlinhamentoNorte = northing1
-            fimAlinhamentoEste = easting1
+            fimAlinhamentoNorte = endpointNorthing
+            fimAlinhamentoEste = endpointEasting
 
         End If
         ExtractDataPIAlinhHorizontal = False
@@ -191,26 +191,26 @@ Public Module DataExtractorAlinhamentoHorizontal
 
 
         ReDim g_oAlignDataArr2(stations.Count)
-        Dim station2 As Double = oAlignment.StartingStation
-        Dim northing1, easting1, elevation1 As Double
+        Dim endpointStation As Double = oAlignment.StartingStation
+        Dim endpointNorthing, endpointEasting, endpointElevation As Double
 
         'Se o alinhamento estiver criado e a extração de PIs puder ser feita, 
         'ñ serão extraídos os dados do Início deste caso, pois a tabela estará
         'vazia com exceção do Início e Fim do alinhamento
-        If oAlignment.PointLocationEx(station2, 0.0, 0.0, easting1, northing1, elevation1) = AeccAlignmentReturnValue.eOk Then
+        If oAlignment.PointLocationEx(endpointStation, 0.0, 0.0, endpointEasting, endpointNorthing, endpointElevation) = AeccAlignmentReturnValue.eOk Then
 
             inicioAlinhamentoEstaca = oAlignment.StartingStation
-            inicioAlinhamentoNorte = northing1
-            inicioAlinhamentoEste = easting1
+            inicioAlinhamentoNorte = endpointNorthing
+            inicioAlinhamentoEste = endpointEasting
 
         End If
 
-        station2 = oAlignment.EndingStation
-        If oAlignment.PointLocationEx(station2, 0.0, 0.0, easting1, northing1, elevation1) = AeccAlignmentReturnValue.eOk Then
+        endpointStation = oAlignment.EndingStation
+        If oAlignment.PointLocationEx(endpointStation, 0.0, 0.0, endpointEasting, endpointNorthing, endpointElevation) = AeccAlignmentReturnValue.eOk Then
 
             fimAlinhamentoEstaca = oAlignment.EndingStation
-            fimAlinhamentoNorte = northing1
-            fimAlinhamentoEste = easting1
+            fimAlinhamentoNorte = endpointNorthing
+            fimAlinhamentoEste = endpointEasting
 
         End If
         ExtractDataPIAlinhHorizComplementar = False
@@ -265,7 +265,7 @@ Public Module DataExtractorAlinhamentoHorizontal
         Dim linhaEstrutura As Integer = 0
         Dim daFinal As Double
         Dim daInicial As Double
-        Dim pto1, pto2 As Double
+        Dim estacaEstrutura, estacaCurva As Double
         Dim linhaCentro As Integer
         Dim linhaElemento As Integer
 
@@ -523,7 +523,7 @@ Public Module DataExtractorAlinhamentoHorizontal
                     ' easting.
                     matrizAzimute(linhaAZM, 0) = parcela.StartingStation 'Salva a estaca inicial
                     matrizAzimute(linhaAZM, 1) = parcela.EndingStation 'Salva a estaca final
-                    matrizAzimute(linhaAZM, 2) = FormatDirSettings2(parcela.Direction) ' Salva o valor da direção
+                    matrizAzimute(linhaAZM, 2) = FormatAngleDMS(parcela.Direction) ' Salva o valor da direção
                     matrizAzimute(linhaAZM, 3) = parcela.PINorthing
                     matrizAzimute(linhaAZM, 4) = parcela.PIEasting
                     linhaAZM = linhaAZM + 1
@@ -718,19 +718,19 @@ Public Module DataExtractorAlinhamentoHorizontal
             For l = 0 To linhaCurva - 1
 
                 For k = 0 To linhaEstrutura - 1
-                    pto1 = 0
+                    estacaEstrutura = 0
                     ' A row with an EC matches on its EC station (column 6); other rows match on
-                    ' their start station. pto1 is reset to 0 each time, so a row with no start
+                    ' their start station. estacaEstrutura is reset to 0 each time, so a row with no start
                     ' matches only a curve starting at 0.0000.
                     If matrizTodasEstruturas(k, 6) Is Nothing Then
 
-                        pto2 = Format(CDbl(matrizCurva(l, 0)), "#0.0000")
+                        estacaCurva = Format(CDbl(matrizCurva(l, 0)), "#0.0000")
 
                         If Not matrizTodasEstruturas(k, 0) Is Nothing Then
-                            pto1 = Format(CDbl(matrizTodasEstruturas(k, 0)), "#0.0000")
+                            estacaEstrutura = Format(CDbl(matrizTodasEstruturas(k, 0)), "#0.0000")
                         End If
 
-                        If pto2 = pto1 Then
+                        If estacaCurva = estacaEstrutura Then
                             matrizTodasEstruturas(k, 17) = matrizCurva(l, 0)
                             matrizTodasEstruturas(k, 18) = matrizCurva(l, 1)
                             matrizTodasEstruturas(k, 19) = matrizCurva(l, 2)
@@ -738,11 +738,11 @@ Public Module DataExtractorAlinhamentoHorizontal
                         End If
 
                     Else
-                        pto2 = Format(CDbl(matrizCurva(l, 0)), "#0.0000")
+                        estacaCurva = Format(CDbl(matrizCurva(l, 0)), "#0.0000")
                         If Not matrizTodasEstruturas(k, 6) Is Nothing Then
-                            pto1 = Format(CDbl(matrizTodasEstruturas(k, 6)), "#0.0000")
+                            estacaEstrutura = Format(CDbl(matrizTodasEstruturas(k, 6)), "#0.0000")
                         End If
-                        If pto2 = pto1 Then
+                        If estacaCurva = estacaEstrutura Then
                             matrizTodasEstruturas(k, 17) = matrizCurva(l, 0)
                             matrizTodasEstruturas(k, 18) = matrizCurva(l, 1)
                             matrizTodasEstruturas(k, 19) = matrizCurva(l, 2)
@@ -760,16 +760,16 @@ Public Module DataExtractorAlinhamentoHorizontal
             For l = 0 To linhaSCS - 1
 
                 For k = 0 To linhaEstrutura - 1
-                    pto1 = 0
+                    estacaEstrutura = 0
                     If matrizTodasEstruturas(k, 6) Is Nothing Then
 
-                        pto2 = Format(CDbl(matrizEspiralCurvaEspiral(l, 0)), "#0.0000")
+                        estacaCurva = Format(CDbl(matrizEspiralCurvaEspiral(l, 0)), "#0.0000")
 
                         If Not matrizTodasEstruturas(k, 0) Is Nothing Then
-                            pto1 = Format(CDbl(matrizTodasEstruturas(k, 0)), "#0.0000")
+                            estacaEstrutura = Format(CDbl(matrizTodasEstruturas(k, 0)), "#0.0000")
                         End If
 
-                        If pto2 = pto1 Then
+                        If estacaCurva = estacaEstrutura Then
                             matrizTodasEstruturas(k, 17) = matrizEspiralCurvaEspiral(l, 0)
                             matrizTodasEstruturas(k, 18) = matrizEspiralCurvaEspiral(l, 1)
                             matrizTodasEstruturas(k, 19) = matrizEspiralCurvaEspiral(l, 2)
@@ -777,11 +777,11 @@ Public Module DataExtractorAlinhamentoHorizontal
                         End If
 
                     Else
-                        pto2 = Format(CDbl(matrizEspiralCurvaEspiral(l, 0)), "#0.0000")
+                        estacaCurva = Format(CDbl(matrizEspiralCurvaEspiral(l, 0)), "#0.0000")
                         If Not matrizTodasEstruturas(k, 6) Is Nothing Then
-                            pto1 = Format(CDbl(matrizTodasEstruturas(k, 6)), "#0.0000")
+                            estacaEstrutura = Format(CDbl(matrizTodasEstruturas(k, 6)), "#0.0000")
                         End If
-                        If pto2 = pto1 Then
+                        If estacaCurva = estacaEstrutura Then
                             matrizTodasEstruturas(k, 17) = matrizEspiralCurvaEspiral(l, 0)
                             matrizTodasEstruturas(k, 18) = matrizEspiralCurvaEspiral(l, 1)
                             matrizTodasEstruturas(k, 19) = matrizEspiralCurvaEspiral(l, 2)
@@ -831,11 +831,11 @@ Public Module DataExtractorAlinhamentoHorizontal
 
         Dim contador As Integer = 1
         linha = 0
-        Dim pegaElementoFinal As Double = 1
-        Dim pegaCentro As Double = 2
+        Dim estacaFimElemento As Double = 1
+        Dim estacaFimCurva As Double = 2
         If (matrizTodasEstruturas(0, 0) IsNot Nothing) And (matrizTodasEstruturas(0, 0) = inicioAlinhamentoEstaca) Then
-            pegaElementoFinal = FormatNumber(matrizTodasEstruturas(0, 0), 5)
-            pegaCentro = FormatNumber(matrizTodasEstruturas(0, 17), 5)
+            estacaFimElemento = FormatNumber(matrizTodasEstruturas(0, 0), 5)
+            estacaFimCurva = FormatNumber(matrizTodasEstruturas(0, 17), 5)
 
             dadosfinais(0, 3) = ""
         End If
@@ -1095,17 +1095,17 @@ Public Module DataExtractorAlinhamentoHorizontal
             End If
             linha = linha + 2
         Next
-        pegaElementoFinal = 0
-        pegaCentro = 0
+        estacaFimElemento = 0
+        estacaFimCurva = 0
         ' Compares the last merged row's end station (column 3) with its curve end station (column
         ' 18), each rounded to 6 decimals. If either is missing, both stay 0.
         If matrizTodasEstruturas(linhaFinal - 1, 3) IsNot Nothing And matrizTodasEstruturas(linhaFinal - 1, 18) IsNot Nothing Then
-            pegaElementoFinal = FormatNumber(CDbl(matrizTodasEstruturas(linhaFinal - 1, 3)), 6)
-            pegaCentro = FormatNumber(CDbl(matrizTodasEstruturas(linhaFinal - 1, 18)), 6)
+            estacaFimElemento = FormatNumber(CDbl(matrizTodasEstruturas(linhaFinal - 1, 3)), 6)
+            estacaFimCurva = FormatNumber(CDbl(matrizTodasEstruturas(linhaFinal - 1, 18)), 6)
         End If
         ' Different nonzero stations: the last entry itself is relabelled FIM, its azimuth cell is
         ' cleared, and its end station becomes the alignment end.
-        If (pegaElementoFinal <> pegaCentro) And pegaElementoFinal <> 0 And pegaCentro <> 0 Then
+        If (estacaFimElemento <> estacaFimCurva) And estacaFimElemento <> 0 And estacaFimCurva <> 0 Then
             dadosfinais(linha - 2, 0) = "FIM"
             dadosfinaisRowSpan(linha - 2, 0) = 2
             dadosfinais(linha - 1, 3) = ""
@@ -1117,8 +1117,8 @@ Public Module DataExtractorAlinhamentoHorizontal
 
         ' Equal nonzero stations, for example both 1500.250000, append a separate FIM entry after
         ' the last one. Both zero steps back two rows and writes FIM over the last entry instead.
-        If (pegaElementoFinal = pegaCentro) And pegaElementoFinal <> 0 And pegaCentro <> 0 Or (pegaElementoFinal = pegaCentro) And pegaElementoFinal = 0 And pegaCentro = 0 Then
-            If (pegaElementoFinal = pegaCentro) And pegaElementoFinal = 0 And pegaCentro = 0 Then
+        If (estacaFimElemento = estacaFimCurva) And estacaFimElemento <> 0 And estacaFimCurva <> 0 Or (estacaFimElemento = estacaFimCurva) And estacaFimElemento = 0 And estacaFimCurva = 0 Then
+            If (estacaFimElemento = estacaFimCurva) And estacaFimElemento = 0 And estacaFimCurva = 0 Then
                 linha = linha - 2
             Else
                 dadosfinais(linha, 3) = ""
@@ -1414,20 +1414,20 @@ Public Module DataExtractorAlinhamentoHorizontal
     Public Function organizaAzimute()
 
         ' Object, so the stations stay numbers and compare as numbers after a swap.
-        Dim aux As Object 'Auxiliary variable to store the REGION [i]
-        Dim aux2 As Object 'Auxiliary variable to store the REGION [i + 1]
-        Dim aux3 As Object 'Auxiliary variable
-        Dim aux4, aux5 As Object
+        Dim estacaIni As Object 'Auxiliary variable to store the REGION [i]
+        Dim estacaFim As Object 'Auxiliary variable to store the REGION [i + 1]
+        Dim direcao As Object 'Auxiliary variable
+        Dim nortePI, estePI As Object
 
         For limite = linhaAZM - 1 To 0 Step -1
             For j = 0 To limite - 1
                 If matrizAzimute(j, 0) > matrizAzimute(j + 1, 0) Then
 
-                    aux = matrizAzimute(j, 0)
-                    aux2 = matrizAzimute(j, 1)
-                    aux3 = matrizAzimute(j, 2)
-                    aux4 = matrizAzimute(j, 3)
-                    aux5 = matrizAzimute(j, 4)
+                    estacaIni = matrizAzimute(j, 0)
+                    estacaFim = matrizAzimute(j, 1)
+                    direcao = matrizAzimute(j, 2)
+                    nortePI = matrizAzimute(j, 3)
+                    estePI = matrizAzimute(j, 4)
 
                     matrizAzimute(j, 0) = matrizAzimute(j + 1, 0)
                     matrizAzimute(j, 1) = matrizAzimute(j + 1, 1)
@@ -1435,11 +1435,11 @@ Public Module DataExtractorAlinhamentoHorizontal
                     matrizAzimute(j, 3) = matrizAzimute(j + 1, 3)
                     matrizAzimute(j, 4) = matrizAzimute(j + 1, 4)
 
-                    matrizAzimute(j + 1, 0) = aux
-                    matrizAzimute(j + 1, 1) = aux2
-                    matrizAzimute(j + 1, 2) = aux3
-                    matrizAzimute(j + 1, 3) = aux4
-                    matrizAzimute(j + 1, 4) = aux5
+                    matrizAzimute(j + 1, 0) = estacaIni
+                    matrizAzimute(j + 1, 1) = estacaFim
+                    matrizAzimute(j + 1, 2) = direcao
+                    matrizAzimute(j + 1, 3) = nortePI
+                    matrizAzimute(j + 1, 4) = estePI
 
                 End If
             Next
@@ -1451,29 +1451,29 @@ Public Module DataExtractorAlinhamentoHorizontal
     ''' </summary>
     Public Function organizaCurva()
 
-        Dim aux As String 'Auxiliary variable to store the REGION [i]
-        Dim aux2 As String 'Auxiliary variable to store the REGION [i + 1]
-        Dim aux3 As String 'Auxiliary variable
-        Dim terceiro As String 'Auxiliary variable
+        Dim estacaIni As String 'Auxiliary variable to store the REGION [i]
+        Dim estacaFim As String 'Auxiliary variable to store the REGION [i + 1]
+        Dim norteCentro As String 'Auxiliary variable
+        Dim esteCentro As String 'Auxiliary variable
 
         For limite = linhaCurva - 1 To 0 Step -1
             For j = 0 To limite - 1
                 If matrizCurva(j, 0) > matrizCurva(j + 1, 0) Then
 
-                    aux = matrizCurva(j, 0)
-                    aux2 = matrizCurva(j, 1)
-                    aux3 = matrizCurva(j, 2)
-                    terceiro = matrizCurva(j, 3)
+                    estacaIni = matrizCurva(j, 0)
+                    estacaFim = matrizCurva(j, 1)
+                    norteCentro = matrizCurva(j, 2)
+                    esteCentro = matrizCurva(j, 3)
 
                     matrizCurva(j, 0) = matrizCurva(j + 1, 0)
                     matrizCurva(j, 1) = matrizCurva(j + 1, 1)
                     matrizCurva(j, 2) = matrizCurva(j + 1, 2)
                     matrizCurva(j, 3) = matrizCurva(j + 1, 3)
 
-                    matrizCurva(j + 1, 0) = aux
-                    matrizCurva(j + 1, 1) = aux2
-                    matrizCurva(j + 1, 2) = aux3
-                    matrizCurva(j + 1, 3) = terceiro
+                    matrizCurva(j + 1, 0) = estacaIni
+                    matrizCurva(j + 1, 1) = estacaFim
+                    matrizCurva(j + 1, 2) = norteCentro
+                    matrizCurva(j + 1, 3) = esteCentro
                 End If
             Next
         Next
@@ -1484,29 +1484,29 @@ Public Module DataExtractorAlinhamentoHorizontal
     ''' together.
     ''' </summary>
     Public Sub organizaEspiralCurvaEspiral()
-        Dim aux As String 'Auxiliary variable to store the REGION [i]
-        Dim aux2 As String 'Auxiliary variable to store the REGION [i + 1]
-        Dim aux3 As String 'Auxiliary variable
-        Dim terceiro As String
+        Dim estacaIni As String 'Auxiliary variable to store the REGION [i]
+        Dim estacaFim As String 'Auxiliary variable to store the REGION [i + 1]
+        Dim norteCentro As String 'Auxiliary variable
+        Dim esteCentro As String
 
         For limite = linhaSCS - 1 To 0 Step -1
 
             For j = 0 To limite - 1
                 If matrizEspiralCurvaEspiral(j, 0) > matrizEspiralCurvaEspiral(j + 1, 0) Then
-                    aux = matrizEspiralCurvaEspiral(j, 0)
-                    aux2 = matrizEspiralCurvaEspiral(j, 1)
-                    aux3 = matrizEspiralCurvaEspiral(j, 2)
-                    terceiro = matrizEspiralCurvaEspiral(j, 3)
+                    estacaIni = matrizEspiralCurvaEspiral(j, 0)
+                    estacaFim = matrizEspiralCurvaEspiral(j, 1)
+                    norteCentro = matrizEspiralCurvaEspiral(j, 2)
+                    esteCentro = matrizEspiralCurvaEspiral(j, 3)
 
                     matrizEspiralCurvaEspiral(j, 0) = matrizEspiralCurvaEspiral(j + 1, 0)
                     matrizEspiralCurvaEspiral(j, 1) = matrizEspiralCurvaEspiral(j + 1, 1)
                     matrizEspiralCurvaEspiral(j, 2) = matrizEspiralCurvaEspiral(j + 1, 2)
                     matrizEspiralCurvaEspiral(j, 3) = matrizEspiralCurvaEspiral(j + 1, 3)
 
-                    matrizEspiralCurvaEspiral(j + 1, 0) = aux
-                    matrizEspiralCurvaEspiral(j + 1, 1) = aux2
-                    matrizEspiralCurvaEspiral(j + 1, 2) = aux3
-                    matrizEspiralCurvaEspiral(j + 1, 3) = terceiro
+                    matrizEspiralCurvaEspiral(j + 1, 0) = estacaIni
+                    matrizEspiralCurvaEspiral(j + 1, 1) = estacaFim
+                    matrizEspiralCurvaEspiral(j + 1, 2) = norteCentro
+                    matrizEspiralCurvaEspiral(j + 1, 3) = esteCentro
 
                 End If
             Next
@@ -1519,25 +1519,25 @@ Public Module DataExtractorAlinhamentoHorizontal
     ''' </summary>
     Public Function organizaPIs()
 
-        Dim aux As String 'Auxiliary variable to store the REGION [i]
-        Dim aux2 As String 'Auxiliary variable to store the REGION [i + 1]
-        Dim aux3 As String 'Auxiliary variable
+        Dim estacaPI As String 'Auxiliary variable to store the REGION [i]
+        Dim nortePI As String 'Auxiliary variable to store the REGION [i + 1]
+        Dim estePI As String 'Auxiliary variable
 
         For limite = linhaPIs - 1 To 0 Step -1
             For i = 0 To limite - 1
                 If matrizPIs(i, 0) > matrizPIs(i + 1, 0) Then
 
-                    aux = matrizPIs(i, 0)
-                    aux2 = matrizPIs(i, 1)
-                    aux3 = matrizPIs(i, 2)
+                    estacaPI = matrizPIs(i, 0)
+                    nortePI = matrizPIs(i, 1)
+                    estePI = matrizPIs(i, 2)
 
                     matrizPIs(i, 0) = matrizPIs(i + 1, 0)
                     matrizPIs(i, 1) = matrizPIs(i + 1, 1)
                     matrizPIs(i, 2) = matrizPIs(i + 1, 2)
 
-                    matrizPIs(i + 1, 0) = aux
-                    matrizPIs(i + 1, 1) = aux2
-                    matrizPIs(i + 1, 2) = aux3
+                    matrizPIs(i + 1, 0) = estacaPI
+                    matrizPIs(i + 1, 1) = nortePI
+                    matrizPIs(i + 1, 2) = estePI
 
                 End If
             Next
@@ -1552,10 +1552,10 @@ Public Module DataExtractorAlinhamentoHorizontal
 
     Public Function organizaPIsOK(ByVal oAlignment As AeccAlignment)
 
-        Dim aux As String 'Auxiliary variable to store the REGION [i]
-        Dim aux2 As String 'Auxiliary variable to store the REGION [i + 1]
-        Dim aux3 As String 'Auxiliary variable
-        Dim aux4 As String
+        Dim estacaPI As String 'Auxiliary variable to store the REGION [i]
+        Dim nortePI As String 'Auxiliary variable to store the REGION [i + 1]
+        Dim estePI As String 'Auxiliary variable
+        Dim rotuloPI As String
 
 
         ' All four columns move together, so each PI or CPI label stays with its station.
@@ -1563,20 +1563,20 @@ Public Module DataExtractorAlinhamentoHorizontal
             For i = 0 To limite - 1
                 If matrizPIsOK(i, 0) > matrizPIsOK(i + 1, 0) Then
 
-                    aux = matrizPIsOK(i, 0)
-                    aux2 = matrizPIsOK(i, 1)
-                    aux3 = matrizPIsOK(i, 2)
-                    aux4 = matrizPIsOK(i, 3)
+                    estacaPI = matrizPIsOK(i, 0)
+                    nortePI = matrizPIsOK(i, 1)
+                    estePI = matrizPIsOK(i, 2)
+                    rotuloPI = matrizPIsOK(i, 3)
 
                     matrizPIsOK(i, 0) = matrizPIsOK(i + 1, 0)
                     matrizPIsOK(i, 1) = matrizPIsOK(i + 1, 1)
                     matrizPIsOK(i, 2) = matrizPIsOK(i + 1, 2)
                     matrizPIsOK(i, 3) = matrizPIsOK(i + 1, 3)
 
-                    matrizPIsOK(i + 1, 0) = aux
-                    matrizPIsOK(i + 1, 1) = aux2
-                    matrizPIsOK(i + 1, 2) = aux3
-                    matrizPIsOK(i + 1, 3) = aux4
+                    matrizPIsOK(i + 1, 0) = estacaPI
+                    matrizPIsOK(i + 1, 1) = nortePI
+                    matrizPIsOK(i + 1, 2) = estePI
+                    matrizPIsOK(i + 1, 3) = rotuloPI
 
                 End If
             Next
