@@ -213,10 +213,10 @@ Namespace C3DDLL
 
             Dim dEste As Double
             Dim dNorte As Double
-            Dim dBulge As Double
+            Dim dElevation As Double
 
             ' If the point lookup fails, the fields keep the values from the previous call.
-            If oAlignment.PointLocationEx(currentStation, 0.0, 0.0, dEste, dNorte, dBulge) = AeccAlignmentReturnValue.eOk Then
+            If oAlignment.PointLocationEx(currentStation, 0.0, 0.0, dEste, dNorte, dElevation) = AeccAlignmentReturnValue.eOk Then
 
                 inicioAlinhamentoEstaca = oAlignment.StartingStation
                 inicioAlinhamentoNorte = dNorte
@@ -227,7 +227,7 @@ Namespace C3DDLL
             currentStation = oAlignment.EndingStation
 
 
-            If oAlignment.PointLocationEx(currentStation, 0.0, 0.0, dEste, dNorte, dBulge) = AeccAlignmentReturnValue.eOk Then
+            If oAlignment.PointLocationEx(currentStation, 0.0, 0.0, dEste, dNorte, dElevation) = AeccAlignmentReturnValue.eOk Then
 
                 fimAlinhamentoEstaca = oAlignment.EndingStation
                 fimAlinhamentoNorte = dNorte
@@ -274,9 +274,9 @@ Namespace C3DDLL
 
             Dim dEste As Double
             Dim dNorte As Double
-            Dim dBulge As Double
+            Dim dElevation As Double
 
-            If oAlignment.PointLocationEx(currentStation, 0.0, 0.0, dEste, dNorte, dBulge) = AeccAlignmentReturnValue.eOk Then
+            If oAlignment.PointLocationEx(currentStation, 0.0, 0.0, dEste, dNorte, dElevation) = AeccAlignmentReturnValue.eOk Then
 
                 inicioAlinhamentoEstaca = oAlignment.StartingStation
                 inicioAlinhamentoNorte = dNorte
@@ -287,7 +287,7 @@ Namespace C3DDLL
             currentStation = oAlignment.EndingStation
 
 
-            If oAlignment.PointLocationEx(currentStation, 0.0, 0.0, dEste, dNorte, dBulge) = AeccAlignmentReturnValue.eOk Then
+            If oAlignment.PointLocationEx(currentStation, 0.0, 0.0, dEste, dNorte, dElevation) = AeccAlignmentReturnValue.eOk Then
 
                 fimAlinhamentoEstaca = oAlignment.EndingStation
                 fimAlinhamentoNorte = dNorte
@@ -706,7 +706,7 @@ Namespace C3DDLL
             'Juntar tudo na matriz sempre começando pelos pontos notaveis
             i = 0
             Dim indexLoopPontosNotaveis As Integer = 0
-            Dim indexLoopAzimutes As Integer = 0
+            Dim linhaTodasEstruturas As Integer = 0
 
             Dim valor1 As Double
             Dim valor2 As Double
@@ -743,92 +743,92 @@ Namespace C3DDLL
 
                             If valor1 = valor2 Then
 
-                                matrizTodasEstruturas(indexLoopAzimutes, 0) = matrizPontosNotaveis(indexLoopPontosNotaveis, 0)
-                                matrizTodasEstruturas(indexLoopAzimutes, 1) = matrizPontosNotaveis(indexLoopPontosNotaveis, 1)
-                                matrizTodasEstruturas(indexLoopAzimutes, 2) = matrizPontosNotaveis(indexLoopPontosNotaveis, 2)
-                                matrizTodasEstruturas(indexLoopAzimutes, 3) = matrizPontosNotaveis(indexLoopPontosNotaveis, 3)
-                                matrizTodasEstruturas(indexLoopAzimutes, 4) = matrizPontosNotaveis(indexLoopPontosNotaveis, 4)
-                                matrizTodasEstruturas(indexLoopAzimutes, 5) = matrizPontosNotaveis(indexLoopPontosNotaveis, 5)
-                                matrizTodasEstruturas(indexLoopAzimutes, 6) = matrizPontosNotaveis(indexLoopPontosNotaveis, 6)
-                                matrizTodasEstruturas(indexLoopAzimutes, 7) = matrizPontosNotaveis(indexLoopPontosNotaveis, 7)
-                                matrizTodasEstruturas(indexLoopAzimutes, 8) = matrizPontosNotaveis(indexLoopPontosNotaveis, 8)
-                                matrizTodasEstruturas(indexLoopAzimutes, 9) = matrizPontosNotaveis(indexLoopPontosNotaveis, 9)
-                                matrizTodasEstruturas(indexLoopAzimutes, 10) = matrizPontosNotaveis(indexLoopPontosNotaveis, 10)
-                                matrizTodasEstruturas(indexLoopAzimutes, 11) = matrizPontosNotaveis(indexLoopPontosNotaveis, 11)
+                                matrizTodasEstruturas(linhaTodasEstruturas, 0) = matrizPontosNotaveis(indexLoopPontosNotaveis, 0)
+                                matrizTodasEstruturas(linhaTodasEstruturas, 1) = matrizPontosNotaveis(indexLoopPontosNotaveis, 1)
+                                matrizTodasEstruturas(linhaTodasEstruturas, 2) = matrizPontosNotaveis(indexLoopPontosNotaveis, 2)
+                                matrizTodasEstruturas(linhaTodasEstruturas, 3) = matrizPontosNotaveis(indexLoopPontosNotaveis, 3)
+                                matrizTodasEstruturas(linhaTodasEstruturas, 4) = matrizPontosNotaveis(indexLoopPontosNotaveis, 4)
+                                matrizTodasEstruturas(linhaTodasEstruturas, 5) = matrizPontosNotaveis(indexLoopPontosNotaveis, 5)
+                                matrizTodasEstruturas(linhaTodasEstruturas, 6) = matrizPontosNotaveis(indexLoopPontosNotaveis, 6)
+                                matrizTodasEstruturas(linhaTodasEstruturas, 7) = matrizPontosNotaveis(indexLoopPontosNotaveis, 7)
+                                matrizTodasEstruturas(linhaTodasEstruturas, 8) = matrizPontosNotaveis(indexLoopPontosNotaveis, 8)
+                                matrizTodasEstruturas(linhaTodasEstruturas, 9) = matrizPontosNotaveis(indexLoopPontosNotaveis, 9)
+                                matrizTodasEstruturas(linhaTodasEstruturas, 10) = matrizPontosNotaveis(indexLoopPontosNotaveis, 10)
+                                matrizTodasEstruturas(linhaTodasEstruturas, 11) = matrizPontosNotaveis(indexLoopPontosNotaveis, 11)
 
-                                matrizTodasEstruturas(indexLoopAzimutes, 12) = matrizAzimute(i, 0)
-                                matrizTodasEstruturas(indexLoopAzimutes, 13) = matrizAzimute(i, 1)
-                                matrizTodasEstruturas(indexLoopAzimutes, 14) = matrizAzimute(i, 2)
-                                matrizTodasEstruturas(indexLoopAzimutes, 15) = matrizAzimute(i, 3)
-                                matrizTodasEstruturas(indexLoopAzimutes, 16) = matrizAzimute(i, 4)
+                                matrizTodasEstruturas(linhaTodasEstruturas, 12) = matrizAzimute(i, 0)
+                                matrizTodasEstruturas(linhaTodasEstruturas, 13) = matrizAzimute(i, 1)
+                                matrizTodasEstruturas(linhaTodasEstruturas, 14) = matrizAzimute(i, 2)
+                                matrizTodasEstruturas(linhaTodasEstruturas, 15) = matrizAzimute(i, 3)
+                                matrizTodasEstruturas(linhaTodasEstruturas, 16) = matrizAzimute(i, 4)
 
                                 i = i + 1
                                 indexLoopPontosNotaveis = indexLoopPontosNotaveis + 1
-                                indexLoopAzimutes = indexLoopAzimutes + 1
+                                linhaTodasEstruturas = linhaTodasEstruturas + 1
 
                             Else
 
-                                matrizTodasEstruturas(indexLoopAzimutes, 12) = matrizAzimute(i, 0)
-                                matrizTodasEstruturas(indexLoopAzimutes, 13) = matrizAzimute(i, 1)
-                                matrizTodasEstruturas(indexLoopAzimutes, 14) = matrizAzimute(i, 2)
-                                matrizTodasEstruturas(indexLoopAzimutes, 15) = matrizAzimute(i, 3)
-                                matrizTodasEstruturas(indexLoopAzimutes, 16) = matrizAzimute(i, 4)
+                                matrizTodasEstruturas(linhaTodasEstruturas, 12) = matrizAzimute(i, 0)
+                                matrizTodasEstruturas(linhaTodasEstruturas, 13) = matrizAzimute(i, 1)
+                                matrizTodasEstruturas(linhaTodasEstruturas, 14) = matrizAzimute(i, 2)
+                                matrizTodasEstruturas(linhaTodasEstruturas, 15) = matrizAzimute(i, 3)
+                                matrizTodasEstruturas(linhaTodasEstruturas, 16) = matrizAzimute(i, 4)
 
                                 i = i + 1
-                                indexLoopAzimutes = indexLoopAzimutes + 1
+                                linhaTodasEstruturas = linhaTodasEstruturas + 1
 
                             End If
 
                         Else
-                            matrizTodasEstruturas(indexLoopAzimutes, 0) = matrizPontosNotaveis(indexLoopPontosNotaveis, 0)
-                            matrizTodasEstruturas(indexLoopAzimutes, 1) = matrizPontosNotaveis(indexLoopPontosNotaveis, 1)
-                            matrizTodasEstruturas(indexLoopAzimutes, 2) = matrizPontosNotaveis(indexLoopPontosNotaveis, 2)
-                            matrizTodasEstruturas(indexLoopAzimutes, 3) = matrizPontosNotaveis(indexLoopPontosNotaveis, 3)
-                            matrizTodasEstruturas(indexLoopAzimutes, 4) = matrizPontosNotaveis(indexLoopPontosNotaveis, 4)
-                            matrizTodasEstruturas(indexLoopAzimutes, 5) = matrizPontosNotaveis(indexLoopPontosNotaveis, 5)
-                            matrizTodasEstruturas(indexLoopAzimutes, 6) = matrizPontosNotaveis(indexLoopPontosNotaveis, 6)
-                            matrizTodasEstruturas(indexLoopAzimutes, 7) = matrizPontosNotaveis(indexLoopPontosNotaveis, 7)
-                            matrizTodasEstruturas(indexLoopAzimutes, 8) = matrizPontosNotaveis(indexLoopPontosNotaveis, 8)
-                            matrizTodasEstruturas(indexLoopAzimutes, 9) = matrizPontosNotaveis(indexLoopPontosNotaveis, 9)
-                            matrizTodasEstruturas(indexLoopAzimutes, 10) = matrizPontosNotaveis(indexLoopPontosNotaveis, 10)
-                            matrizTodasEstruturas(indexLoopAzimutes, 11) = matrizPontosNotaveis(indexLoopPontosNotaveis, 11)
+                            matrizTodasEstruturas(linhaTodasEstruturas, 0) = matrizPontosNotaveis(indexLoopPontosNotaveis, 0)
+                            matrizTodasEstruturas(linhaTodasEstruturas, 1) = matrizPontosNotaveis(indexLoopPontosNotaveis, 1)
+                            matrizTodasEstruturas(linhaTodasEstruturas, 2) = matrizPontosNotaveis(indexLoopPontosNotaveis, 2)
+                            matrizTodasEstruturas(linhaTodasEstruturas, 3) = matrizPontosNotaveis(indexLoopPontosNotaveis, 3)
+                            matrizTodasEstruturas(linhaTodasEstruturas, 4) = matrizPontosNotaveis(indexLoopPontosNotaveis, 4)
+                            matrizTodasEstruturas(linhaTodasEstruturas, 5) = matrizPontosNotaveis(indexLoopPontosNotaveis, 5)
+                            matrizTodasEstruturas(linhaTodasEstruturas, 6) = matrizPontosNotaveis(indexLoopPontosNotaveis, 6)
+                            matrizTodasEstruturas(linhaTodasEstruturas, 7) = matrizPontosNotaveis(indexLoopPontosNotaveis, 7)
+                            matrizTodasEstruturas(linhaTodasEstruturas, 8) = matrizPontosNotaveis(indexLoopPontosNotaveis, 8)
+                            matrizTodasEstruturas(linhaTodasEstruturas, 9) = matrizPontosNotaveis(indexLoopPontosNotaveis, 9)
+                            matrizTodasEstruturas(linhaTodasEstruturas, 10) = matrizPontosNotaveis(indexLoopPontosNotaveis, 10)
+                            matrizTodasEstruturas(linhaTodasEstruturas, 11) = matrizPontosNotaveis(indexLoopPontosNotaveis, 11)
 
                             indexLoopPontosNotaveis = indexLoopPontosNotaveis + 1
-                            indexLoopAzimutes = indexLoopAzimutes + 1
+                            linhaTodasEstruturas = linhaTodasEstruturas + 1
 
                         End If
                     End If
 
                     If Not lookingAzmFinished And lookingPontosNotaveisFinished Then
 
-                        matrizTodasEstruturas(indexLoopAzimutes, 12) = matrizAzimute(i, 0)
-                        matrizTodasEstruturas(indexLoopAzimutes, 13) = matrizAzimute(i, 1)
-                        matrizTodasEstruturas(indexLoopAzimutes, 14) = matrizAzimute(i, 2)
-                        matrizTodasEstruturas(indexLoopAzimutes, 15) = matrizAzimute(i, 3)
-                        matrizTodasEstruturas(indexLoopAzimutes, 16) = matrizAzimute(i, 4)
+                        matrizTodasEstruturas(linhaTodasEstruturas, 12) = matrizAzimute(i, 0)
+                        matrizTodasEstruturas(linhaTodasEstruturas, 13) = matrizAzimute(i, 1)
+                        matrizTodasEstruturas(linhaTodasEstruturas, 14) = matrizAzimute(i, 2)
+                        matrizTodasEstruturas(linhaTodasEstruturas, 15) = matrizAzimute(i, 3)
+                        matrizTodasEstruturas(linhaTodasEstruturas, 16) = matrizAzimute(i, 4)
 
                         i = i + 1
-                        indexLoopAzimutes = indexLoopAzimutes + 1
+                        linhaTodasEstruturas = linhaTodasEstruturas + 1
 
                     End If
 
                     If lookingAzmFinished And Not lookingPontosNotaveisFinished Then
 
-                        matrizTodasEstruturas(indexLoopAzimutes, 0) = matrizPontosNotaveis(indexLoopPontosNotaveis, 0)
-                        matrizTodasEstruturas(indexLoopAzimutes, 1) = matrizPontosNotaveis(indexLoopPontosNotaveis, 1)
-                        matrizTodasEstruturas(indexLoopAzimutes, 2) = matrizPontosNotaveis(indexLoopPontosNotaveis, 2)
-                        matrizTodasEstruturas(indexLoopAzimutes, 3) = matrizPontosNotaveis(indexLoopPontosNotaveis, 3)
-                        matrizTodasEstruturas(indexLoopAzimutes, 4) = matrizPontosNotaveis(indexLoopPontosNotaveis, 4)
-                        matrizTodasEstruturas(indexLoopAzimutes, 5) = matrizPontosNotaveis(indexLoopPontosNotaveis, 5)
-                        matrizTodasEstruturas(indexLoopAzimutes, 6) = matrizPontosNotaveis(indexLoopPontosNotaveis, 6)
-                        matrizTodasEstruturas(indexLoopAzimutes, 7) = matrizPontosNotaveis(indexLoopPontosNotaveis, 7)
-                        matrizTodasEstruturas(indexLoopAzimutes, 8) = matrizPontosNotaveis(indexLoopPontosNotaveis, 8)
-                        matrizTodasEstruturas(indexLoopAzimutes, 9) = matrizPontosNotaveis(indexLoopPontosNotaveis, 9)
-                        matrizTodasEstruturas(indexLoopAzimutes, 10) = matrizPontosNotaveis(indexLoopPontosNotaveis, 10)
-                        matrizTodasEstruturas(indexLoopAzimutes, 11) = matrizPontosNotaveis(indexLoopPontosNotaveis, 11)
+                        matrizTodasEstruturas(linhaTodasEstruturas, 0) = matrizPontosNotaveis(indexLoopPontosNotaveis, 0)
+                        matrizTodasEstruturas(linhaTodasEstruturas, 1) = matrizPontosNotaveis(indexLoopPontosNotaveis, 1)
+                        matrizTodasEstruturas(linhaTodasEstruturas, 2) = matrizPontosNotaveis(indexLoopPontosNotaveis, 2)
+                        matrizTodasEstruturas(linhaTodasEstruturas, 3) = matrizPontosNotaveis(indexLoopPontosNotaveis, 3)
+                        matrizTodasEstruturas(linhaTodasEstruturas, 4) = matrizPontosNotaveis(indexLoopPontosNotaveis, 4)
+                        matrizTodasEstruturas(linhaTodasEstruturas, 5) = matrizPontosNotaveis(indexLoopPontosNotaveis, 5)
+                        matrizTodasEstruturas(linhaTodasEstruturas, 6) = matrizPontosNotaveis(indexLoopPontosNotaveis, 6)
+                        matrizTodasEstruturas(linhaTodasEstruturas, 7) = matrizPontosNotaveis(indexLoopPontosNotaveis, 7)
+                        matrizTodasEstruturas(linhaTodasEstruturas, 8) = matrizPontosNotaveis(indexLoopPontosNotaveis, 8)
+                        matrizTodasEstruturas(linhaTodasEstruturas, 9) = matrizPontosNotaveis(indexLoopPontosNotaveis, 9)
+                        matrizTodasEstruturas(linhaTodasEstruturas, 10) = matrizPontosNotaveis(indexLoopPontosNotaveis, 10)
+                        matrizTodasEstruturas(linhaTodasEstruturas, 11) = matrizPontosNotaveis(indexLoopPontosNotaveis, 11)
 
                         indexLoopPontosNotaveis = indexLoopPontosNotaveis + 1
-                        indexLoopAzimutes = indexLoopAzimutes + 1
+                        linhaTodasEstruturas = linhaTodasEstruturas + 1
 
                     End If
 
@@ -843,14 +843,14 @@ Namespace C3DDLL
                 ' The first copy runs before the flag is read, so an alignment without tangents gets
                 ' one empty row, which FIM takes.
                 Do
-                    matrizTodasEstruturas(indexLoopAzimutes, 12) = matrizAzimute(i, 0)
-                    matrizTodasEstruturas(indexLoopAzimutes, 13) = matrizAzimute(i, 1)
-                    matrizTodasEstruturas(indexLoopAzimutes, 14) = matrizAzimute(i, 2)
-                    matrizTodasEstruturas(indexLoopAzimutes, 15) = matrizAzimute(i, 3)
-                    matrizTodasEstruturas(indexLoopAzimutes, 16) = matrizAzimute(i, 4)
+                    matrizTodasEstruturas(linhaTodasEstruturas, 12) = matrizAzimute(i, 0)
+                    matrizTodasEstruturas(linhaTodasEstruturas, 13) = matrizAzimute(i, 1)
+                    matrizTodasEstruturas(linhaTodasEstruturas, 14) = matrizAzimute(i, 2)
+                    matrizTodasEstruturas(linhaTodasEstruturas, 15) = matrizAzimute(i, 3)
+                    matrizTodasEstruturas(linhaTodasEstruturas, 16) = matrizAzimute(i, 4)
 
                     i = i + 1
-                    indexLoopAzimutes = indexLoopAzimutes + 1
+                    linhaTodasEstruturas = linhaTodasEstruturas + 1
 
                     If i = linhaAZM Then lookingAzmFinished = True
 
@@ -860,11 +860,11 @@ Namespace C3DDLL
 
             ' This is the number of merged rows; it is reassigned at the end to the number of rows
             ' used in dadosfinais.
-            linhaFinal = indexLoopAzimutes
+            linhaFinal = linhaTodasEstruturas
 
             'Varredura para colocar dados em todas estruturas das curvas
 
-            'Pegar estacas relevantes que estão incluídas nas estruturas de pontos notáveis e azimute
+            'Pegar estacas relevantes que estacaFimElementoão incluídas nas estruturas de pontos notáveis e azimute
             'Varredura para preencher os dados da curva na estaca que é a primeira da curva ou exatamente a estaca do PC
 
 
@@ -875,7 +875,7 @@ Namespace C3DDLL
                 ' 0) is used. Both are rounded to four decimals.
                 For i = 0 To linhaCurva - 1
 
-                    For indexLoopPontosNotaveis = 0 To indexLoopAzimutes - 1
+                    For indexLoopPontosNotaveis = 0 To linhaTodasEstruturas - 1
 
                         valor1 = 0.0
                         valor2 = 0.0
@@ -926,7 +926,7 @@ Namespace C3DDLL
                 ' matched by both keeps the group's values, since they are written second.
                 For i = 0 To linhaSCS - 1
 
-                    For indexLoopPontosNotaveis = 0 To indexLoopAzimutes - 1
+                    For indexLoopPontosNotaveis = 0 To linhaTodasEstruturas - 1
 
                         valor1 = 0.0
                         valor2 = 0.0
@@ -974,7 +974,7 @@ Namespace C3DDLL
 
             esquema = Val(matrizTodasEstruturas(indexLoopPontosNotaveis, 0))
 
-            Dim ultimaLinha As Integer = indexLoopAzimutes - 1
+            Dim ultimaLinha As Integer = linhaTodasEstruturas - 1
 
             For i = 0 To linhaPIsOK - 1
 
@@ -1037,13 +1037,13 @@ Namespace C3DDLL
 
             linha = 0
 
-            Dim Est As Double = 1.0
-            Dim Azm As Double = 2.0
+            Dim estacaFimElemento As Double = 1.0
+            Dim estacaFimCurva As Double = 2.0
 
             If matrizTodasEstruturas(0, 0) IsNot Nothing And matrizTodasEstruturas(0, 0) = inicioAlinhamentoEstaca Then
 
-                Est = FormatNumber(matrizTodasEstruturas(0, 0), 5)
-                Azm = FormatNumber(matrizTodasEstruturas(0, 17), 5)
+                estacaFimElemento = FormatNumber(matrizTodasEstruturas(0, 0), 5)
+                estacaFimCurva = FormatNumber(matrizTodasEstruturas(0, 17), 5)
                 dadosfinais(0, 3) = ""
 
             End If
@@ -1350,22 +1350,22 @@ Namespace C3DDLL
 
             'Preencher a linha de FIM
 
-            Est = 0.0
-            Azm = 0.0
+            estacaFimElemento = 0.0
+            estacaFimCurva = 0.0
 
-            ' Est takes the last merged row's end station and Azm its curve end station, both
+            ' estacaFimElemento takes the last merged row's end station and estacaFimCurva its curve end station, both
             ' rounded to six decimals. Both stay 0 unless both exist.
             If matrizTodasEstruturas(linhaFinal - 1, 3) IsNot Nothing And matrizTodasEstruturas(linhaFinal - 1, 18) IsNot Nothing Then
 
-                Est = FormatNumber(CDbl(matrizTodasEstruturas((linhaFinal - 1), 3)), 6)
-                Azm = FormatNumber(CDbl(matrizTodasEstruturas((linhaFinal - 1), 18)), 6)
+                estacaFimElemento = FormatNumber(CDbl(matrizTodasEstruturas((linhaFinal - 1), 3)), 6)
+                estacaFimCurva = FormatNumber(CDbl(matrizTodasEstruturas((linhaFinal - 1), 18)), 6)
 
             End If
 
 
             ' The last row's end differs from its curve end, so that item itself is relabelled FIM
             ' and its last station is replaced with the alignment's end.
-            If Est <> Azm And Est <> 0.0 And Azm <> 0.0 Then
+            If estacaFimElemento <> estacaFimCurva And estacaFimElemento <> 0.0 And estacaFimCurva <> 0.0 Then
 
                 dadosfinais(linha - 2, 0) = "FIM"
                 dadosfinaisRowSpan(linha - 2, 0) = 2
@@ -1383,9 +1383,9 @@ Namespace C3DDLL
             ' And binds tighter than Or, so this reads as (equal and non-zero) or (both zero).
             ' When both are zero, FIM overwrites the last item by stepping back two rows.
             ' Otherwise FIM is appended after it, using the point kept in matrizPIMais1.
-            If Est = Azm And Est <> 0.0 And Azm <> 0.0 Or Est = Azm And Est = 0.0 And Azm = 0.0 Then
+            If estacaFimElemento = estacaFimCurva And estacaFimElemento <> 0.0 And estacaFimCurva <> 0.0 Or estacaFimElemento = estacaFimCurva And estacaFimElemento = 0.0 And estacaFimCurva = 0.0 Then
 
-                If Est = Azm And Est = 0.0 And Azm = 0.0 Then
+                If estacaFimElemento = estacaFimCurva And estacaFimElemento = 0.0 And estacaFimCurva = 0.0 Then
                     ' The last item has no end or no curve, so FIM takes its place.
                     linha = linha - 2
 
@@ -1497,17 +1497,17 @@ Namespace C3DDLL
 
             linhaPontosExtras = 0
             Dim i As Integer
-            Dim tan1 As Double
+            Dim tsEntrada As Double
             Dim z1 As Double
             Dim z2 As Double
             Dim z3 As Double
-            Dim tan2 As Double
+            Dim tsSaida As Double
             Dim w1 As Double
             Dim w2 As Double
             Dim w3 As Double
             Dim pi As Double
-            Dim esquema As String
-            Dim esquema2 As String
+            Dim textoTsEntrada As String
+            Dim textoTsSaida As String
             Dim contmatrizfinalPE As Integer
             Dim contagem As Integer = oAlignment.Entities.Count - 1
             Dim tan As AeccAlignmentTangent
@@ -1721,12 +1721,12 @@ Namespace C3DDLL
                         ' Column 8 is sqrt((TotalX - LongTangent)^2 - TotalY^2). For example, X =
                         ' 100, Y = 10 and LT = 70 give sqrt(900 - 100) ≈ 28.28. When Y exceeds |X
                         ' - LT| the base is negative and the result is NaN.
-                        tan1 = ((z1 - z3) ^ 2 - z2 ^ 2) ^ 0.5
+                        tsEntrada = ((z1 - z3) ^ 2 - z2 ^ 2) ^ 0.5
 
-                        esquema = CStr(Convert.ToDouble(tan1))
+                        textoTsEntrada = CStr(Convert.ToDouble(tsEntrada))
                     Else
 
-                        esquema = ""
+                        textoTsEntrada = ""
 
                     End If
 
@@ -1792,8 +1792,8 @@ Namespace C3DDLL
 
                     End If
 
-                    If esquema <> "" Then
-                        matrizFinalPE(linhaFinalPE, 8) = Convert.ToDouble(esquema)
+                    If textoTsEntrada <> "" Then
+                        matrizFinalPE(linhaFinalPE, 8) = Convert.ToDouble(textoTsEntrada)
                     Else
                         matrizFinalPE(linhaFinalPE, 8) = ""
 
@@ -1812,13 +1812,13 @@ Namespace C3DDLL
                         w3 = matrizPontosExtras(i, 21)
 
                         ' The same value for the exit spiral, from columns 19-21.
-                        tan2 = ((w1 - w3) ^ 2 - w2 ^ 2) ^ 0.5
+                        tsSaida = ((w1 - w3) ^ 2 - w2 ^ 2) ^ 0.5
 
-                        esquema2 = CStr(tan2)
+                        textoTsSaida = CStr(tsSaida)
 
                     Else
 
-                        esquema2 = ""
+                        textoTsSaida = ""
 
                     End If
 
@@ -1883,8 +1883,8 @@ Namespace C3DDLL
 
                     End If
 
-                    If esquema2 <> "" Then
-                        matrizFinalPE(linhaFinalPE, 8) = Convert.ToDouble(esquema2)
+                    If textoTsSaida <> "" Then
+                        matrizFinalPE(linhaFinalPE, 8) = Convert.ToDouble(textoTsSaida)
                     Else
                         matrizFinalPE(linhaFinalPE, 8) = ""
 
