@@ -970,9 +970,6 @@ Namespace C3DDLL
             End If
 
             'Rever todas estruturas e colocar os PIs nas linhas das estacas
-            Dim esquema As String
-
-            esquema = Val(matrizTodasEstruturas(indexLoopPontosNotaveis, 0))
 
             Dim ultimaLinha As Integer = linhaTodasEstruturas - 1
 
@@ -1207,7 +1204,6 @@ Namespace C3DDLL
                 ' linhaAZM is a row cursor into matrizTodasEstruturas and no longer holds the
                 ' tangent count.
                 If matrizTodasEstruturas(linhaAZM, 14) IsNot Nothing Then
-                    esquema = dadosfinais(linha, 3)
                     dadosfinais(linha + 1, 3) = matrizTodasEstruturas(linhaAZM, 14).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara)
                     dadosfinaisRowSpan(linha + 1, 3) = 2
                     linhaAZM = linhaAZM + 1
@@ -1691,7 +1687,7 @@ Namespace C3DDLL
             ReDim matrizFinalPERowSpan(oAlignStations.Count, 0 To 15)
 
             linhaFinalPE = 0
-            pi = 3.141592653589793
+            pi = Math.PI
             ' Curve numbers start at 1 and count only the rows that pass the test below.
             contmatrizfinalPE = 1
 
@@ -1723,7 +1719,7 @@ Namespace C3DDLL
                         ' - LT| the base is negative and the result is NaN.
                         tsEntrada = ((z1 - z3) ^ 2 - z2 ^ 2) ^ 0.5
 
-                        textoTsEntrada = CStr(Convert.ToDouble(tsEntrada))
+                        textoTsEntrada = CStr(tsEntrada)
                     Else
 
                         textoTsEntrada = ""

@@ -170,7 +170,6 @@ Public Module DataExtractorAlinhamentoHorizontal
             fimAlinhamentoEste = endpointEasting
 
         End If
-        ExtractDataPIAlinhHorizontal = False
         ExtractDataPIAlinhHorizontal = True
 
         ' Its Boolean result is dropped, and this function returns True whatever it does.
@@ -213,7 +212,6 @@ Public Module DataExtractorAlinhamentoHorizontal
             fimAlinhamentoEste = endpointEasting
 
         End If
-        ExtractDataPIAlinhHorizComplementar = False
         ExtractDataPIAlinhHorizComplementar = True
         ExtractDataPontosNotaveisAlinhHorizontalComplementar(oAlignment, stationStart, stationEnd)
 
@@ -795,7 +793,6 @@ Public Module DataExtractorAlinhamentoHorizontal
 
         End If
 
-        Dim lastLine As String = Val(matrizTodasEstruturas(k, 0))
         Dim ultimaLinha As Integer = linhaEstrutura - 1
         For l = 0 To linhaPIsOK - 1
             If (Not matrizTodasEstruturas(k, 6) Is Nothing Or Not matrizTodasEstruturas(k, 9) Is Nothing) And (matrizPIsOK(l, 3) = "PI") And (Val(matrizPIsOK(l, 0)) >= Val(matrizTodasEstruturas(k, 6)) And matrizPIsOK(l, 0) <= matrizTodasEstruturas(k, 9)) Then
@@ -977,7 +974,6 @@ Public Module DataExtractorAlinhamentoHorizontal
 
 
             If Not matrizTodasEstruturas(linhaAZM, 14) Is Nothing Then
-                Dim xcd As String = dadosfinais(linha, 3)
                 ' The azimuth goes on the X row with a span of 2, so it reaches into the next
                 ' entry's Y row and sits between the two points. Column 3 of the Y rows is not
                 ' written here.
