@@ -336,8 +336,8 @@ Namespace C3DDLL
 
             'Declarar matrizes aqui
             Dim byteNumber As Integer
-            Dim matrizPITras1(0 To 1, 0 To 3) As Object
-            Dim matrizPIMais1(0 To 1, 0 To 3) As Object
+            Dim matrizPrimeiroPonto(0 To 1, 0 To 3) As Object
+            Dim matrizUltimoPonto(0 To 1, 0 To 3) As Object
 
             'Preecher a matriz com os dados dos pontos notáveis
             ReDim matrizPontosNotaveis(oAlignStations.Count, 0 To 30)
@@ -535,19 +535,19 @@ Namespace C3DDLL
 
                             ' This is overwritten on every match, so the last such station in
                             ' range remains; the FIM row uses it.
-                            matrizPIMais1(0, 0) = .Station
-                            matrizPIMais1(0, 1) = .Northing
-                            matrizPIMais1(0, 2) = .Easting
+                            matrizUltimoPonto(0, 0) = .Station
+                            matrizUltimoPonto(0, 1) = .Northing
+                            matrizUltimoPonto(0, 2) = .Easting
 
                         End If
 
                         ' Only the first match is kept; the INÍCIO row compares against it and may
                         ' print it.
-                        If .GeometryPointType = 257 And matrizPITras1(0, 0) Is Nothing Then
+                        If .GeometryPointType = 257 And matrizPrimeiroPonto(0, 0) Is Nothing Then
 
-                            matrizPITras1(0, 0) = .Station
-                            matrizPITras1(0, 1) = .Northing
-                            matrizPITras1(0, 2) = .Easting
+                            matrizPrimeiroPonto(0, 0) = .Station
+                            matrizPrimeiroPonto(0, 1) = .Northing
+                            matrizPrimeiroPonto(0, 2) = .Easting
 
                         End If
 
@@ -1026,8 +1026,8 @@ Namespace C3DDLL
 
             'Preencher a primeira linha dos dados finais (INÍCIO)
 
-            Dim contpt As Integer
-            Dim contaz As Integer
+            Dim linhaCentroCurva As Integer
+            Dim linhaPontosElemento As Integer
             Dim contadorAux As Integer
             Dim numeroPI As Integer = 1
             contadorAux = 0
@@ -1051,14 +1051,14 @@ Namespace C3DDLL
             dadosfinais(0, 1) = "Y"
             dadosfinais(1, 1) = "X"
 
-            ' This branch runs when the first back point in matrizPITras1 differs from the first
+            ' This branch runs when the start point in matrizPrimeiroPonto differs from the first
             ' merged row's PI. INÍCIO then becomes its own item at that point, carrying the first
             ' azimuth, and the merged rows are emitted starting from row 0. Otherwise the first
             ' merged row itself is INÍCIO.
-            If Val(matrizPITras1(0, 1)) <> Val(matrizTodasEstruturas(0, 15)) Then
+            If Val(matrizPrimeiroPonto(0, 1)) <> Val(matrizTodasEstruturas(0, 15)) Then
 
-                dadosfinais(0, 2) = CDbl(matrizPITras1(0, 1))
-                dadosfinais(1, 2) = CDbl(matrizPITras1(0, 2))
+                dadosfinais(0, 2) = CDbl(matrizPrimeiroPonto(0, 1))
+                dadosfinais(1, 2) = CDbl(matrizPrimeiroPonto(0, 2))
                 dadosfinais(0, 3) = ""
                 If matrizTodasEstruturas(0, 14) Is Nothing Then
                     dadosfinais(1, 3) = ""
@@ -1082,7 +1082,7 @@ Namespace C3DDLL
                 dadosfinais(0, 8) = ""
                 dadosfinais(1, 8) = ""
 
-                dadosfinais(0, 9) = Util.formataEstacaExibeAlinhHorizontal(oAlignment, Val(matrizPITras1(0, 0))).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara)
+                dadosfinais(0, 9) = Util.formataEstacaExibeAlinhHorizontal(oAlignment, Val(matrizPrimeiroPonto(0, 0))).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara)
                 dadosfinaisRowSpan(0, 9) = 2
                 dadosfinais(0, 10) = ""
                 dadosfinaisRowSpan(0, 10) = 2
@@ -1096,8 +1096,8 @@ Namespace C3DDLL
                 linhaAZM = 1
 
 
-                contpt = 0
-                contaz = 0
+                linhaCentroCurva = 0
+                linhaPontosElemento = 0
 
             Else
 
@@ -1174,8 +1174,8 @@ Namespace C3DDLL
 
                 ' Row 0 of the merged table is INÍCIO, so curve and point data for the items start
                 ' at row 1, while azimuths restart at row 0.
-                contpt = 1
-                contaz = 1
+                linhaCentroCurva = 1
+                linhaPontosElemento = 1
                 linhaAZM = 0
 
             End If
@@ -1183,8 +1183,8 @@ Namespace C3DDLL
             linha = 2
 
             ' Each merged row becomes one numbered item of two rows. The cursors move separately,
-            ' each by one per item: i for PI coordinates, linhaAZM for azimuth, contpt for curve
-            ' centre, and contaz for stations and point data.
+            ' each by one per item: i for PI coordinates, linhaAZM for azimuth, linhaCentroCurva for curve
+            ' centre, and linhaPontosElemento for stations and point data.
             For i = 0 To linhaFinal - 1
 
                 dadosfinais(linha, 0) = numeroPI
@@ -1218,43 +1218,43 @@ Namespace C3DDLL
 
                 End If
 
-                If matrizTodasEstruturas(contpt, 19) IsNot Nothing Then
+                If matrizTodasEstruturas(linhaCentroCurva, 19) IsNot Nothing Then
 
-                    dadosfinais(linha, 4) = CDbl(matrizTodasEstruturas(contpt, 19))
-                    dadosfinais(linha + 1, 4) = CDbl(matrizTodasEstruturas(contpt, 20))
-                    contpt = contpt + 1
+                    dadosfinais(linha, 4) = CDbl(matrizTodasEstruturas(linhaCentroCurva, 19))
+                    dadosfinais(linha + 1, 4) = CDbl(matrizTodasEstruturas(linhaCentroCurva, 20))
+                    linhaCentroCurva = linhaCentroCurva + 1
 
                 Else
 
                     dadosfinais(linha, 4) = ""
                     dadosfinais(linha + 1, 4) = ""
-                    contpt = contpt + 1
+                    linhaCentroCurva = linhaCentroCurva + 1
 
                 End If
 
-                If matrizTodasEstruturas(contaz, 0) IsNot Nothing Then
+                If matrizTodasEstruturas(linhaPontosElemento, 0) IsNot Nothing Then
 
-                    dadosfinais(linha, 5) = CDbl(matrizTodasEstruturas(contaz, 1))
-                    dadosfinais(linha + 1, 5) = CDbl(matrizTodasEstruturas(contaz, 2))
-                    dadosfinais(linha, 9) = Util.formataEstacaExibeAlinhHorizontal(oAlignment, Val(matrizTodasEstruturas(contaz, 0))).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara)
+                    dadosfinais(linha, 5) = CDbl(matrizTodasEstruturas(linhaPontosElemento, 1))
+                    dadosfinais(linha + 1, 5) = CDbl(matrizTodasEstruturas(linhaPontosElemento, 2))
+                    dadosfinais(linha, 9) = Util.formataEstacaExibeAlinhHorizontal(oAlignment, Val(matrizTodasEstruturas(linhaPontosElemento, 0))).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara)
                     dadosfinaisRowSpan(linha, 9) = 2
 
                     ' Rows inside a curve also show the EC and CE coordinates and stations; a
                     ' missing one shows "." rather than an empty cell. A row with an EC starts at a
                     ' TE, stored easting first, so its start is read in reverse; a row with a CE but
                     ' no EC starts at a PC and keeps the order set above.
-                    If matrizTodasEstruturas(contaz, 6) IsNot Nothing Or matrizTodasEstruturas(contaz, 9) IsNot Nothing Then
+                    If matrizTodasEstruturas(linhaPontosElemento, 6) IsNot Nothing Or matrizTodasEstruturas(linhaPontosElemento, 9) IsNot Nothing Then
 
-                        If matrizTodasEstruturas(contaz, 6) IsNot Nothing Then
-                            dadosfinais(linha, 5) = CDbl(matrizTodasEstruturas(contaz, 2))
-                            dadosfinais(linha + 1, 5) = CDbl(matrizTodasEstruturas(contaz, 1))
+                        If matrizTodasEstruturas(linhaPontosElemento, 6) IsNot Nothing Then
+                            dadosfinais(linha, 5) = CDbl(matrizTodasEstruturas(linhaPontosElemento, 2))
+                            dadosfinais(linha + 1, 5) = CDbl(matrizTodasEstruturas(linhaPontosElemento, 1))
                         End If
-                        dadosfinais(linha, 6) = CDbl(matrizTodasEstruturas(contaz, 7))
-                        dadosfinais(linha + 1, 6) = CDbl(matrizTodasEstruturas(contaz, 8))
+                        dadosfinais(linha, 6) = CDbl(matrizTodasEstruturas(linhaPontosElemento, 7))
+                        dadosfinais(linha + 1, 6) = CDbl(matrizTodasEstruturas(linhaPontosElemento, 8))
 
-                        If matrizTodasEstruturas(contaz, 6) IsNot Nothing Then
+                        If matrizTodasEstruturas(linhaPontosElemento, 6) IsNot Nothing Then
 
-                            dadosfinais(linha, 10) = Util.formataEstacaExibeAlinhHorizontal(oAlignment, Val(matrizTodasEstruturas(contaz, 6))).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara)
+                            dadosfinais(linha, 10) = Util.formataEstacaExibeAlinhHorizontal(oAlignment, Val(matrizTodasEstruturas(linhaPontosElemento, 6))).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara)
                             dadosfinaisRowSpan(linha, 10) = 2
 
                         Else
@@ -1264,12 +1264,12 @@ Namespace C3DDLL
 
                         End If
 
-                        dadosfinais(linha, 7) = CDbl(matrizTodasEstruturas(contaz, 10))
-                        dadosfinais(linha + 1, 7) = CDbl(matrizTodasEstruturas(contaz, 11))
+                        dadosfinais(linha, 7) = CDbl(matrizTodasEstruturas(linhaPontosElemento, 10))
+                        dadosfinais(linha + 1, 7) = CDbl(matrizTodasEstruturas(linhaPontosElemento, 11))
 
-                        If matrizTodasEstruturas(contaz, 9) IsNot Nothing Then
+                        If matrizTodasEstruturas(linhaPontosElemento, 9) IsNot Nothing Then
 
-                            dadosfinais(linha, 11) = Util.formataEstacaExibeAlinhHorizontal(oAlignment, Val(matrizTodasEstruturas(contaz, 9))).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara)
+                            dadosfinais(linha, 11) = Util.formataEstacaExibeAlinhHorizontal(oAlignment, Val(matrizTodasEstruturas(linhaPontosElemento, 9))).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara)
                             dadosfinaisRowSpan(linha, 11) = 2
 
                         Else
@@ -1295,12 +1295,12 @@ Namespace C3DDLL
 
                     End If
 
-                    dadosfinais(linha, 8) = CDbl(matrizTodasEstruturas(contaz, 4))
-                    dadosfinais(linha + 1, 8) = CDbl(matrizTodasEstruturas(contaz, 5))
-                    dadosfinais(linha, 12) = Util.formataEstacaExibeAlinhHorizontal(oAlignment, Val(matrizTodasEstruturas(contaz, 3))).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara)
+                    dadosfinais(linha, 8) = CDbl(matrizTodasEstruturas(linhaPontosElemento, 4))
+                    dadosfinais(linha + 1, 8) = CDbl(matrizTodasEstruturas(linhaPontosElemento, 5))
+                    dadosfinais(linha, 12) = Util.formataEstacaExibeAlinhHorizontal(oAlignment, Val(matrizTodasEstruturas(linhaPontosElemento, 3))).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara)
                     dadosfinaisRowSpan(linha, 12) = 2
 
-                    contaz = contaz + 1
+                    linhaPontosElemento = linhaPontosElemento + 1
 
                 Else
 
@@ -1313,9 +1313,9 @@ Namespace C3DDLL
 
                     ' A tangent-only row has no start or end station, so column 9 shows the
                     ' tangent's end station instead.
-                    If matrizTodasEstruturas(contaz, 0) Is Nothing And matrizTodasEstruturas(contaz, 3) Is Nothing Then
+                    If matrizTodasEstruturas(linhaPontosElemento, 0) Is Nothing And matrizTodasEstruturas(linhaPontosElemento, 3) Is Nothing Then
 
-                        dadosfinais(linha, 9) = Util.formataEstacaExibeAlinhHorizontal(oAlignment, Val(matrizTodasEstruturas(contaz, 13))).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara)
+                        dadosfinais(linha, 9) = Util.formataEstacaExibeAlinhHorizontal(oAlignment, Val(matrizTodasEstruturas(linhaPontosElemento, 13))).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara)
                         dadosfinaisRowSpan(linha, 9) = 2
 
                     End If
@@ -1337,7 +1337,7 @@ Namespace C3DDLL
                     dadosfinais(linha, 12) = ""
                     dadosfinaisRowSpan(linha, 12) = 2
 
-                    contaz = contaz + 1
+                    linhaPontosElemento = linhaPontosElemento + 1
                 End If
 
                 linha = linha + 2
@@ -1378,7 +1378,7 @@ Namespace C3DDLL
 
             ' And binds tighter than Or, so this reads as (equal and non-zero) or (both zero).
             ' When both are zero, FIM overwrites the last item by stepping back two rows.
-            ' Otherwise FIM is appended after it, using the point kept in matrizPIMais1.
+            ' Otherwise FIM is appended after it, using the point kept in matrizUltimoPonto.
             If estacaFimElemento = estacaFimCurva And estacaFimElemento <> 0.0 And estacaFimCurva <> 0.0 Or estacaFimElemento = estacaFimCurva And estacaFimElemento = 0.0 And estacaFimCurva = 0.0 Then
 
                 If estacaFimElemento = estacaFimCurva And estacaFimElemento = 0.0 And estacaFimCurva = 0.0 Then
@@ -1394,8 +1394,8 @@ Namespace C3DDLL
                 dadosfinaisRowSpan(linha, 0) = 2
                 dadosfinais(linha, 1) = "Y"
                 dadosfinais(linha + 1, 1) = "X"
-                dadosfinais(linha, 2) = matrizPIMais1(0, 1)
-                dadosfinais(linha + 1, 2) = matrizPIMais1(0, 2)
+                dadosfinais(linha, 2) = matrizUltimoPonto(0, 1)
+                dadosfinais(linha + 1, 2) = matrizUltimoPonto(0, 2)
                 dadosfinais(linha + 1, 3) = ""
                 ' A span of 1 keeps the azimuth cell of the FIM pair from straddling past the end
                 ' of the table.
@@ -1415,7 +1415,7 @@ Namespace C3DDLL
                 dadosfinaisRowSpan(linha, 10) = 2
                 dadosfinais(linha, 11) = ""
                 dadosfinaisRowSpan(linha, 11) = 2
-                dadosfinais(linha, 12) = Util.formataEstacaExibeAlinhHorizontal(oAlignment, Val(matrizPIMais1(0, 0))).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara)
+                dadosfinais(linha, 12) = Util.formataEstacaExibeAlinhHorizontal(oAlignment, Val(matrizUltimoPonto(0, 0))).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara)
                 dadosfinaisRowSpan(linha, 12) = 2
 
                 linha = linha + 2
@@ -1457,8 +1457,8 @@ Namespace C3DDLL
 
             'Declarar matrizes aqui
             Dim byteNumber As Integer
-            Dim matrizPIMais1(0 To 1, 0 To 3) As String
-            Dim matrizPITras1(0 To 1, 0 To 3) As String
+            Dim matrizUltimoPonto(0 To 1, 0 To 3) As String
+            Dim matrizPrimeiroPonto(0 To 1, 0 To 3) As String
 
             'Preecher a matriz com os dados dos pontos notáveis
             ReDim matrizPontosNotaveis(oAlignStations.Count, 0 To 30)
