@@ -364,7 +364,7 @@ Namespace C3DDLL
 
                         '1 - extrai pontos notáveis
 
-                        If .GeometryPointType = 262 Then
+                        If .GeometryPointType = AeccGeometryPointType.aeccPCC Then
 
                             ' A station tagged PCC both closes the open row and opens the next one
                             ' at the same station and coordinates, so consecutive curves share the
@@ -409,7 +409,7 @@ Namespace C3DDLL
 
                         End If
 
-                        If .GeometryPointType = 263 Then
+                        If .GeometryPointType = AeccGeometryPointType.aeccPCR Then
 
                             ' Same pairing as the PCC case above: the open row is closed here and
                             ' the next opened at the same point.
@@ -456,7 +456,7 @@ Namespace C3DDLL
                         ' it, the alignment starts inside the element. The start is then taken
                         ' from the alignment's start point, and the label becomes PC, replacing
                         ' the PT just written.
-                        If .GeometryPointType = 261 Then
+                        If .GeometryPointType = AeccGeometryPointType.aeccPT Then
 
                             matrizPontosNotaveis(linhaPontosNotaveis, 3) = .Station
                             matrizPontosNotaveis(linhaPontosNotaveis, 4) = .Northing
@@ -478,7 +478,7 @@ Namespace C3DDLL
 
                         ' Opens a row labelled PC; a later station that writes columns 3-5 closes
                         ' it.
-                        If .GeometryPointType = 260 Then
+                        If .GeometryPointType = AeccGeometryPointType.aeccPC Then
 
                             matrizPontosNotaveis(linhaPontosNotaveis, 0) = .Station
                             matrizPontosNotaveis(linhaPontosNotaveis, 1) = .Northing
@@ -488,7 +488,7 @@ Namespace C3DDLL
                         End If
 
                         ' Opens a row labelled TE.
-                        If .GeometryPointType = 264 Then
+                        If .GeometryPointType = AeccGeometryPointType.aeccTE Then
 
                             matrizPontosNotaveis(linhaPontosNotaveis, 0) = .Station
                             matrizPontosNotaveis(linhaPontosNotaveis, 1) = .Easting
@@ -498,7 +498,7 @@ Namespace C3DDLL
                         End If
 
                         ' Closes the open row and counts it.
-                        If .GeometryPointType = 265 Then
+                        If .GeometryPointType = AeccGeometryPointType.aeccET Then
 
                             matrizPontosNotaveis(linhaPontosNotaveis, 3) = .Station
                             matrizPontosNotaveis(linhaPontosNotaveis, 4) = .Northing
@@ -510,7 +510,7 @@ Namespace C3DDLL
                         End If
 
                         ' Fills the inner point columns of the open row without closing it.
-                        If .GeometryPointType = 272 Then
+                        If .GeometryPointType = AeccGeometryPointType.aeccCE Then
 
 
                             matrizPontosNotaveis(linhaPontosNotaveis, 9) = .Station
@@ -520,7 +520,7 @@ Namespace C3DDLL
 
                         End If
 
-                        If .GeometryPointType = 273 Then
+                        If .GeometryPointType = AeccGeometryPointType.aeccEC Then
 
                             matrizPontosNotaveis(linhaPontosNotaveis, 6) = .Station
                             matrizPontosNotaveis(linhaPontosNotaveis, 7) = .Northing

@@ -276,7 +276,7 @@ Public Module DataExtractorAlinhamentoHorizontal
                 'Nesta parte são calculados o Ín e Fim de cada elemento.
 
                 'PCC de curva composta
-                If station.GeometryPointType = 262 Then
+                If station.GeometryPointType = AeccGeometryPointType.aeccPCC Then
 
                     ' PCC closes the open row and opens the next one at the same point, so
                     ' consecutive curve rows share that station.
@@ -316,7 +316,7 @@ Public Module DataExtractorAlinhamentoHorizontal
                 End If
 
                 'PCR de curva revertida
-                If station.GeometryPointType = 263 Then
+                If station.GeometryPointType = AeccGeometryPointType.aeccPCR Then
 
                     ' Handled the same way as PCC, labelled PCR.
                     If (Not matrizPontosNotaveis(linhaPontosNotaveis, 0) Is Nothing) And (matrizPontosNotaveis(linhaPontosNotaveis, 3) Is Nothing) Then
@@ -353,7 +353,7 @@ Public Module DataExtractorAlinhamentoHorizontal
                 End If
 
                 'PT de fim de Curva Circular
-                If station.GeometryPointType = 261 Then
+                If station.GeometryPointType = AeccGeometryPointType.aeccPT Then
 
                     matrizPontosNotaveis(linhaPontosNotaveis, 3) = station.Station 'Salva o ponto final do elemento
                     matrizPontosNotaveis(linhaPontosNotaveis, 4) = station.Northing
@@ -376,7 +376,7 @@ Public Module DataExtractorAlinhamentoHorizontal
                 End If
 
                 'PC de Curva Circular
-                If station.GeometryPointType = 260 Then
+                If station.GeometryPointType = AeccGeometryPointType.aeccPC Then
                     ' PC and TE open a row without advancing; the matching PT or ET closes it and
                     ' advances.
                     matrizPontosNotaveis(linhaPontosNotaveis, 0) = station.Station 'Salva o ponto inicial do elemento
@@ -385,7 +385,7 @@ Public Module DataExtractorAlinhamentoHorizontal
                     matrizPontosNotaveis(linhaPontosNotaveis, 29) = "PC"
                 End If
 
-                If station.GeometryPointType = 264 Then
+                If station.GeometryPointType = AeccGeometryPointType.aeccTE Then
                     ' Unlike every other start point, TE stores easting in column 1 and northing
                     ' in column 2. The table build reverses the pair only for rows that carry an
                     ' EC or CE, so keep both in step.
@@ -396,7 +396,7 @@ Public Module DataExtractorAlinhamentoHorizontal
                 End If
 
                 'ET de fim de Espiral de Transição
-                If station.GeometryPointType = 265 Then
+                If station.GeometryPointType = AeccGeometryPointType.aeccET Then
                     matrizPontosNotaveis(linhaPontosNotaveis, 3) = station.Station 'Salva o ponto final do elemento
                     matrizPontosNotaveis(linhaPontosNotaveis, 4) = station.Northing
                     matrizPontosNotaveis(linhaPontosNotaveis, 5) = station.Easting
@@ -407,7 +407,7 @@ Public Module DataExtractorAlinhamentoHorizontal
                 End If
 
                 'Ponto CE
-                If station.GeometryPointType = 272 Then
+                If station.GeometryPointType = AeccGeometryPointType.aeccCE Then
 
                     ' CE and EC fill side columns of the open row and do not advance it.
                     matrizPontosNotaveis(linhaPontosNotaveis, 9) = station.Station
@@ -418,7 +418,7 @@ Public Module DataExtractorAlinhamentoHorizontal
                 End If
 
                 'Ponto EC
-                If station.GeometryPointType = 273 Then
+                If station.GeometryPointType = AeccGeometryPointType.aeccEC Then
                     matrizPontosNotaveis(linhaPontosNotaveis, 6) = station.Station
                     matrizPontosNotaveis(linhaPontosNotaveis, 7) = station.Northing
                     matrizPontosNotaveis(linhaPontosNotaveis, 8) = station.Easting
