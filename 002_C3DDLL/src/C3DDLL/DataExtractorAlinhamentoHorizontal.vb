@@ -335,7 +335,6 @@ Namespace C3DDLL
             Dim dNorthing As Double = 0.0
 
             'Declarar matrizes aqui
-            Dim byteNumber As Integer
             Dim matrizPrimeiroPonto(0 To 1, 0 To 3) As Object
             Dim matrizUltimoPonto(0 To 1, 0 To 3) As Object
 
@@ -1028,9 +1027,7 @@ Namespace C3DDLL
 
             Dim linhaCentroCurva As Integer
             Dim linhaPontosElemento As Integer
-            Dim contadorAux As Integer
             Dim numeroPI As Integer = 1
-            contadorAux = 0
 
             linha = 0
 
@@ -1456,7 +1453,6 @@ Namespace C3DDLL
             Dim dNorthing As Double = 0.0
 
             'Declarar matrizes aqui
-            Dim byteNumber As Integer
             Dim matrizUltimoPonto(0 To 1, 0 To 3) As String
             Dim matrizPrimeiroPonto(0 To 1, 0 To 3) As String
 
