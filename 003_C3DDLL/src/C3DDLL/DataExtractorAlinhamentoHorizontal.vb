@@ -1411,7 +1411,7 @@ Public Module DataExtractorAlinhamentoHorizontal
 
         ' Object, so the stations stay numbers and compare as numbers after a swap.
         Dim estacaIni As Object 'Auxiliary variable to store the REGION [i]
-        Dim estacaFim As Object 'Auxiliary variable to store the REGION [i + 1]
+        Dim estacaFim As Object
         Dim direcao As Object 'Auxiliary variable
         Dim nortePI, estePI As Object
 
@@ -1448,7 +1448,7 @@ Public Module DataExtractorAlinhamentoHorizontal
     Public Function organizaCurva()
 
         Dim estacaIni As String 'Auxiliary variable to store the REGION [i]
-        Dim estacaFim As String 'Auxiliary variable to store the REGION [i + 1]
+        Dim estacaFim As String
         Dim norteCentro As String 'Auxiliary variable
         Dim esteCentro As String 'Auxiliary variable
 
@@ -1481,7 +1481,7 @@ Public Module DataExtractorAlinhamentoHorizontal
     ''' </summary>
     Public Sub organizaEspiralCurvaEspiral()
         Dim estacaIni As String 'Auxiliary variable to store the REGION [i]
-        Dim estacaFim As String 'Auxiliary variable to store the REGION [i + 1]
+        Dim estacaFim As String
         Dim norteCentro As String 'Auxiliary variable
         Dim esteCentro As String
 
@@ -1516,7 +1516,7 @@ Public Module DataExtractorAlinhamentoHorizontal
     Public Function organizaPIs()
 
         Dim estacaPI As String 'Auxiliary variable to store the REGION [i]
-        Dim nortePI As String 'Auxiliary variable to store the REGION [i + 1]
+        Dim nortePI As String
         Dim estePI As String 'Auxiliary variable
 
         For limite = linhaPIs - 1 To 0 Step -1
@@ -1549,7 +1549,7 @@ Public Module DataExtractorAlinhamentoHorizontal
     Public Function organizaPIsOK(ByVal oAlignment As AeccAlignment)
 
         Dim estacaPI As String 'Auxiliary variable to store the REGION [i]
-        Dim nortePI As String 'Auxiliary variable to store the REGION [i + 1]
+        Dim nortePI As String
         Dim estePI As String 'Auxiliary variable
         Dim rotuloPI As String
 
