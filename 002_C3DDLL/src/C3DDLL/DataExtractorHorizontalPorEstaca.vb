@@ -269,11 +269,11 @@ Public Module DataExtractorHorizontalPorEstaca
 
                 controlePT = controlePT + 1
 
-                Dim dMyStationPT As String = formataEstacaExibeHorizontalPorEstaca(oAlignment, sta.Station)
+                Dim sMyStationPT As String = formataEstacaExibeHorizontalPorEstaca(oAlignment, sta.Station)
                 'GRAVADO COM OUTRO TEXTO
-                dMyStationPT = ""
-                dMyStationPT = oAlignment.GetStationStringWithEquations(sta.Station)
-                dMyStationPT = ""
+                sMyStationPT = ""
+                sMyStationPT = oAlignment.GetStationStringWithEquations(sta.Station)
+                sMyStationPT = ""
 
                 ' A PT with no PC before it, and not ending an arc entered from a spiral (EC),
                 ' means the alignment starts inside a curve. Only the first such PT marks the
@@ -305,11 +305,11 @@ Public Module DataExtractorHorizontalPorEstaca
                 linhaTodosPontos = linhaTodosPontos + 1
                 controlePC = controlePC + 1
 
-                Dim dMyStationPC As String = formataEstacaExibeHorizontalPorEstaca(oAlignment, sta.Station)
+                Dim sMyStationPC As String = formataEstacaExibeHorizontalPorEstaca(oAlignment, sta.Station)
                 'GRAVADO COM OUTRO TEXTO
-                dMyStationPC = ""
-                dMyStationPC = oAlignment.GetStationStringWithEquations(sta.Station)
-                dMyStationPC = ""
+                sMyStationPC = ""
+                sMyStationPC = oAlignment.GetStationStringWithEquations(sta.Station)
+                sMyStationPC = ""
 
             End If
 
@@ -427,26 +427,26 @@ Public Module DataExtractorHorizontalPorEstaca
         ReDim matrizDadosFinais(linhaTodosPontos + 300, 5)
         linhaDadosFinais = 0
         Dim i As Integer = 0
-        Dim marcaPTETFinal As String = ""
+        Dim marcaExtremo As String = ""
         Dim k As Integer = 0
 
         ' Fewer openings than closings means the alignment starts inside that element. A later
         ' test overrides an earlier one, so CE wins over TE, and TE wins over PC.
         If controlePC < controlePT Then
-            marcaPTETFinal = "PC"
+            marcaExtremo = "PC"
         End If
         If controleTE < controleET Then
-            marcaPTETFinal = "TE"
+            marcaExtremo = "TE"
         End If
         If controleCE < controleEC Then
-            marcaPTETFinal = "CE"
+            marcaExtremo = "CE"
         End If
 
         'VARIÁVEL PARA INSERIR PONTOS INICIAIS NAS ESTACAS "REDONDAS" - 11/12/2017
-        Dim inserePT As Boolean = True
+        Dim inserePI As Boolean = True
         ' When starting inside a curve or spiral, PIs stay suppressed until the first PT/ET.
-        If marcaPTETFinal = "PC" Or marcaPTETFinal = "TE" Or inicioAlinhamentoInsere = "PC" Or inicioAlinhamentoInsere = "TE" Then
-            inserePT = False
+        If marcaExtremo = "PC" Or marcaExtremo = "TE" Or inicioAlinhamentoInsere = "PC" Or inicioAlinhamentoInsere = "TE" Then
+            inserePI = False
         End If
 
         'PEGA PONTO INICIAL DA POLILINHA DO ALINHAMENTO
@@ -476,15 +476,15 @@ Public Module DataExtractorHorizontalPorEstaca
 
             'NÃO PONTUA NOS PONTOS INICIAIS
             If matrizTodosPontos(i, 3) = "PC" Or matrizTodosPontos(i, 3) = "TE" Then
-                inserePT = False
+                inserePI = False
                 'PONTUA NOS PONTOS FINAIS
             ElseIf matrizTodosPontos(i, 3) = "PT" Or matrizTodosPontos(i, 3) = "ET" Then
-                inserePT = True
+                inserePI = True
             End If
 
             ' linhaDadosFinaisPI is the next free output row and moves only when a row is written,
             ' so skipped PIs leave no gaps.
-            If matrizTodosPontos(i, 3) = "PI" And inserePT = True Then
+            If matrizTodosPontos(i, 3) = "PI" And inserePI = True Then
 
                 matrizDadosFinais(linhaDadosFinaisPI, 0) = _
                      formataEstacaExibeHorizontalPorEstaca(oAlignment, _
@@ -507,7 +507,7 @@ Public Module DataExtractorHorizontalPorEstaca
 
                 i = i + 1 'INCREMENTA PARA PEGAR PRÓXIMO PONTO DA MATRIX QUE JÁ ESTÁ ORGANIZADA
                 linhaDadosFinaisPI = linhaDadosFinaisPI + 1
-            ElseIf matrizTodosPontos(i, 3) = "PI" And inserePT = False Then
+            ElseIf matrizTodosPontos(i, 3) = "PI" And inserePI = False Then
                 i = i + 1
             End If
 
@@ -515,28 +515,28 @@ Public Module DataExtractorHorizontalPorEstaca
 
 
         'PEGA DADOS DO "PC/TE FINAL"
-        marcaPTETFinal = ""
+        marcaExtremo = ""
         ' More openings than closings means the alignment ends inside that element. The end row is
         ' labelled with the matching closing, and later tests win.
         If controlePC > controlePT Then
-            marcaPTETFinal = "PT"
+            marcaExtremo = "PT"
         End If
         If controleTE > controleET Then
-            marcaPTETFinal = "ET"
+            marcaExtremo = "ET"
         End If
         If controleCE > controleEC Then
-            marcaPTETFinal = "EC"
+            marcaExtremo = "EC"
         End If
 
-        If marcaPTETFinal = "PT" Or marcaPTETFinal = "ET" Then
-            inserePT = True
+        If marcaExtremo = "PT" Or marcaExtremo = "ET" Then
+            inserePI = True
         End If
 
         ' The end row is written when the end lies past the last sorted row.
         If fimAlinhamentoEstaca > matrizTodosPontos(i - 1, 0) Then
             matrizDadosFinais(linhaDadosFinaisPI, 0) = _
                         formataEstacaExibeHorizontalPorEstaca(oAlignment, _
-                                                              Convert.ToDouble(fimAlinhamentoEstaca)).Replace(rplDe, rplPara) + " " + marcaPTETFinal
+                                                              Convert.ToDouble(fimAlinhamentoEstaca)).Replace(rplDe, rplPara) + " " + marcaExtremo
             matrizDadosFinais(linhaDadosFinaisPI, 1) = Convert.ToDouble(fimAlinhamentoNorte)
             matrizDadosFinais(linhaDadosFinaisPI, 2) = Convert.ToDouble(fimAlinhamentoEste)
             linhaDadosFinais = linhaDadosFinais + 1 'PASSA PARA PRÓXIMA LINHA PARA INSERIR PRÓXIMO PONTO

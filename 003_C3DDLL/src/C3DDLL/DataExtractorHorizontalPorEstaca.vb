@@ -104,13 +104,13 @@ Public Module DataExtractorHorizontalPorEstaca
     Public Sub ExtractDataPI(ByVal oAlignment As AeccAlignment, ByVal stationStart As Double, ByVal stationEnd As Double)
         Dim oMatrixData(4) As Object
 
-        Dim idxStation As AeccAlignmentStations
-        idxStation = oAlignment.GetStations(AeccStationType.aeccGeometryPoint, 0.0, 0.0)
+        Dim oAlignmentStations As AeccAlignmentStations
+        oAlignmentStations = oAlignment.GetStations(AeccStationType.aeccGeometryPoint, 0.0, 0.0)
 
         Dim oStationSetting As AeccSettingsStation
         oStationSetting = g_oAeccDb.Settings.AlignmentSettings.AmbientSettings.StationSettings
 
-        ReDim g_oAlignDataArr2(idxStation.Count)
+        ReDim g_oAlignDataArr2(oAlignmentStations.Count)
 
         Dim navigate As Double
         Dim status As AeccAlignmentReturnValue
@@ -187,13 +187,13 @@ Public Module DataExtractorHorizontalPorEstaca
 
         Dim oMatrixData(4) As Object
 
-        Dim idxStation As AeccAlignmentStations
-        idxStation = oAlignment.GetStations(AeccStationType.aeccGeometryPoint, 0.0, 0.0)
+        Dim oAlignmentStations As AeccAlignmentStations
+        oAlignmentStations = oAlignment.GetStations(AeccStationType.aeccGeometryPoint, 0.0, 0.0)
 
         Dim oStationSetting As AeccSettingsStation
         oStationSetting = g_oAeccDb.Settings.AlignmentSettings.AmbientSettings.StationSettings
 
-        ReDim g_oAlignDataArr2(idxStation.Count)
+        ReDim g_oAlignDataArr2(oAlignmentStations.Count)
 
         ' The counters are reset on every call because montaDadosFinais compares opening and
         ' closing counts from this pass only.
@@ -210,7 +210,7 @@ Public Module DataExtractorHorizontalPorEstaca
         ' Geometry points are appended in the order the alignment returns them, after the regular
         ' stations. Unlike those stations, they are not filtered by stationStart and stationEnd.
         ' Order is restored by organizaTodosPontos.
-        For Each oAlignmentStation As AeccAlignmentStation In idxStation
+        For Each oAlignmentStation As AeccAlignmentStation In oAlignmentStations
 
 
             If oAlignmentStation.GeometryPointType = 262 Then
@@ -331,35 +331,33 @@ Public Module DataExtractorHorizontalPorEstaca
     ''' nothing is swapped.
     ''' </summary>
     Public Sub organizaTodosPontos(ByVal oAlignment As AeccAlignment, ByVal stationStart As Double, ByVal stationEnd As Double)
-        Dim D As Integer = linhaTodosPontos - 1
-        Dim E2 As Integer
-        Dim s, l As Integer
-        Dim x, x2 As Double
-        Dim strPontos, strPontos2, strPontos3, strPontos4 As Object
-        For l = D To 1 Step -1
-            s = l - 1
-            For E2 = 0 To s
-                x = Convert.ToDouble(matrizTodosPontos(E2, 0)).ToString
-                x2 = Convert.ToDouble(matrizTodosPontos(E2 + 1, 0)).ToString
+        Dim linhaAtual As Integer
+        Dim linhaLimite As Integer
+        Dim estacaAtual, estacaSeguinte As Double
+        Dim estacaTemp, norteTemp, esteTemp, descricaoTemp As Object
+        For linhaLimite = linhaTodosPontos - 1 To 1 Step -1
+            For linhaAtual = 0 To linhaLimite - 1
+                estacaAtual = Convert.ToDouble(matrizTodosPontos(linhaAtual, 0)).ToString
+                estacaSeguinte = Convert.ToDouble(matrizTodosPontos(linhaAtual + 1, 0)).ToString
 
-                If x > x2 Then
+                If estacaAtual > estacaSeguinte Then
 
                     ' Armazena o conteúdo da primeira linha em um vetor temporario
 
-                    strPontos = matrizTodosPontos(E2, 0)
-                    strPontos2 = matrizTodosPontos(E2, 1)
-                    strPontos3 = matrizTodosPontos(E2, 2)
-                    strPontos4 = matrizTodosPontos(E2, 3)
+                    estacaTemp = matrizTodosPontos(linhaAtual, 0)
+                    norteTemp = matrizTodosPontos(linhaAtual, 1)
+                    esteTemp = matrizTodosPontos(linhaAtual, 2)
+                    descricaoTemp = matrizTodosPontos(linhaAtual, 3)
                     'Coloca o conteúdo da linha de baixo na linha de cima
-                    matrizTodosPontos(E2, 0) = matrizTodosPontos(E2 + 1, 0)
-                    matrizTodosPontos(E2, 1) = matrizTodosPontos(E2 + 1, 1)
-                    matrizTodosPontos(E2, 2) = matrizTodosPontos(E2 + 1, 2)
-                    matrizTodosPontos(E2, 3) = matrizTodosPontos(E2 + 1, 3)
+                    matrizTodosPontos(linhaAtual, 0) = matrizTodosPontos(linhaAtual + 1, 0)
+                    matrizTodosPontos(linhaAtual, 1) = matrizTodosPontos(linhaAtual + 1, 1)
+                    matrizTodosPontos(linhaAtual, 2) = matrizTodosPontos(linhaAtual + 1, 2)
+                    matrizTodosPontos(linhaAtual, 3) = matrizTodosPontos(linhaAtual + 1, 3)
                     ' Coloca o conteúdo do vetor temporário (linha de cima) na linha de baixo
-                    matrizTodosPontos(E2 + 1, 0) = strPontos
-                    matrizTodosPontos(E2 + 1, 1) = strPontos2
-                    matrizTodosPontos(E2 + 1, 2) = strPontos3
-                    matrizTodosPontos(E2 + 1, 3) = strPontos4
+                    matrizTodosPontos(linhaAtual + 1, 0) = estacaTemp
+                    matrizTodosPontos(linhaAtual + 1, 1) = norteTemp
+                    matrizTodosPontos(linhaAtual + 1, 2) = esteTemp
+                    matrizTodosPontos(linhaAtual + 1, 3) = descricaoTemp
 
                 End If
             Next
@@ -371,33 +369,33 @@ Public Module DataExtractorHorizontalPorEstaca
 
     Public Sub montaDadosFinais(ByVal oAlignment As AeccAlignment, ByVal stationStart As Double, ByVal stationEnd As Double)
 
-        Dim F As Integer = 0
+        Dim linhaDestino As Integer = 0
         ' The final table allows 300 rows beyond the number of collected points. Columns 0, 1 and
         ' 2 hold the label, northing and easting.
         ReDim matrizDadosFinais(linhaTodosPontos + 300, 5)
         linhaDadosFinais = 0
-        Dim H As Integer = 0
-        Dim inserePC As String = ""
-        Dim loop1 As Integer = 0
+        Dim passo As Integer = 0
+        Dim marcaExtremo As String = ""
+        Dim linhaOrigem As Integer = 0
 
         ' Later checks override earlier ones, so CE wins over TE, and TE wins over PC. A
         ' start-side count lower than its end-side count means a curve or spiral was already open
         ' at the first row.
         If controlePC < controlePT Then
-            inserePC = "PC"
+            marcaExtremo = "PC"
         End If
         If controleTE < controleET Then
-            inserePC = "TE"
+            marcaExtremo = "TE"
         End If
         If controleCE < controleEC Then
-            inserePC = "CE"
+            marcaExtremo = "CE"
         End If
 
-        Dim iniciaPorPC As Boolean = True
-        ' When iniciaPorPC is False, PI rows are dropped until a PT or ET row closes the open
+        Dim inserePI As Boolean = True
+        ' When inserePI is False, PI rows are dropped until a PT or ET row closes the open
         ' curve. PI rows are therefore written only on tangents.
-        If inserePC = "PC" Or inserePC = "TE" Or inicioAlinhamentoInsere = "PC" Or inicioAlinhamentoInsere = "TE" Then
-            iniciaPorPC = False
+        If marcaExtremo = "PC" Or marcaExtremo = "TE" Or inicioAlinhamentoInsere = "PC" Or inicioAlinhamentoInsere = "TE" Then
+            inserePI = False
         End If
 
         ' The alignment start gets its own first row only when it lies below the first sorted
@@ -410,69 +408,69 @@ Public Module DataExtractorHorizontalPorEstaca
             linhaDadosFinais = linhaDadosFinais + 1
         End If
 
-        loop1 = 0
+        linhaOrigem = 0
         ' linhaTodosPontos is one past the last filled row, and the loop below includes its upper
         ' bound. When the checked row is empty, the count is reduced by one first.
         If matrizTodosPontos((linhaTodosPontos) - linhaDadosFinais, 0) = Nothing Then
             linhaTodosPontos = linhaTodosPontos - 1
         End If
 
-        F = linhaDadosFinais
-        ' loop1 reads matrizTodosPontos and F writes matrizDadosFinais. A skipped PI advances
-        ' loop1 only, so F can fall behind loop1.
-        For H = linhaDadosFinais To linhaTodosPontos
-            If matrizTodosPontos(loop1, 3) = "PC" Or matrizTodosPontos(loop1, 3) = "TE" Then
-                iniciaPorPC = False
-            ElseIf matrizTodosPontos(loop1, 3) = "PT" Or matrizTodosPontos(loop1, 3) = "ET" Then
-                iniciaPorPC = True
+        linhaDestino = linhaDadosFinais
+        ' linhaOrigem reads matrizTodosPontos and linhaDestino writes matrizDadosFinais. A skipped PI
+        ' advances linhaOrigem only, so linhaDestino can fall behind linhaOrigem.
+        For passo = linhaDadosFinais To linhaTodosPontos
+            If matrizTodosPontos(linhaOrigem, 3) = "PC" Or matrizTodosPontos(linhaOrigem, 3) = "TE" Then
+                inserePI = False
+            ElseIf matrizTodosPontos(linhaOrigem, 3) = "PT" Or matrizTodosPontos(linhaOrigem, 3) = "ET" Then
+                inserePI = True
             End If
 
             ' Each label is the formatted station, with rplDe replaced by rplPara, followed by a
             ' space and the tag. Regular station rows have an empty tag and so end with a trailing
             ' space.
-            If matrizTodosPontos(loop1, 3) = "PI" And iniciaPorPC Then
-                matrizDadosFinais(F, 0) = formataEstacaExibeHorizontalPorEstaca(oAlignment, Val(matrizTodosPontos(loop1, 0))).Replace(rplDe, rplPara) & " " & matrizTodosPontos(loop1, 3).Replace(rplDe, rplPara)
-                matrizDadosFinais(F, 1) = CDbl(matrizTodosPontos(loop1, 1))
-                matrizDadosFinais(F, 2) = CDbl(matrizTodosPontos(loop1, 2))
+            If matrizTodosPontos(linhaOrigem, 3) = "PI" And inserePI Then
+                matrizDadosFinais(linhaDestino, 0) = formataEstacaExibeHorizontalPorEstaca(oAlignment, Val(matrizTodosPontos(linhaOrigem, 0))).Replace(rplDe, rplPara) & " " & matrizTodosPontos(linhaOrigem, 3).Replace(rplDe, rplPara)
+                matrizDadosFinais(linhaDestino, 1) = CDbl(matrizTodosPontos(linhaOrigem, 1))
+                matrizDadosFinais(linhaDestino, 2) = CDbl(matrizTodosPontos(linhaOrigem, 2))
                 linhaDadosFinais = linhaDadosFinais + 1
-                loop1 = loop1 + 1
-                F = F + 1
-            ElseIf (matrizTodosPontos(loop1, 3) <> "PI") Then
-                matrizDadosFinais(F, 0) = formataEstacaExibeHorizontalPorEstaca(oAlignment, Val(matrizTodosPontos(loop1, 0))).Replace(rplDe, rplPara) & " " & matrizTodosPontos(loop1, 3).Replace(rplDe, rplPara)
-                matrizDadosFinais(F, 1) = CDbl(matrizTodosPontos(loop1, 1))
-                matrizDadosFinais(F, 2) = CDbl(matrizTodosPontos(loop1, 2))
+                linhaOrigem = linhaOrigem + 1
+                linhaDestino = linhaDestino + 1
+            ElseIf (matrizTodosPontos(linhaOrigem, 3) <> "PI") Then
+                matrizDadosFinais(linhaDestino, 0) = formataEstacaExibeHorizontalPorEstaca(oAlignment, Val(matrizTodosPontos(linhaOrigem, 0))).Replace(rplDe, rplPara) & " " & matrizTodosPontos(linhaOrigem, 3).Replace(rplDe, rplPara)
+                matrizDadosFinais(linhaDestino, 1) = CDbl(matrizTodosPontos(linhaOrigem, 1))
+                matrizDadosFinais(linhaDestino, 2) = CDbl(matrizTodosPontos(linhaOrigem, 2))
                 linhaDadosFinais = linhaDadosFinais + 1
-                loop1 = loop1 + 1
-                F = F + 1
-            ElseIf matrizTodosPontos(loop1, 3) = "PI" And iniciaPorPC = False Then
-                loop1 = loop1 + 1
+                linhaOrigem = linhaOrigem + 1
+                linhaDestino = linhaDestino + 1
+            ElseIf matrizTodosPontos(linhaOrigem, 3) = "PI" And inserePI = False Then
+                linhaOrigem = linhaOrigem + 1
             End If
 
 
         Next
 
-        inserePC = ""
+        marcaExtremo = ""
         ' The end suffix works the same way in reverse. More PCs than PTs means a curve is still
         ' open at the end, so the end row is tagged PT. ET overrides PT, and EC overrides both.
         If controlePC > controlePT Then
-            inserePC = "PT"
+            marcaExtremo = "PT"
         End If
         If controleTE > controleET Then
-            inserePC = "ET"
+            marcaExtremo = "ET"
         End If
         If controleCE > controleEC Then
-            inserePC = "EC"
+            marcaExtremo = "EC"
         End If
 
-        If inserePC = "PT" Or inserePC = "ET" Then
-            iniciaPorPC = True
+        If marcaExtremo = "PT" Or marcaExtremo = "ET" Then
+            inserePI = True
         End If
-        ' The end row is written at F, the first unused row of the final table, when the end lies
-        ' past the last sorted row.
-        If fimAlinhamentoEstaca > matrizTodosPontos(loop1 - 1, 0) Then
-            matrizDadosFinais(F, 0) = formataEstacaExibeHorizontalPorEstaca(oAlignment, Convert.ToDouble(fimAlinhamentoEstaca)).Replace(rplDe, rplPara) & " " & inserePC
-            matrizDadosFinais(F, 1) = Convert.ToDouble(fimAlinhamentoNorte)
-            matrizDadosFinais(F, 2) = Convert.ToDouble(fimAlinhamentoEste)
+        ' The end row is written at linhaDestino, the first unused row of the final table, when the
+        ' end lies past the last sorted row.
+        If fimAlinhamentoEstaca > matrizTodosPontos(linhaOrigem - 1, 0) Then
+            matrizDadosFinais(linhaDestino, 0) = formataEstacaExibeHorizontalPorEstaca(oAlignment, Convert.ToDouble(fimAlinhamentoEstaca)).Replace(rplDe, rplPara) & " " & marcaExtremo
+            matrizDadosFinais(linhaDestino, 1) = Convert.ToDouble(fimAlinhamentoNorte)
+            matrizDadosFinais(linhaDestino, 2) = Convert.ToDouble(fimAlinhamentoEste)
             linhaDadosFinais = linhaDadosFinais + 1
         End If
 
