@@ -158,8 +158,8 @@ Public Module DataExtractorVerticalPorEstaca
         Dim estacaString As String
         Dim linha_ As Integer = 0
         Dim coluna_ As Integer = 0
-        Dim lastStation_, Easting_, Northing_, Directions_ As Double
-        Dim addpoint As Boolean
+        Dim estacaPerfil_, Easting_, Northing_, Directions_ As Double
+        Dim stationFound As Boolean
         Dim nSearch As Long
 
         ' Fills every row but the last with "". The last row stays Nothing.
@@ -172,17 +172,17 @@ Public Module DataExtractorVerticalPorEstaca
         linhaTodosPontos = 0
         ' Format returns text rounded to two decimals, which is converted back to Double on
         ' assignment.
-        lastStation_ = Format(CDbl(oProfile.StartingStation), "#0.00")
+        estacaPerfil_ = Format(CDbl(oProfile.StartingStation), "#0.00")
 
         ' The start values are set only when the location query returns 0. Otherwise the
         ' module-level values from an earlier run remain.
-        If oProfile.Alignment.PointLocationEx(lastStation_, 0.0, 0.0, Easting_, Northing_, Directions_) = 0 Then
+        If oProfile.Alignment.PointLocationEx(estacaPerfil_, 0.0, 0.0, Easting_, Northing_, Directions_) = 0 Then
             ' Stores the profile's starting station and its elevation there.
             inicioAlinhamentoEstaca = oProfile.StartingStation
-            inicioAlinhamentoElevacao = oProfile.ElevationAt(lastStation_)
+            inicioAlinhamentoElevacao = oProfile.ElevationAt(estacaPerfil_)
         End If
-        lastStation_ = Format(CDbl(oProfile.EndingStation), "#0.00")
-        estacaString = lastStation_
+        estacaPerfil_ = Format(CDbl(oProfile.EndingStation), "#0.00")
+        estacaString = estacaPerfil_
         If oProfile.Alignment.PointLocationEx(oProfile.EndingStation, 0.0, 0.0, Easting_, Northing_, Directions_) = 0 Then
             fimAlinhamentoEstaca = oProfile.EndingStation
             fimAlinhamentoElevacao = oProfile.ElevationAt(oProfile.EndingStation)
@@ -206,14 +206,14 @@ Public Module DataExtractorVerticalPorEstaca
         ' Walks whole station-index multiples from just after the profile start up to and
         ' including the profile end.
         For j = dEstacaInicioPerfil To oProfile.EndingStation Step oProfile.Alignment.StationIndexIncrement
-            addpoint = False
+            stationFound = False
             For nSearch = 0 To n
                 If vDataArr(nSearch)(nStationIndex) = j Then
-                    addpoint = True
+                    stationFound = True
                     nSearch = n
                 End If
             Next
-            If Not addpoint Then
+            If Not stationFound Then
                 ' These rows get no point type, so their labels in the final table end with a
                 ' trailing space.
                 matrizTodosPontos(linhaTodosPontos, nStationIndex) = j
@@ -394,7 +394,7 @@ Public Module DataExtractorVerticalPorEstaca
         Dim linha_ As Integer
         Dim balizador, balizadorEstaca, balizadorElev, balizadorPonto As String
         Dim balizadorN, balizadorE, balizadorAz As String
-        Dim elev_, elev1_ As Double
+        Dim estaca_, estaca1_ As Double
 
         ' Bubble sort by station over rows 0 to linhaTodosPontos - 1. Each pass moves the largest
         ' remaining station to row linha1_.
@@ -403,10 +403,10 @@ Public Module DataExtractorVerticalPorEstaca
                 Exit For
             End If
             For linha_ = 0 To linha1_ - 1
-                elev_ = Convert.ToDouble(matrizTodosPontos(linha_, 0))
-                elev1_ = Convert.ToDouble(matrizTodosPontos(linha_ + 1, 0))
+                estaca_ = Convert.ToDouble(matrizTodosPontos(linha_, 0))
+                estaca1_ = Convert.ToDouble(matrizTodosPontos(linha_ + 1, 0))
 
-                If elev_ > elev1_ Then
+                If estaca_ > estaca1_ Then
                     balizadorEstaca = matrizTodosPontos(linha_, 0)
                     balizadorElev = matrizTodosPontos(linha_, 1)
                     balizadorPonto = matrizTodosPontos(linha_, 2)
@@ -473,13 +473,13 @@ Public Module DataExtractorVerticalPorEstaca
         End If
 
         Dim i As Integer
-        ' PI rows are written only while pularPI is True, that is outside a PC..PT or TE..ET
+        ' PI rows are written only while inserePI is True, that is outside a PC..PT or TE..ET
         ' stretch. The flag starts False when the range opens inside one. CE and EC do not change
         ' it.
-        Dim pularPI As Boolean = True
+        Dim inserePI As Boolean = True
 
         If BalizadorPI = "PC" Or BalizadorPI = "TE" Or inicioAlinhamentoInsere = "PC" Or inicioAlinhamentoInsere = "TE" Then
-            pularPI = False
+            inserePI = False
         End If
 
         ' The start row is added only when the profile start comes before the first sorted
@@ -503,11 +503,11 @@ Public Module DataExtractorVerticalPorEstaca
         ' output row. A skipped PI advances i without writing a row.
         For linha_ = linhaDadosFinais To linhaTodosPontos
             If matrizTodosPontos(i, 2) = "PC" Or matrizTodosPontos(i, 2) = "TE" Then
-                pularPI = False
+                inserePI = False
             ElseIf matrizTodosPontos(i, 2) = "PT" Or matrizTodosPontos(i, 2) = "ET" Then
-                pularPI = True
+                inserePI = True
             End If
-            If matrizTodosPontos(i, 2) = "PI" And pularPI = True Then
+            If matrizTodosPontos(i, 2) = "PI" And inserePI = True Then
                 matrizDadosFinais(balizadorStaDadosF, 0) = Util.formataEstacaExibeVerticalPorEstaca(oProfile.Alignment, Val(matrizTodosPontos(i, 0))).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara) & " " & matrizTodosPontos(i, 2).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara)
                 matrizDadosFinais(balizadorStaDadosF, 1) = CDbl(matrizTodosPontos(i, 1))
                 linhaDadosFinais = linhaDadosFinais + 1
@@ -519,7 +519,7 @@ Public Module DataExtractorVerticalPorEstaca
                 linhaDadosFinais = linhaDadosFinais + 1
                 i = i + 1
                 balizadorStaDadosF = balizadorStaDadosF + 1
-            ElseIf matrizTodosPontos(i, 2) = "PI" And pularPI = False Then
+            ElseIf matrizTodosPontos(i, 2) = "PI" And inserePI = False Then
                 i = i + 1
             End If
         Next
@@ -553,7 +553,7 @@ Public Module DataExtractorVerticalPorEstaca
     ''' <summary>
     ''' Same steps as montaDadosFinais. A change to one is not reflected in the other.
     ''' </summary>
-    Public Sub montaDadosFinais11111(ByVal oProfile As AeccProfile, stationStart As Double, stationEnd As Double)
+    Public Sub montaDadosFinaisCopia(ByVal oProfile As AeccProfile, stationStart As Double, stationEnd As Double)
 
         Dim linha_ As Integer
         ReDim matrizDadosFinais(linhaTodosPontos + 300, 5)
@@ -575,10 +575,10 @@ Public Module DataExtractorVerticalPorEstaca
         End If
 
         Dim i As Integer
-        Dim pularPI As Boolean = True
+        Dim inserePI As Boolean = True
 
         If BalizadorPI = "PC" Or BalizadorPI = "TE" Or inicioAlinhamentoInsere = "PC" Or inicioAlinhamentoInsere = "TE" Then
-            pularPI = False
+            inserePI = False
         End If
 
         If Convert.ToDouble(inicioAlinhamentoEstaca) < CDbl(matrizTodosPontos(0, 0)) Then
@@ -598,11 +598,11 @@ Public Module DataExtractorVerticalPorEstaca
         Dim balizadorStaDadosF As Integer = linhaDadosFinais
         For linha_ = linhaDadosFinais To linhaTodosPontos
             If matrizTodosPontos(i, 2) = "PC" Or matrizTodosPontos(i, 2) = "TE" Then
-                pularPI = False
+                inserePI = False
             ElseIf matrizTodosPontos(i, 2) = "PT" Or matrizTodosPontos(i, 2) = "ET" Then
-                pularPI = True
+                inserePI = True
             End If
-            If matrizTodosPontos(i, 2) = "PI" And pularPI = True Then
+            If matrizTodosPontos(i, 2) = "PI" And inserePI = True Then
                 matrizDadosFinais(balizadorStaDadosF, 0) = Util.formataEstacaExibeVerticalPorEstaca(oProfile.Alignment, Val(matrizTodosPontos(i, 0))).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara) & " " & matrizTodosPontos(i, 2).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara)
                 matrizDadosFinais(balizadorStaDadosF, 1) = CDbl(matrizTodosPontos(i, 1))
                 linhaDadosFinais = linhaDadosFinais + 1
@@ -614,7 +614,7 @@ Public Module DataExtractorVerticalPorEstaca
                 linhaDadosFinais = linhaDadosFinais + 1
                 i = i + 1
                 balizadorStaDadosF = balizadorStaDadosF + 1
-            ElseIf matrizTodosPontos(i, 2) = "PI" And pularPI = False Then
+            ElseIf matrizTodosPontos(i, 2) = "PI" And inserePI = False Then
                 i = i + 1
             End If
         Next

@@ -72,13 +72,13 @@ Public Module DataExtractorVerticalPorEstaca
 
     Public Function FormatDistSettings(ByVal dDis As Double) As String
 
-        Dim settings2 As Autodesk.AECC.Interop.Land.AeccSettingsDistance
+        Dim settingsDist As Autodesk.AECC.Interop.Land.AeccSettingsDistance
         Dim bValue As Boolean
 
         Dim sRes As String
 
-        settings2 = DLLC3DDLLCommands.g_oAeccDb.Settings.ProfileSettings.AmbientSettings.DistanceSettings
-        sRes = Formata.FormatDistance(dDis, settings2.Unit.Value, settings2.Precision.Value, settings2.Rounding.Value, settings2.Sign.Value, True)
+        settingsDist = DLLC3DDLLCommands.g_oAeccDb.Settings.ProfileSettings.AmbientSettings.DistanceSettings
+        sRes = Formata.FormatDistance(dDis, settingsDist.Unit.Value, settingsDist.Precision.Value, settingsDist.Rounding.Value, settingsDist.Sign.Value, True)
 
         FormatDistSettings = sRes
 
@@ -119,7 +119,7 @@ Public Module DataExtractorVerticalPorEstaca
         Dim pointEl As Double
         Dim pointGrade As Double
         Dim found As Boolean
-        Dim prevStation As Double
+        Dim lastIndex As Double
         Dim nonGeomStation As Double
 
         Dim oAlignDataArr(3) As Object
@@ -158,8 +158,8 @@ Public Module DataExtractorVerticalPorEstaca
 
         Dim auxStationStart As String
         Dim auxStationEnd As String
-        Dim varPX As Double
-        Dim varPY As Double
+        Dim varNorte As Double
+        Dim varEste As Double
         Dim varPZ As Double
 
         Dim varSCH As String
@@ -172,40 +172,40 @@ Public Module DataExtractorVerticalPorEstaca
 
         ' The start values are stored only when this call returns 0. Otherwise the module fields
         ' keep the values from the previous run.
-        If oProfile.Alignment.PointLocationEx(CDbl(auxStationStart), 0, 0, varPY, varPX, varPZ) = 0 Then
+        If oProfile.Alignment.PointLocationEx(CDbl(auxStationStart), 0, 0, varEste, varNorte, varPZ) = 0 Then
             inicioAlinhamentoEstaca = oProfile.StartingStation
             inicioAlinhamentoElevacao = oProfile.ElevationAt(CDbl(auxStationStart))
         End If
 
         auxStationStart = Format(CDbl(oProfile.EndingStation), "#0.00")
         Dim auxStationStartss As String = auxStationStart
-        If oProfile.Alignment.PointLocationEx(oProfile.EndingStation, 0, 0, varPY, varPX, varPZ) = 0 Then
+        If oProfile.Alignment.PointLocationEx(oProfile.EndingStation, 0, 0, varEste, varNorte, varPZ) = 0 Then
             fimAlinhamentoEstaca = oProfile.EndingStation
             fimAlinhamentoElevacao = oProfile.ElevationAt(CDbl(oProfile.EndingStation))
         End If
 
-        prevStation = indexCount - 1
+        lastIndex = indexCount - 1
         On Error Resume Next
 
 
-        Dim varContador As Double
+        Dim varQuociente As Double
         ' The quotient goes through a string and then Double.Parse, and Int truncates it. Example
         ' with an increment of 20: a quotient of 61.2 or 61.7 gives 61 and sampling starts at 1240.
-        varContador = Double.Parse(Util.pegaInteiro(oProfile.StartingStation) / oProfile.Alignment.StationIndexIncrement)
-        Dim varPIC As Integer = Int(varContador)
+        varQuociente = Double.Parse(Util.pegaInteiro(oProfile.StartingStation) / oProfile.Alignment.StationIndexIncrement)
+        Dim varParteInteira As Integer = Int(varQuociente)
 
-        Dim varINC As Double
-        varINC = Double.Parse((varPIC + 1) * oProfile.Alignment.StationIndexIncrement)
+        Dim varEstacaInicial As Double
+        varEstacaInicial = Double.Parse((varParteInteira + 1) * oProfile.Alignment.StationIndexIncrement)
         ' With a Double step the loop stops once pointStn passes EndingStation. The exact profile
         ' start and end are not sampled here; they come from the inicio and fim values.
-        For pointStn = varINC To oProfile.EndingStation Step oProfile.Alignment.StationIndexIncrement
+        For pointStn = varEstacaInicial To oProfile.EndingStation Step oProfile.Alignment.StationIndexIncrement
 
 
             found = False
-            For i = 0 To prevStation
+            For i = 0 To lastIndex
                 If profDataArr(i)(0) = pointStn Then
                     found = True
-                    i = prevStation
+                    i = lastIndex
                 End If
 
             Next
@@ -240,16 +240,16 @@ Public Module DataExtractorVerticalPorEstaca
 
         Dim settings As Autodesk.AECC.Interop.Land.AeccSettingsDistance
         Dim sRes As String
-        Dim bValue As Object
+        Dim oUnit As Object
 
         sRes = ""
 
-        bValue = DLLC3DDLLCommands.g_oAeccDb.Settings.DrawingSettings.AmbientSettings.DistanceSettings.Unit
+        oUnit = DLLC3DDLLCommands.g_oAeccDb.Settings.DrawingSettings.AmbientSettings.DistanceSettings.Unit
 
         ' Unit values other than the two tested return an empty string.
-        If bValue = CType(3, AeccCoordinateUnitType) Then
+        If oUnit = CType(3, AeccCoordinateUnitType) Then
             sRes = "Feet"
-        ElseIf bValue = CType(1, AeccCoordinateUnitType) Then
+        ElseIf oUnit = CType(1, AeccCoordinateUnitType) Then
             sRes = "Meters"
         End If
 
@@ -417,14 +417,14 @@ Public Module DataExtractorVerticalPorEstaca
     End Function
 
     Public Sub organizaTodosPontos(ByVal oProfile As Autodesk.AECC.Interop.Land.AeccProfile, ByVal stationStart As Double, ByVal stationEnd As Double)
-        Dim auxCC As Integer
-        Dim resC As Integer
+        Dim linhaLimite As Integer
+        Dim linhaAtual As Integer
 
         ' This is an ascending bubble sort on station, and rows with equal stations keep their
         ' order. Only columns 0, 1, 2, 7, 8 and 9 move with the row; columns 3 to 6 and 10 stay at
         ' their row position.
-        For auxCC = linhaTodosPontos - 1 To 1 Step -1
-            For resC = 0 To (auxCC - 1)
+        For linhaLimite = linhaTodosPontos - 1 To 1 Step -1
+            For linhaAtual = 0 To (linhaLimite - 1)
                 Dim varEstaca As String
                 Dim varElevacao As String
                 Dim varNota As String
@@ -435,27 +435,27 @@ Public Module DataExtractorVerticalPorEstaca
 
                 Dim varEstaca2 As Double
                 Dim auxPasso As Double
-                If Convert.ToDouble(matrizTodosPontos(resC, 0)) > Convert.ToDouble(matrizTodosPontos(resC + 1, 0)) Then
-                    varEstaca = matrizTodosPontos(resC, 0)
-                    varElevacao = matrizTodosPontos(resC, 1)
-                    varNota = matrizTodosPontos(resC, 2)
-                    varRaio = matrizTodosPontos(resC, 7)
-                    varRamo = matrizTodosPontos(resC, 8)
-                    varComprimento = matrizTodosPontos(resC, 9)
+                If Convert.ToDouble(matrizTodosPontos(linhaAtual, 0)) > Convert.ToDouble(matrizTodosPontos(linhaAtual + 1, 0)) Then
+                    varEstaca = matrizTodosPontos(linhaAtual, 0)
+                    varElevacao = matrizTodosPontos(linhaAtual, 1)
+                    varNota = matrizTodosPontos(linhaAtual, 2)
+                    varRaio = matrizTodosPontos(linhaAtual, 7)
+                    varRamo = matrizTodosPontos(linhaAtual, 8)
+                    varComprimento = matrizTodosPontos(linhaAtual, 9)
 
-                    matrizTodosPontos(resC, 0) = matrizTodosPontos(resC + 1, 0)
-                    matrizTodosPontos(resC, 1) = matrizTodosPontos(resC + 1, 1)
-                    matrizTodosPontos(resC, 2) = matrizTodosPontos(resC + 1, 2)
-                    matrizTodosPontos(resC, 7) = matrizTodosPontos(resC + 1, 7)
-                    matrizTodosPontos(resC, 8) = matrizTodosPontos(resC + 1, 8)
-                    matrizTodosPontos(resC, 9) = matrizTodosPontos(resC + 1, 9)
+                    matrizTodosPontos(linhaAtual, 0) = matrizTodosPontos(linhaAtual + 1, 0)
+                    matrizTodosPontos(linhaAtual, 1) = matrizTodosPontos(linhaAtual + 1, 1)
+                    matrizTodosPontos(linhaAtual, 2) = matrizTodosPontos(linhaAtual + 1, 2)
+                    matrizTodosPontos(linhaAtual, 7) = matrizTodosPontos(linhaAtual + 1, 7)
+                    matrizTodosPontos(linhaAtual, 8) = matrizTodosPontos(linhaAtual + 1, 8)
+                    matrizTodosPontos(linhaAtual, 9) = matrizTodosPontos(linhaAtual + 1, 9)
 
-                    matrizTodosPontos(resC + 1, 0) = varEstaca
-                    matrizTodosPontos(resC + 1, 1) = varElevacao
-                    matrizTodosPontos(resC + 1, 2) = varNota
-                    matrizTodosPontos(resC + 1, 7) = varRaio
-                    matrizTodosPontos(resC + 1, 8) = varRamo
-                    matrizTodosPontos(resC + 1, 9) = varComprimento
+                    matrizTodosPontos(linhaAtual + 1, 0) = varEstaca
+                    matrizTodosPontos(linhaAtual + 1, 1) = varElevacao
+                    matrizTodosPontos(linhaAtual + 1, 2) = varNota
+                    matrizTodosPontos(linhaAtual + 1, 7) = varRaio
+                    matrizTodosPontos(linhaAtual + 1, 8) = varRamo
+                    matrizTodosPontos(linhaAtual + 1, 9) = varComprimento
 
                 End If
             Next
@@ -468,7 +468,7 @@ Public Module DataExtractorVerticalPorEstaca
     Public Sub montaDadosFinais(ByVal oProfile As Autodesk.AECC.Interop.Land.AeccProfile, ByVal stationStart As Double, ByVal stationEnd As Double)
 
         Dim linhaDadosTemp As Integer
-        Dim contadorDois As Integer
+        Dim linhaOrigem As Integer
         Dim auxCR As Integer
 
         linhaDadosTemp = 0
@@ -479,37 +479,37 @@ Public Module DataExtractorVerticalPorEstaca
         linhaDadosFinais = 0
 
         auxCR = 0
-        Dim auxFechador As String
+        Dim marcaExtremo As String
 
         ' More ends than starts in range means the section opens inside an element. If several
-        ' hold, the later test wins, so CE beats TE and TE beats PC. If none holds, auxFechador
+        ' hold, the later test wins, so CE beats TE and TE beats PC. If none holds, marcaExtremo
         ' stays Nothing and adds nothing to the label.
         If controlePC < controlePT Then
-            auxFechador = "PC"
+            marcaExtremo = "PC"
         End If
 
         If controleTE < controleET Then
-            auxFechador = "TE"
+            marcaExtremo = "TE"
         End If
 
         If controleCE < controleEC Then
-            auxFechador = "CE"
+            marcaExtremo = "CE"
         End If
 
         ' A curve found open at a start lying before the first sampled station was counted as
         ' closed (controlePC raised); the start row still carries its PC.
         If inicioAlinhamentoInsere = "PC" Then
-            auxFechador = "PC"
+            marcaExtremo = "PC"
         End If
 
-        Dim contadorTres As Integer
-        Dim auxInsere As Boolean
-        auxInsere = True
+        Dim passo As Integer
+        Dim inserePI As Boolean
+        inserePI = True
 
-        ' When auxInsere is False, PI rows are left out until the first PT or ET row, so PIs
+        ' When inserePI is False, PI rows are left out until the first PT or ET row, so PIs
         ' inside an open curve or spiral are hidden.
-        If auxFechador = "PC" Or auxFechador = "TE" Or inicioAlinhamentoInsere = "PC" Or inicioAlinhamentoInsere = "TE" Then
-            auxInsere = False
+        If marcaExtremo = "PC" Or marcaExtremo = "TE" Or inicioAlinhamentoInsere = "PC" Or inicioAlinhamentoInsere = "TE" Then
+            inserePI = False
         End If
 
 
@@ -517,7 +517,7 @@ Public Module DataExtractorVerticalPorEstaca
         ' and inside stationStart to stationEnd.
         If Convert.ToDouble(inicioAlinhamentoEstaca) < CDbl(matrizTodosPontos(0, 0)) Then
             If CDbl(inicioAlinhamentoEstaca) >= stationStart And CDbl(inicioAlinhamentoEstaca) <= stationEnd Then
-                matrizDadosFinais(0, 0) = Util.formataEstacaExibeVerticalPorEstaca(oProfile.Alignment, Convert.ToDouble(inicioAlinhamentoEstaca)).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara) & " " & auxFechador
+                matrizDadosFinais(0, 0) = Util.formataEstacaExibeVerticalPorEstaca(oProfile.Alignment, Convert.ToDouble(inicioAlinhamentoEstaca)).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara) & " " & marcaExtremo
                 matrizDadosFinais(0, 1) = CDbl(Convert.ToDouble(inicioAlinhamentoElevacao))
                 linhaDadosFinais = linhaDadosFinais + 1
             End If
@@ -532,63 +532,63 @@ Public Module DataExtractorVerticalPorEstaca
             linhaTodosPontos = linhaTodosPontos - 1
         End If
 
-        contadorDois = 0
+        linhaOrigem = 0
 
         linhaDadosTemp = linhaDadosFinais
-        ' Every branch below advances contadorDois, so each pass reads the next sorted row.
+        ' Every branch below advances linhaOrigem, so each pass reads the next sorted row.
         ' linhaDadosTemp advances only when a row is written, so matrizDadosFinais has no gaps.
-        For contadorTres = linhaDadosFinais To linhaTodosPontos
+        For passo = linhaDadosFinais To linhaTodosPontos
             ' The state changes before the PI test, so a PC or TE row is still written itself. PIs
             ' after it are dropped until a PT or ET row comes. CE and EC rows do not change this
             ' state.
-            If matrizTodosPontos(contadorDois, 2) = "PC" Or matrizTodosPontos(contadorDois, 2) = "TE" Then
-                auxInsere = False
-            ElseIf matrizTodosPontos(contadorDois, 2) = "PT" Or matrizTodosPontos(contadorDois, 2) = "ET" Then
-                auxInsere = True
+            If matrizTodosPontos(linhaOrigem, 2) = "PC" Or matrizTodosPontos(linhaOrigem, 2) = "TE" Then
+                inserePI = False
+            ElseIf matrizTodosPontos(linhaOrigem, 2) = "PT" Or matrizTodosPontos(linhaOrigem, 2) = "ET" Then
+                inserePI = True
             End If
 
-            If matrizTodosPontos(contadorDois, 2) = "PI" And auxInsere = True Then
-                matrizDadosFinais(linhaDadosTemp, 0) = Util.formataEstacaExibeVerticalPorEstaca(oProfile.Alignment, Val(matrizTodosPontos(contadorDois, 0))).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara) & " " & matrizTodosPontos(contadorDois, 2).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara)
+            If matrizTodosPontos(linhaOrigem, 2) = "PI" And inserePI = True Then
+                matrizDadosFinais(linhaDadosTemp, 0) = Util.formataEstacaExibeVerticalPorEstaca(oProfile.Alignment, Val(matrizTodosPontos(linhaOrigem, 0))).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara) & " " & matrizTodosPontos(linhaOrigem, 2).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara)
 
-                matrizDadosFinais(linhaDadosTemp, 1) = CDbl(matrizTodosPontos(contadorDois, 1))
+                matrizDadosFinais(linhaDadosTemp, 1) = CDbl(matrizTodosPontos(linhaOrigem, 1))
                 linhaDadosFinais = linhaDadosFinais + 1
 
-                contadorDois = contadorDois + 1
+                linhaOrigem = linhaOrigem + 1
                 linhaDadosTemp = linhaDadosTemp + 1
-            ElseIf matrizTodosPontos(contadorDois, 2) <> "PI" Then
-                matrizDadosFinais(linhaDadosTemp, 0) = Util.formataEstacaExibeVerticalPorEstaca(oProfile.Alignment, Val(matrizTodosPontos(contadorDois, 0))).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara) & " " & matrizTodosPontos(contadorDois, 2).ToString.Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara)
+            ElseIf matrizTodosPontos(linhaOrigem, 2) <> "PI" Then
+                matrizDadosFinais(linhaDadosTemp, 0) = Util.formataEstacaExibeVerticalPorEstaca(oProfile.Alignment, Val(matrizTodosPontos(linhaOrigem, 0))).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara) & " " & matrizTodosPontos(linhaOrigem, 2).ToString.Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara)
 
-                matrizDadosFinais(linhaDadosTemp, 1) = CDbl(matrizTodosPontos(contadorDois, 1))
+                matrizDadosFinais(linhaDadosTemp, 1) = CDbl(matrizTodosPontos(linhaOrigem, 1))
                 linhaDadosFinais = linhaDadosFinais + 1
 
-                contadorDois = contadorDois + 1
+                linhaOrigem = linhaOrigem + 1
                 linhaDadosTemp = linhaDadosTemp + 1
-            ElseIf matrizTodosPontos(contadorDois, 2) = "PI" And auxInsere = False Then
-                contadorDois = contadorDois + 1
+            ElseIf matrizTodosPontos(linhaOrigem, 2) = "PI" And inserePI = False Then
+                linhaOrigem = linhaOrigem + 1
             End If
 
         Next
 
 
-        auxFechador = ""
+        marcaExtremo = ""
         ' More starts than ends means the section closes inside an element, and that element's end
         ' label goes on the final row. As at the opening, the later test wins.
         If controlePC > controlePT Then
-            auxFechador = "PT"
+            marcaExtremo = "PT"
         End If
 
         If controleTE > controleET Then
-            auxFechador = "ET"
+            marcaExtremo = "ET"
         End If
 
         If controleCE > controleEC Then
-            auxFechador = "EC"
+            marcaExtremo = "EC"
         End If
 
         ' The end row uses GetStationStringWithEquations for its label, not the Util formatter
         ' used for the other rows. It is written only when the end lies past the last sorted row.
-        If fimAlinhamentoEstaca > matrizTodosPontos(contadorDois - 1, 0) Then
-            matrizDadosFinais(linhaDadosTemp, 0) = oProfile.Alignment.GetStationStringWithEquations(Convert.ToDouble(fimAlinhamentoEstaca)).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara) & " " & auxFechador
+        If fimAlinhamentoEstaca > matrizTodosPontos(linhaOrigem - 1, 0) Then
+            matrizDadosFinais(linhaDadosTemp, 0) = oProfile.Alignment.GetStationStringWithEquations(Convert.ToDouble(fimAlinhamentoEstaca)).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara) & " " & marcaExtremo
             matrizDadosFinais(linhaDadosTemp, 1) = CDbl(fimAlinhamentoElevacao)
             linhaDadosTemp = linhaDadosTemp + 1
 
@@ -597,10 +597,10 @@ Public Module DataExtractorVerticalPorEstaca
         linhaDadosFinais = linhaDadosTemp
 
     End Sub
-    Public Sub montaDadosFinais11111(ByVal oProfile As Autodesk.AECC.Interop.Land.AeccProfile, ByVal stationStart As Double, ByVal stationEnd As Double)
+    Public Sub montaDadosFinaisCopia(ByVal oProfile As Autodesk.AECC.Interop.Land.AeccProfile, ByVal stationStart As Double, ByVal stationEnd As Double)
 
         Dim linhaDadosTemp As Integer
-        Dim contadorDois As Integer
+        Dim linhaOrigem As Integer
         Dim auxCR As Integer
 
         linhaDadosTemp = 0
@@ -609,31 +609,31 @@ Public Module DataExtractorVerticalPorEstaca
         linhaDadosFinais = 0
 
         auxCR = 0
-        Dim auxFechador As String
+        Dim marcaExtremo As String
 
         If controlePC < controlePT Then
-            auxFechador = "PC"
+            marcaExtremo = "PC"
         End If
 
         If controleTE < controleET Then
-            auxFechador = "TE"
+            marcaExtremo = "TE"
         End If
 
         If controleCE < controleEC Then
-            auxFechador = "CE"
+            marcaExtremo = "CE"
         End If
 
-        Dim contadorTres As Integer
-        Dim auxInsere As Boolean
-        auxInsere = True
+        Dim passo As Integer
+        Dim inserePI As Boolean
+        inserePI = True
 
-        If auxFechador = "PC" Or auxFechador = "TE" Or inicioAlinhamentoInsere = "PC" Or inicioAlinhamentoInsere = "TE" Then
-            auxInsere = False
+        If marcaExtremo = "PC" Or marcaExtremo = "TE" Or inicioAlinhamentoInsere = "PC" Or inicioAlinhamentoInsere = "TE" Then
+            inserePI = False
         End If
 
         If Convert.ToDouble(inicioAlinhamentoEstaca) < CDbl(matrizTodosPontos(0, 0)) Then
             If CDbl(inicioAlinhamentoEstaca) >= stationStart And CDbl(inicioAlinhamentoEstaca) <= stationEnd Then
-                matrizDadosFinais(0, 0) = Util.formataEstacaExibeVerticalPorEstaca(oProfile.Alignment, Val(inicioAlinhamentoEstaca)).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara) & " " & auxFechador
+                matrizDadosFinais(0, 0) = Util.formataEstacaExibeVerticalPorEstaca(oProfile.Alignment, Val(inicioAlinhamentoEstaca)).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara) & " " & marcaExtremo
                 matrizDadosFinais(0, 1) = CDbl(Convert.ToDouble(inicioAlinhamentoElevacao))
                 linhaDadosFinais = linhaDadosFinais + 1
             End If
@@ -644,54 +644,54 @@ Public Module DataExtractorVerticalPorEstaca
             linhaTodosPontos = linhaTodosPontos - 1
         End If
 
-        contadorDois = 0
+        linhaOrigem = 0
 
         linhaDadosTemp = linhaDadosFinais
-        For contadorTres = linhaDadosFinais To linhaTodosPontos
-            If matrizTodosPontos(contadorDois, 2) = "PC" Or matrizTodosPontos(contadorDois, 2) = "TE" Then
-                auxInsere = False
-            ElseIf matrizTodosPontos(contadorDois, 2) = "PT" Or matrizTodosPontos(contadorDois, 2) = "ET" Then
-                auxInsere = True
+        For passo = linhaDadosFinais To linhaTodosPontos
+            If matrizTodosPontos(linhaOrigem, 2) = "PC" Or matrizTodosPontos(linhaOrigem, 2) = "TE" Then
+                inserePI = False
+            ElseIf matrizTodosPontos(linhaOrigem, 2) = "PT" Or matrizTodosPontos(linhaOrigem, 2) = "ET" Then
+                inserePI = True
             End If
 
-            If matrizTodosPontos(contadorDois, 2) = "PI" And auxInsere = True Then
-                matrizDadosFinais(linhaDadosTemp, 0) = Util.formataEstacaExibeVerticalPorEstaca(oProfile.Alignment, Val(matrizTodosPontos(contadorDois, 0))).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara) & " " & matrizTodosPontos(contadorDois, 2).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara)
+            If matrizTodosPontos(linhaOrigem, 2) = "PI" And inserePI = True Then
+                matrizDadosFinais(linhaDadosTemp, 0) = Util.formataEstacaExibeVerticalPorEstaca(oProfile.Alignment, Val(matrizTodosPontos(linhaOrigem, 0))).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara) & " " & matrizTodosPontos(linhaOrigem, 2).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara)
 
-                matrizDadosFinais(linhaDadosTemp, 1) = CDbl(matrizTodosPontos(contadorDois, 1))
+                matrizDadosFinais(linhaDadosTemp, 1) = CDbl(matrizTodosPontos(linhaOrigem, 1))
                 linhaDadosFinais = linhaDadosFinais + 1
 
-                contadorDois = contadorDois + 1
+                linhaOrigem = linhaOrigem + 1
                 linhaDadosTemp = linhaDadosTemp + 1
-            ElseIf matrizTodosPontos(contadorDois, 2) <> "PI" Then
-                matrizDadosFinais(linhaDadosTemp, 0) = Util.formataEstacaExibeVerticalPorEstaca(oProfile.Alignment, Val(matrizTodosPontos(contadorDois, 0))).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara) & " " & matrizTodosPontos(contadorDois, 2).ToString.Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara)
+            ElseIf matrizTodosPontos(linhaOrigem, 2) <> "PI" Then
+                matrizDadosFinais(linhaDadosTemp, 0) = Util.formataEstacaExibeVerticalPorEstaca(oProfile.Alignment, Val(matrizTodosPontos(linhaOrigem, 0))).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara) & " " & matrizTodosPontos(linhaOrigem, 2).ToString.Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara)
 
-                matrizDadosFinais(linhaDadosTemp, 1) = CDbl(matrizTodosPontos(contadorDois, 1))
+                matrizDadosFinais(linhaDadosTemp, 1) = CDbl(matrizTodosPontos(linhaOrigem, 1))
                 linhaDadosFinais = linhaDadosFinais + 1
 
-                contadorDois = contadorDois + 1
+                linhaOrigem = linhaOrigem + 1
                 linhaDadosTemp = linhaDadosTemp + 1
-            ElseIf matrizTodosPontos(contadorDois, 2) = "PI" And auxInsere = False Then
-                contadorDois = contadorDois + 1
+            ElseIf matrizTodosPontos(linhaOrigem, 2) = "PI" And inserePI = False Then
+                linhaOrigem = linhaOrigem + 1
             End If
 
         Next
 
 
-        auxFechador = ""
+        marcaExtremo = ""
         If controlePC > controlePT Then
-            auxFechador = "PT"
+            marcaExtremo = "PT"
         End If
 
         If controleTE > controleET Then
-            auxFechador = "ET"
+            marcaExtremo = "ET"
         End If
 
         If controleCE > controleEC Then
-            auxFechador = "EC"
+            marcaExtremo = "EC"
         End If
 
         If fimAlinhamentoEstaca > matrizTodosPontos(linhaDadosTemp, 0) Then
-            matrizDadosFinais(linhaDadosTemp, 0) = oProfile.Alignment.GetStationStringWithEquations(Val(fimAlinhamentoEstaca)).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara) & " " & auxFechador
+            matrizDadosFinais(linhaDadosTemp, 0) = oProfile.Alignment.GetStationStringWithEquations(Val(fimAlinhamentoEstaca)).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara) & " " & marcaExtremo
             matrizDadosFinais(linhaDadosTemp, 1) = CDbl(fimAlinhamentoElevacao)
             linhaDadosTemp = linhaDadosTemp + 1
 
