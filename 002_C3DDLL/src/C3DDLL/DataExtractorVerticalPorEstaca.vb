@@ -291,7 +291,7 @@ Public Module DataExtractorVerticalPorEstaca
         For Each oAlignStation In oAlignStations
             With oAlignStation
                 If .Station >= oProfile.StartingStation And .Station <= oProfile.EndingStation Then
-                    If .GeometryPointType = 262 Then
+                    If .GeometryPointType = AeccGeometryPointType.aeccPCC Then
                         matrizTodosPontos(linhaTodosPontos, 0) = .Station
                         matrizTodosPontos(linhaTodosPontos, 1) = oProfile.ElevationAt(.Station)
                         matrizTodosPontos(linhaTodosPontos, 2) = "PCC"
@@ -299,7 +299,7 @@ Public Module DataExtractorVerticalPorEstaca
                         linhaTodosPontos = linhaTodosPontos + 1
                     End If                   '/* 262 - outras possibilidades indicam src_name diferente no bd sde */
 
-                    If .GeometryPointType = 263 Then '/* 263 - src_name = PCR */
+                    If .GeometryPointType = AeccGeometryPointType.aeccPCR Then '/* 263 - src_name = PCR */
                         matrizTodosPontos(linhaTodosPontos, 0) = .Station
                         matrizTodosPontos(linhaTodosPontos, 1) = oProfile.ElevationAt(.Station)
                         matrizTodosPontos(linhaTodosPontos, 2) = "PCR"
@@ -307,7 +307,7 @@ Public Module DataExtractorVerticalPorEstaca
                         linhaTodosPontos = linhaTodosPontos + 1
                     End If
 
-                    If .GeometryPointType = 261 Then                    '/* 261 - src_name = Curva PT */
+                    If .GeometryPointType = AeccGeometryPointType.aeccPT Then                    '/* 261 - src_name = Curva PT */
                         matrizTodosPontos(linhaTodosPontos, 0) = .Station
                         matrizTodosPontos(linhaTodosPontos, 1) = oProfile.ElevationAt(.Station)
                         matrizTodosPontos(linhaTodosPontos, 2) = "PT"
@@ -334,7 +334,7 @@ Public Module DataExtractorVerticalPorEstaca
 
                     End If
 
-                    If .GeometryPointType = 260 Then       '/* 260 - src_name = PC */
+                    If .GeometryPointType = AeccGeometryPointType.aeccPC Then       '/* 260 - src_name = PC */
                         matrizTodosPontos(linhaTodosPontos, 0) = .Station
                         matrizTodosPontos(linhaTodosPontos, 1) = oProfile.ElevationAt(.Station)
                         matrizTodosPontos(linhaTodosPontos, 2) = "PC"
@@ -342,14 +342,14 @@ Public Module DataExtractorVerticalPorEstaca
                         controlePC = controlePC + 1
                     End If
 
-                    If .GeometryPointType = 264 Then          '/* TE - Transition Begin */
+                    If .GeometryPointType = AeccGeometryPointType.aeccTE Then          '/* TE - Transition Begin */
                         matrizTodosPontos(linhaTodosPontos, 0) = .Station
                         matrizTodosPontos(linhaTodosPontos, 1) = oProfile.ElevationAt(.Station)
                         matrizTodosPontos(linhaTodosPontos, 2) = "TE"
                         linhaTodosPontos = linhaTodosPontos + 1
                         controleTE = controleTE + 1
                     End If
-                    If .GeometryPointType = 265 Then    '/* ET - Transition End */
+                    If .GeometryPointType = AeccGeometryPointType.aeccET Then    '/* ET - Transition End */
                         matrizTodosPontos(linhaTodosPontos, 0) = .Station
                         matrizTodosPontos(linhaTodosPontos, 1) = oProfile.ElevationAt(.Station)
                         matrizTodosPontos(linhaTodosPontos, 2) = "ET"
@@ -357,7 +357,7 @@ Public Module DataExtractorVerticalPorEstaca
                         controleET = controleET + 1
                     End If
 
-                    If .GeometryPointType = 272 Then                              '/* CE scr_name = Curva Espiral */
+                    If .GeometryPointType = AeccGeometryPointType.aeccCE Then                              '/* CE scr_name = Curva Espiral */
                         matrizTodosPontos(linhaTodosPontos, 0) = .Station
                         matrizTodosPontos(linhaTodosPontos, 1) = oProfile.ElevationAt(.Station)
                         matrizTodosPontos(linhaTodosPontos, 2) = "CE"
@@ -365,7 +365,7 @@ Public Module DataExtractorVerticalPorEstaca
                         controleCE = controleCE + 1
                     End If
 
-                    If .GeometryPointType = 273 Then                              ' EC - Curva Espiral End */
+                    If .GeometryPointType = AeccGeometryPointType.aeccEC Then                              ' EC - Curva Espiral End */
                         matrizTodosPontos(linhaTodosPontos, 0) = .Station
                         matrizTodosPontos(linhaTodosPontos, 1) = oProfile.ElevationAt(.Station)
                         matrizTodosPontos(linhaTodosPontos, 2) = "EC"
@@ -373,7 +373,7 @@ Public Module DataExtractorVerticalPorEstaca
                         controleEC = controleEC + 1
                     End If
 
-                    If .GeometryPointType = 277 Then                              '/* PI - Point of Intersection */
+                    If .GeometryPointType = AeccGeometryPointType.aeccPI Then                              '/* PI - Point of Intersection */
                         matrizTodosPontos(linhaTodosPontos, 0) = .Station
                         matrizTodosPontos(linhaTodosPontos, 1) = oProfile.ElevationAt(.Station)
                         matrizTodosPontos(linhaTodosPontos, 2) = "PI"

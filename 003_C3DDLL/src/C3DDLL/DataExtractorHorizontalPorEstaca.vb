@@ -213,7 +213,7 @@ Public Module DataExtractorHorizontalPorEstaca
         For Each oAlignmentStation As AeccAlignmentStation In oAlignmentStations
 
 
-            If oAlignmentStation.GeometryPointType = 262 Then
+            If oAlignmentStation.GeometryPointType = AeccGeometryPointType.aeccPCC Then
                 matrizTodosPontos(linhaTodosPontos, 0) = oAlignmentStation.Station
                 matrizTodosPontos(linhaTodosPontos, 1) = oAlignmentStation.Northing
                 matrizTodosPontos(linhaTodosPontos, 2) = oAlignmentStation.Easting
@@ -221,7 +221,7 @@ Public Module DataExtractorHorizontalPorEstaca
                 linhaTodosPontos = linhaTodosPontos + 1
             End If
 
-            If oAlignmentStation.GeometryPointType = 263 Then
+            If oAlignmentStation.GeometryPointType = AeccGeometryPointType.aeccPCR Then
                 matrizTodosPontos(linhaTodosPontos, 0) = oAlignmentStation.Station
                 matrizTodosPontos(linhaTodosPontos, 1) = oAlignmentStation.Northing
                 matrizTodosPontos(linhaTodosPontos, 2) = oAlignmentStation.Easting
@@ -229,7 +229,7 @@ Public Module DataExtractorHorizontalPorEstaca
                 linhaTodosPontos = linhaTodosPontos + 1
             End If
 
-            If oAlignmentStation.GeometryPointType = 261 Then
+            If oAlignmentStation.GeometryPointType = AeccGeometryPointType.aeccPT Then
                 matrizTodosPontos(linhaTodosPontos, 0) = oAlignmentStation.Station
                 matrizTodosPontos(linhaTodosPontos, 1) = oAlignmentStation.Northing
                 matrizTodosPontos(linhaTodosPontos, 2) = oAlignmentStation.Easting
@@ -258,7 +258,7 @@ Public Module DataExtractorHorizontalPorEstaca
 
             End If
 
-            If oAlignmentStation.GeometryPointType = 260 Then
+            If oAlignmentStation.GeometryPointType = AeccGeometryPointType.aeccPC Then
 
                 matrizTodosPontos(linhaTodosPontos, 0) = oAlignmentStation.Station
                 matrizTodosPontos(linhaTodosPontos, 1) = oAlignmentStation.Northing
@@ -272,7 +272,7 @@ Public Module DataExtractorHorizontalPorEstaca
 
             End If
 
-            If oAlignmentStation.GeometryPointType = 264 Then
+            If oAlignmentStation.GeometryPointType = AeccGeometryPointType.aeccTE Then
                 matrizTodosPontos(linhaTodosPontos, 0) = oAlignmentStation.Station
                 matrizTodosPontos(linhaTodosPontos, 1) = oAlignmentStation.Northing
                 matrizTodosPontos(linhaTodosPontos, 2) = oAlignmentStation.Easting
@@ -282,7 +282,7 @@ Public Module DataExtractorHorizontalPorEstaca
 
             End If
 
-            If oAlignmentStation.GeometryPointType = 265 Then
+            If oAlignmentStation.GeometryPointType = AeccGeometryPointType.aeccET Then
                 matrizTodosPontos(linhaTodosPontos, 0) = oAlignmentStation.Station
                 matrizTodosPontos(linhaTodosPontos, 1) = oAlignmentStation.Northing
                 matrizTodosPontos(linhaTodosPontos, 2) = oAlignmentStation.Easting
@@ -291,7 +291,7 @@ Public Module DataExtractorHorizontalPorEstaca
                 controleET = controleET + 1
             End If
 
-            If oAlignmentStation.GeometryPointType = 272 Then
+            If oAlignmentStation.GeometryPointType = AeccGeometryPointType.aeccCE Then
                 matrizTodosPontos(linhaTodosPontos, 0) = oAlignmentStation.Station
                 matrizTodosPontos(linhaTodosPontos, 1) = oAlignmentStation.Northing
                 matrizTodosPontos(linhaTodosPontos, 2) = oAlignmentStation.Easting
@@ -300,7 +300,7 @@ Public Module DataExtractorHorizontalPorEstaca
                 controleCE = controleCE + 1
             End If
 
-            If oAlignmentStation.GeometryPointType = 273 Then
+            If oAlignmentStation.GeometryPointType = AeccGeometryPointType.aeccEC Then
                 matrizTodosPontos(linhaTodosPontos, 0) = oAlignmentStation.Station
                 matrizTodosPontos(linhaTodosPontos, 1) = oAlignmentStation.Northing
                 matrizTodosPontos(linhaTodosPontos, 2) = oAlignmentStation.Easting
@@ -309,7 +309,7 @@ Public Module DataExtractorHorizontalPorEstaca
                 controleEC = controleEC + 1
             End If
 
-            If oAlignmentStation.GeometryPointType = 277 Then
+            If oAlignmentStation.GeometryPointType = AeccGeometryPointType.aeccPI Then
                 matrizTodosPontos(linhaTodosPontos, 0) = oAlignmentStation.Station
                 matrizTodosPontos(linhaTodosPontos, 1) = oAlignmentStation.Northing
                 matrizTodosPontos(linhaTodosPontos, 2) = oAlignmentStation.Easting

@@ -291,7 +291,7 @@ Public Module DataExtractorVerticalPorEstaca
             If oStation.Station >= oProfile.StartingStation And
                oStation.Station <= oProfile.EndingStation Then
 
-                If oStation.GeometryPointType = 262 Then
+                If oStation.GeometryPointType = AeccGeometryPointType.aeccPCC Then
 
                     matrizTodosPontos(linhaTodosPontos, 0) = oStation.Station
                     matrizTodosPontos(linhaTodosPontos, 1) = oProfile.ElevationAt(oStation.Station)
@@ -301,7 +301,7 @@ Public Module DataExtractorVerticalPorEstaca
 
                 End If
 
-                If oStation.GeometryPointType = 263 Then
+                If oStation.GeometryPointType = AeccGeometryPointType.aeccPCR Then
 
                     matrizTodosPontos(linhaTodosPontos, 0) = oStation.Station
                     matrizTodosPontos(linhaTodosPontos, 1) = oProfile.ElevationAt(oStation.Station)
@@ -311,7 +311,7 @@ Public Module DataExtractorVerticalPorEstaca
 
                 End If
 
-                If oStation.GeometryPointType = 261 Then
+                If oStation.GeometryPointType = AeccGeometryPointType.aeccPT Then
 
 
                     matrizTodosPontos(linhaTodosPontos, 0) = oStation.Station
@@ -346,7 +346,7 @@ Public Module DataExtractorVerticalPorEstaca
                     End If
                 End If
 
-                If oStation.GeometryPointType = 260 Then
+                If oStation.GeometryPointType = AeccGeometryPointType.aeccPC Then
 
                     matrizTodosPontos(linhaTodosPontos, 0) = oStation.Station
                     matrizTodosPontos(linhaTodosPontos, 1) = oProfile.ElevationAt(oStation.Station)
@@ -357,7 +357,7 @@ Public Module DataExtractorVerticalPorEstaca
                     controlePC = controlePC + 1
 
                 End If
-                If oStation.GeometryPointType = 264 Then
+                If oStation.GeometryPointType = AeccGeometryPointType.aeccTE Then
 
                     matrizTodosPontos(linhaTodosPontos, 0) = oStation.Station
                     matrizTodosPontos(linhaTodosPontos, 1) = oProfile.ElevationAt(oStation.Station)
@@ -367,7 +367,7 @@ Public Module DataExtractorVerticalPorEstaca
 
                     controleTE = controleTE + 1
                 End If
-                If oStation.GeometryPointType = 265 Then
+                If oStation.GeometryPointType = AeccGeometryPointType.aeccET Then
 
                     matrizTodosPontos(linhaTodosPontos, 0) = oStation.Station
                     matrizTodosPontos(linhaTodosPontos, 1) = oProfile.ElevationAt(oStation.Station)
@@ -378,7 +378,7 @@ Public Module DataExtractorVerticalPorEstaca
                     controleET = controleET + 1
                 End If
 
-                If oStation.GeometryPointType = 272 Then
+                If oStation.GeometryPointType = AeccGeometryPointType.aeccCE Then
 
                     matrizTodosPontos(linhaTodosPontos, 0) = oStation.Station
                     matrizTodosPontos(linhaTodosPontos, 1) = oProfile.ElevationAt(oStation.Station)
@@ -389,7 +389,7 @@ Public Module DataExtractorVerticalPorEstaca
                     controleCE = controleCE + 1
                 End If
 
-                If oStation.GeometryPointType = 273 Then
+                If oStation.GeometryPointType = AeccGeometryPointType.aeccEC Then
 
                     matrizTodosPontos(linhaTodosPontos, 0) = oStation.Station
                     matrizTodosPontos(linhaTodosPontos, 1) = oProfile.ElevationAt(oStation.Station)
@@ -399,7 +399,7 @@ Public Module DataExtractorVerticalPorEstaca
                     controleEC = controleEC + 1
 
                 End If
-                If oStation.GeometryPointType = 277 Then
+                If oStation.GeometryPointType = AeccGeometryPointType.aeccPI Then
 
                     matrizTodosPontos(linhaTodosPontos, 0) = oStation.Station
                     matrizTodosPontos(linhaTodosPontos, 1) = oProfile.ElevationAt(oStation.Station)
