@@ -191,9 +191,9 @@ Public Module DataExtractorHorizontalPorEstaca
 
         iResult = g_oAeccDb.Settings.DrawingSettings.AmbientSettings.DistanceSettings.Unit
         ' Units other than these two return an empty string.
-        If iResult = CType(3, AeccCoordinateUnitType) Then
+        If iResult = AeccCoordinateUnitType.aeccDistUnitTypeFeet Then
             sResult = "Feet"
-        ElseIf iResult = CType(1, AeccCoordinateUnitType) Then
+        ElseIf iResult = AeccCoordinateUnitType.aeccDistUnitTypeMeters Then
             sResult = "Meters"
         End If
 

@@ -173,9 +173,9 @@ Public Module DataExtractorHorizontalPorEstaca
         Dim tempAeccDistanceUnitType As Object
 
         tempAeccDistanceUnitType = g_oAeccDb.Settings.DrawingSettings.AmbientSettings.DistanceSettings.Unit
-        If tempAeccDistanceUnitType = CType(3, AeccCoordinateUnitType) Then
+        If tempAeccDistanceUnitType = AeccCoordinateUnitType.aeccDistUnitTypeFeet Then
             tempuStr = "Feet"
-        ElseIf tempAeccDistanceUnitType = CType(1, AeccCoordinateUnitType) Then
+        ElseIf tempAeccDistanceUnitType = AeccCoordinateUnitType.aeccDistUnitTypeMeters Then
             tempuStr = "Meters"
         End If
 

@@ -247,9 +247,9 @@ Public Module DataExtractorVerticalPorEstaca
         oUnit = DLLC3DDLLCommands.g_oAeccDb.Settings.DrawingSettings.AmbientSettings.DistanceSettings.Unit
 
         ' Unit values other than the two tested return an empty string.
-        If oUnit = CType(3, AeccCoordinateUnitType) Then
+        If oUnit = AeccCoordinateUnitType.aeccDistUnitTypeFeet Then
             sRes = "Feet"
-        ElseIf oUnit = CType(1, AeccCoordinateUnitType) Then
+        ElseIf oUnit = AeccCoordinateUnitType.aeccDistUnitTypeMeters Then
             sRes = "Meters"
         End If
 
