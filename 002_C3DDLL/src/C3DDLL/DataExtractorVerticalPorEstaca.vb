@@ -172,7 +172,7 @@ Public Module DataExtractorVerticalPorEstaca
         linhaTodosPontos = 0
         ' Format returns text rounded to two decimals, which is converted back to Double on
         ' assignment.
-        estacaPerfil_ = Format(CDbl(oProfile.StartingStation), "#0.00")
+        estacaPerfil_ = Format(oProfile.StartingStation, "#0.00")
 
         ' The start values are set only when the location query returns 0. Otherwise the
         ' module-level values from an earlier run remain.
@@ -181,7 +181,7 @@ Public Module DataExtractorVerticalPorEstaca
             inicioAlinhamentoEstaca = oProfile.StartingStation
             inicioAlinhamentoElevacao = oProfile.ElevationAt(estacaPerfil_)
         End If
-        estacaPerfil_ = Format(CDbl(oProfile.EndingStation), "#0.00")
+        estacaPerfil_ = Format(oProfile.EndingStation, "#0.00")
         estacaString = estacaPerfil_
         If oProfile.Alignment.PointLocationEx(oProfile.EndingStation, 0.0, 0.0, Easting_, Northing_, Directions_) = 0 Then
             fimAlinhamentoEstaca = oProfile.EndingStation

@@ -165,7 +165,7 @@ Public Module DataExtractorVerticalPorEstaca
         Dim varSCH As String
 
         Dim sAlignNotUsed As String
-        auxStationStart = Format(CDbl(oProfile.StartingStation), "#0.00")
+        auxStationStart = Format(oProfile.StartingStation, "#0.00")
 
 
         Dim sCPVI As String
@@ -177,11 +177,11 @@ Public Module DataExtractorVerticalPorEstaca
             inicioAlinhamentoElevacao = oProfile.ElevationAt(CDbl(auxStationStart))
         End If
 
-        auxStationStart = Format(CDbl(oProfile.EndingStation), "#0.00")
+        auxStationStart = Format(oProfile.EndingStation, "#0.00")
         Dim auxStationStartss As String = auxStationStart
         If oProfile.Alignment.PointLocationEx(oProfile.EndingStation, 0, 0, varEste, varNorte, varPZ) = 0 Then
             fimAlinhamentoEstaca = oProfile.EndingStation
-            fimAlinhamentoElevacao = oProfile.ElevationAt(CDbl(oProfile.EndingStation))
+            fimAlinhamentoElevacao = oProfile.ElevationAt(oProfile.EndingStation)
         End If
 
         lastIndex = indexCount - 1
@@ -213,12 +213,12 @@ Public Module DataExtractorVerticalPorEstaca
                 ' Sampled rows keep the "" tag from initialization. montaDadosFinais writes them
                 ' through the non-PI branch with only a trailing space after the station.
                 matrizTodosPontos(linhaTodosPontos, 0) = pointStn
-                matrizTodosPontos(linhaTodosPontos, 1) = oProfile.ElevationAt(CDbl(pointStn))
+                matrizTodosPontos(linhaTodosPontos, 1) = oProfile.ElevationAt(pointStn)
 
                 linhaTodosPontos = linhaTodosPontos + 1
 
                 oAlignDataArr2(0) = pointStn
-                oAlignDataArr2(1) = oProfile.ElevationAt(CDbl(pointStn))
+                oAlignDataArr2(1) = oProfile.ElevationAt(pointStn)
                 oAlignDataArr2(2) = 0.0
                 oAlignDataArr2(3) = Nothing
 
@@ -518,7 +518,7 @@ Public Module DataExtractorVerticalPorEstaca
         If Convert.ToDouble(inicioAlinhamentoEstaca) < CDbl(matrizTodosPontos(0, 0)) Then
             If CDbl(inicioAlinhamentoEstaca) >= stationStart And CDbl(inicioAlinhamentoEstaca) <= stationEnd Then
                 matrizDadosFinais(0, 0) = Util.formataEstacaExibeVerticalPorEstaca(oProfile.Alignment, Convert.ToDouble(inicioAlinhamentoEstaca)).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara) & " " & marcaExtremo
-                matrizDadosFinais(0, 1) = CDbl(Convert.ToDouble(inicioAlinhamentoElevacao))
+                matrizDadosFinais(0, 1) = Convert.ToDouble(inicioAlinhamentoElevacao)
                 linhaDadosFinais = linhaDadosFinais + 1
             End If
         End If
@@ -634,7 +634,7 @@ Public Module DataExtractorVerticalPorEstaca
         If Convert.ToDouble(inicioAlinhamentoEstaca) < CDbl(matrizTodosPontos(0, 0)) Then
             If CDbl(inicioAlinhamentoEstaca) >= stationStart And CDbl(inicioAlinhamentoEstaca) <= stationEnd Then
                 matrizDadosFinais(0, 0) = Util.formataEstacaExibeVerticalPorEstaca(oProfile.Alignment, Val(inicioAlinhamentoEstaca)).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara) & " " & marcaExtremo
-                matrizDadosFinais(0, 1) = CDbl(Convert.ToDouble(inicioAlinhamentoElevacao))
+                matrizDadosFinais(0, 1) = Convert.ToDouble(inicioAlinhamentoElevacao)
                 linhaDadosFinais = linhaDadosFinais + 1
             End If
         End If
