@@ -155,7 +155,6 @@ Public Module DataExtractorVerticalPorEstaca
         ' One row per whole unit of alignment length plus one: 0 to 850.7 gives 851 rows of 11
         ' columns. Index stations and geometry points together must fit in these rows.
         ReDim matrizTodosPontos(Int(oProfile.Alignment.EndingStation - oProfile.Alignment.StartingStation), 10)
-        Dim estacaString As String
         Dim linha_ As Integer = 0
         Dim coluna_ As Integer = 0
         Dim estacaPerfil_, Easting_, Northing_, Directions_ As Double
@@ -181,8 +180,6 @@ Public Module DataExtractorVerticalPorEstaca
             inicioAlinhamentoEstaca = oProfile.StartingStation
             inicioAlinhamentoElevacao = oProfile.ElevationAt(estacaPerfil_)
         End If
-        estacaPerfil_ = Format(oProfile.EndingStation, "#0.00")
-        estacaString = estacaPerfil_
         If oProfile.Alignment.PointLocationEx(oProfile.EndingStation, 0.0, 0.0, Easting_, Northing_, Directions_) = 0 Then
             fimAlinhamentoEstaca = oProfile.EndingStation
             fimAlinhamentoElevacao = oProfile.ElevationAt(oProfile.EndingStation)

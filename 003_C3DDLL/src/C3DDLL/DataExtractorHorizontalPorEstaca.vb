@@ -236,9 +236,9 @@ Public Module DataExtractorHorizontalPorEstaca
                 matrizTodosPontos(linhaTodosPontos, 3) = "PT"
                 linhaTodosPontos = linhaTodosPontos + 1
                 controlePT = controlePT + 1
-                Dim p As String = formataEstacaExibeHorizontalPorEstaca(oAlignment, oAlignmentStation.Station)
+                formataEstacaExibeHorizontalPorEstaca(oAlignment, oAlignmentStation.Station)
 
-                Dim t As String = oAlignment.GetStationStringWithEquations(oAlignmentStation.Station)
+                oAlignment.GetStationStringWithEquations(oAlignmentStation.Station)
 
 
                 ' A PT counted before any PC, and not ending an arc entered from a spiral (EC),
@@ -267,8 +267,8 @@ Public Module DataExtractorHorizontalPorEstaca
                 linhaTodosPontos = linhaTodosPontos + 1
 
                 controlePC = controlePC + 1
-                Dim p As String = formataEstacaExibeHorizontalPorEstaca(oAlignment, oAlignmentStation.Station)
-                Dim t As String = oAlignment.GetStationStringWithEquations(oAlignmentStation.Station)
+                formataEstacaExibeHorizontalPorEstaca(oAlignment, oAlignmentStation.Station)
+                oAlignment.GetStationStringWithEquations(oAlignmentStation.Station)
 
             End If
 

@@ -177,8 +177,6 @@ Public Module DataExtractorVerticalPorEstaca
             inicioAlinhamentoElevacao = oProfile.ElevationAt(CDbl(auxStationStart))
         End If
 
-        auxStationStart = Format(oProfile.EndingStation, "#0.00")
-        Dim auxStationStartss As String = auxStationStart
         If oProfile.Alignment.PointLocationEx(oProfile.EndingStation, 0, 0, varEste, varNorte, varPZ) = 0 Then
             fimAlinhamentoEstaca = oProfile.EndingStation
             fimAlinhamentoElevacao = oProfile.ElevationAt(oProfile.EndingStation)
