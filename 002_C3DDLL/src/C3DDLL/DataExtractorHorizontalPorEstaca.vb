@@ -137,7 +137,7 @@ Public Module DataExtractorHorizontalPorEstaca
         station = oAlignment.StartingStation
         ' A return of 0 is taken as success. If the call fails, the start fields keep their
         ' previous values.
-        If oAlignment.PointLocationEx(station, 0, 0, x, y, 0) = 0 Then
+        If oAlignment.PointLocationEx(station, 0, 0, x, y, 0) = AeccAlignmentReturnValue.aeccPointOnAlignment Then
             inicioAlinhamentoEstaca = oAlignment.StartingStation
             inicioAlinhamentoNorte = y
             inicioAlinhamentoEste = x
@@ -145,7 +145,7 @@ Public Module DataExtractorHorizontalPorEstaca
 
         'PEGA DADOS DO FIM DO ALINHAMENTO 27/09/2016
         station = oAlignment.EndingStation
-        If oAlignment.PointLocationEx(station, 0, 0, x, y, 0) = 0 Then
+        If oAlignment.PointLocationEx(station, 0, 0, x, y, 0) = AeccAlignmentReturnValue.aeccPointOnAlignment Then
             fimAlinhamentoEstaca = oAlignment.EndingStation
             fimAlinhamentoNorte = y
             fimAlinhamentoEste = x
@@ -169,7 +169,7 @@ Public Module DataExtractorHorizontalPorEstaca
 
                 ' y is stored as northing and x as easting. Stations where the call does not
                 ' return 0 get no row.
-                If oAlignment.PointLocationEx(station, 0, 0, x, y, 0) = 0 Then
+                If oAlignment.PointLocationEx(station, 0, 0, x, y, 0) = AeccAlignmentReturnValue.aeccPointOnAlignment Then
                     matrizTodosPontos(linhaTodosPontos, 0) = station
                     matrizTodosPontos(linhaTodosPontos, 1) = y
                     matrizTodosPontos(linhaTodosPontos, 2) = x

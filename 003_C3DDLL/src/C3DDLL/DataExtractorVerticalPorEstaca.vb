@@ -172,12 +172,12 @@ Public Module DataExtractorVerticalPorEstaca
 
         ' The start values are stored only when this call returns 0. Otherwise the module fields
         ' keep the values from the previous run.
-        If oProfile.Alignment.PointLocationEx(CDbl(auxStationStart), 0, 0, varEste, varNorte, varPZ) = 0 Then
+        If oProfile.Alignment.PointLocationEx(CDbl(auxStationStart), 0, 0, varEste, varNorte, varPZ) = AeccAlignmentReturnValue.aeccPointOnAlignment Then
             inicioAlinhamentoEstaca = oProfile.StartingStation
             inicioAlinhamentoElevacao = oProfile.ElevationAt(CDbl(auxStationStart))
         End If
 
-        If oProfile.Alignment.PointLocationEx(oProfile.EndingStation, 0, 0, varEste, varNorte, varPZ) = 0 Then
+        If oProfile.Alignment.PointLocationEx(oProfile.EndingStation, 0, 0, varEste, varNorte, varPZ) = AeccAlignmentReturnValue.aeccPointOnAlignment Then
             fimAlinhamentoEstaca = oProfile.EndingStation
             fimAlinhamentoElevacao = oProfile.ElevationAt(oProfile.EndingStation)
         End If
