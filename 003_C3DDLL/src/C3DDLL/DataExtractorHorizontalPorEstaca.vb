@@ -79,11 +79,11 @@ Public Module DataExtractorHorizontalPorEstaca
     End Function
 
     Public Function FormatDistSettings(ByVal dDis As Double) As String
-        Dim oCoordSettings As AeccSettingsDistance
-        oCoordSettings = g_oAeccDb.Settings.AlignmentSettings.AmbientSettings.DistanceSettings
+        Dim oDistSettings As AeccSettingsDistance
+        oDistSettings = g_oAeccDb.Settings.AlignmentSettings.AmbientSettings.DistanceSettings
         Dim sDis As String
-        sDis = Formata.FormatDistance(dDis, oCoordSettings.Unit.Value, oCoordSettings.Precision.Value _
-                             , oCoordSettings.Rounding.Value, oCoordSettings.Sign.Value, True)
+        sDis = Formata.FormatDistance(dDis, oDistSettings.Unit.Value, oDistSettings.Precision.Value _
+                             , oDistSettings.Rounding.Value, oDistSettings.Sign.Value, True)
         Return sDis
     End Function
 
