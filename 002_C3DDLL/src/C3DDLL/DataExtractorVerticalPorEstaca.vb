@@ -157,7 +157,7 @@ Public Module DataExtractorVerticalPorEstaca
         ReDim matrizTodosPontos(Int(oProfile.Alignment.EndingStation - oProfile.Alignment.StartingStation), 10)
         Dim linha_ As Integer = 0
         Dim coluna_ As Integer = 0
-        Dim estacaPerfil_, Easting_, Northing_, Directions_ As Double
+        Dim estacaPerfil_, Easting_, Northing_, Elevation_ As Double
         Dim stationFound As Boolean
         Dim nSearch As Long
 
@@ -175,12 +175,12 @@ Public Module DataExtractorVerticalPorEstaca
 
         ' The start values are set only when the location query returns 0. Otherwise the
         ' module-level values from an earlier run remain.
-        If oProfile.Alignment.PointLocationEx(estacaPerfil_, 0.0, 0.0, Easting_, Northing_, Directions_) = AeccAlignmentReturnValue.aeccPointOnAlignment Then
+        If oProfile.Alignment.PointLocationEx(estacaPerfil_, 0.0, 0.0, Easting_, Northing_, Elevation_) = AeccAlignmentReturnValue.aeccPointOnAlignment Then
             ' Stores the profile's starting station and its elevation there.
             inicioAlinhamentoEstaca = oProfile.StartingStation
             inicioAlinhamentoElevacao = oProfile.ElevationAt(estacaPerfil_)
         End If
-        If oProfile.Alignment.PointLocationEx(oProfile.EndingStation, 0.0, 0.0, Easting_, Northing_, Directions_) = AeccAlignmentReturnValue.aeccPointOnAlignment Then
+        If oProfile.Alignment.PointLocationEx(oProfile.EndingStation, 0.0, 0.0, Easting_, Northing_, Elevation_) = AeccAlignmentReturnValue.aeccPointOnAlignment Then
             fimAlinhamentoEstaca = oProfile.EndingStation
             fimAlinhamentoElevacao = oProfile.ElevationAt(oProfile.EndingStation)
         End If
