@@ -90,7 +90,7 @@ Public Class frmHorizontalporEstaca
             g_reportFileName = Util.getDiretorio(sDrawingFilename) & "RelHorizontalporEstaca.xls"
 
 
-            ' The default increment is 50 for feet and 25 otherwise. ExecuteButton_Click1 rejects
+            ' The default increment is 50 for feet and 25 otherwise. ExecuteButton_Click rejects
             ' values below 0.01.
             DataExtractorHorizontalPorEstaca.g_staInc = GetDefaultInc()
 
@@ -324,7 +324,7 @@ Public Class frmHorizontalporEstaca
         End Try
     End Sub
 
-    Private Sub StartStaEdit_KeyPress1(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles StartStaEdit.KeyPress
+    Private Sub StartStaEdit_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles StartStaEdit.KeyPress
         Try
             If ((e.KeyChar <> ChrW(Keys.Back)) And _
                            ((e.KeyChar < "0"c) Or (e.KeyChar > "9"c)) And _
@@ -411,7 +411,7 @@ Public Class frmHorizontalporEstaca
         End Try
 
     End Sub
-    Private Sub ExecuteButton_Click1(ByVal sender As Object, ByVal e As System.EventArgs) Handles ExecuteButton.Click
+    Private Sub ExecuteButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ExecuteButton.Click
         Try
             Dim Msg As String = ""
             '                                      ChecaDongle
@@ -540,7 +540,7 @@ Public Class frmHorizontalporEstaca
         g_oAlignment = g_alignArr(ListView.SelectedItems.Item(0).Index)
 
     End Sub
-    Private Sub FileSelectionButton_Click_(ByVal sender As Object, ByVal e As System.EventArgs) Handles FileSelectionButton.Click
+    Private Sub FileSelectionButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles FileSelectionButton.Click
 
         Try
 

@@ -250,7 +250,7 @@ Public Class frmAlinhamentoHorizontal
 
     End Sub
 
-    Private Sub StartStaEdit_KeyPress1(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles StartStaEdit.KeyPress
+    Private Sub StartStaEdit_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles StartStaEdit.KeyPress
         If (e.KeyChar <> ControlChars.Back) And (e.KeyChar < Chr(Keys.D0) Or e.KeyChar > Chr(Keys.D9)) And (e.KeyChar <> ".") And (e.KeyChar <> "+") And (e.KeyChar <> "-") Then
             Beep()
         End If
@@ -320,7 +320,7 @@ Public Class frmAlinhamentoHorizontal
         End Try
     End Sub
 
-    Private Sub ExecuteButton_Click1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExecuteButton.Click
+    Private Sub ExecuteButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExecuteButton.Click
         Try
             ' A non-empty return is a message. The dialog then shuts through the same path as
             ' Cancel, which drops the shared Civil 3D references.
@@ -437,7 +437,7 @@ Public Class frmAlinhamentoHorizontal
         g_oAlignment = g_alignArr(ListView.SelectedItems(0).Index)
     End Sub
 
-    Private Sub FileSelectionButton_Click_(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FileSelectionButton.Click
+    Private Sub FileSelectionButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FileSelectionButton.Click
         Try
             Dim saveDlg As New SaveFileDialog
             With saveDlg

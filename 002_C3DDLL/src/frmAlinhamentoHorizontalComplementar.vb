@@ -299,13 +299,13 @@ Public Class frmAlinhamentoHorizontalComplementar
         If ListView.SelectedItems.Count > 0 Then lvItem = ListView.SelectedItems().Item(0)
 
         If Not (lvItem Is Nothing) Then
-            ' Edits are written back into the selected row. ExecuteButton_Click1 reads each row's
+            ' Edits are written back into the selected row. ExecuteButton_Click reads each row's
             ' station range from these cells, so every alignment keeps its own range.
             lvItem.SubItems(nStationEndIndex).Text = EndStaEdit.Text
         End If
     End Sub
 
-    Private Sub StartStaEdit_KeyPress1(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles StartStaEdit.KeyPress
+    Private Sub StartStaEdit_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles StartStaEdit.KeyPress
         If (e.KeyChar <> Chr(8)) And ((e.KeyChar < "0"c) Or (e.KeyChar > "9"c)) And (e.KeyChar <> "."c) And (e.KeyChar <> "+") And (e.KeyChar <> "-") Then
             Beep()
         End If
@@ -383,7 +383,7 @@ Public Class frmAlinhamentoHorizontalComplementar
         End Try
     End Sub
 
-    Private Sub ExecuteButton_Click1(ByVal sender As Object, ByVal e As System.EventArgs) Handles ExecuteButton.Click
+    Private Sub ExecuteButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ExecuteButton.Click
         Try
 
             Dim sErr As String
@@ -517,7 +517,7 @@ Public Class frmAlinhamentoHorizontalComplementar
 
     End Sub
 
-    Private Sub FileSelectionButton_Click_(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FileSelectionButton.Click
+    Private Sub FileSelectionButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FileSelectionButton.Click
         Try
             Dim saveFileDialog As New System.Windows.Forms.SaveFileDialog
 

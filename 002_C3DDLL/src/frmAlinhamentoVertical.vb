@@ -332,7 +332,7 @@ Public Class frmAlinhamentoVertical
 
     End Sub
 
-    Private Sub StartStaEdit_KeyPress1(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) _
+    Private Sub StartStaEdit_KeyPress(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) _
                                     Handles StartStaEdit.KeyPress
 
         Try
@@ -431,7 +431,7 @@ Public Class frmAlinhamentoVertical
     End Sub
 
 
-    Private Sub ExecuteButton_Click1(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles ExecuteButton.Click
+    Private Sub ExecuteButton_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles ExecuteButton.Click
         Try
             Dim nContadorListView As Integer
             Dim nChecados As Integer
@@ -549,7 +549,7 @@ Public Class frmAlinhamentoVertical
 
     End Sub
 
-    Private Sub FileSelectionButton_Click_(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles FileSelectionButton.Click
+    Private Sub FileSelectionButton_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles FileSelectionButton.Click
         Dim dialog As New SaveFileDialog
         With dialog
             .DefaultExt = "xls"

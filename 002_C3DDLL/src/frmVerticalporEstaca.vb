@@ -324,7 +324,7 @@ Public Class frmVerticalporEstaca
         End Try
     End Sub
 
-    Private Sub StartStaEdit_KeyPress1(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles StartStaEdit.KeyPress
+    Private Sub StartStaEdit_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles StartStaEdit.KeyPress
 
         Try
 
@@ -425,7 +425,7 @@ Public Class frmVerticalporEstaca
 
     End Sub
 
-    Private Sub ExecuteButton_Click1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExecuteButton.Click
+    Private Sub ExecuteButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExecuteButton.Click
 
         Dim sRet As String
         Dim i As Integer
@@ -570,7 +570,7 @@ Public Class frmVerticalporEstaca
         g_oProfile = g_profileArr(CInt(ListView.SelectedItems(CInt(0)).Index))
     End Sub
 
-    Private Sub FileSelectionButton_Click_(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FileSelectionButton.Click
+    Private Sub FileSelectionButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FileSelectionButton.Click
 
         Try
 

@@ -276,7 +276,7 @@ Partial Public Class frmAlinhamentoHorizontal
 
         selectedItem.SubItems().Item(nStationEndIndex).Text = EndStaEdit.Text
     End Sub
-    Private Sub StartStaEdit_KeyPress1(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles StartStaEdit.KeyPress
+    Private Sub StartStaEdit_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles StartStaEdit.KeyPress
         If e.KeyChar <> Chr(&H8) And (e.KeyChar < "0"c Or e.KeyChar > "9"c) And e.KeyChar <> "."c And e.KeyChar <> "+" And e.KeyChar <> "-" Then Beep()
     End Sub
     ''' <summary>
@@ -337,7 +337,7 @@ Partial Public Class frmAlinhamentoHorizontal
             MsgBox(ex.Message)
         End Try
     End Sub
-    Private Sub ExecuteButton_Click1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExecuteButton.Click
+    Private Sub ExecuteButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExecuteButton.Click
         Try
             ' A non-empty result is a message to show; the form then closes without writing a
             ' report.
@@ -449,7 +449,7 @@ Partial Public Class frmAlinhamentoHorizontal
         g_EndStation = Util.valorEstaca(EndStaEdit.Text, g_alignArr(ListView.SelectedItems.Item(0).Index))
         g_oAlignment = g_alignArr(ListView.SelectedItems.Item(0).Index)
     End Sub
-    Private Sub FileSelectionButton_Click_(ByVal sender As Object, ByVal e As System.EventArgs) Handles FileSelectionButton.Click
+    Private Sub FileSelectionButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles FileSelectionButton.Click
         Try
             Dim RetVal As DialogResult
             Dim sFileName As String

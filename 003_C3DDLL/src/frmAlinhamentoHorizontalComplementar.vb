@@ -319,7 +319,7 @@ Partial Public Class frmAlinhamentoHorizontalComplementar
 
     End Sub
 
-    Private Sub StartStaEdit_KeyPress1(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles StartStaEdit.KeyPress
+    Private Sub StartStaEdit_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles StartStaEdit.KeyPress
         If e.KeyChar <> vbBack Then
             If (e.KeyChar < "0" Or e.KeyChar > "9") And e.KeyChar <> "." _
              And e.KeyChar <> "+" And e.KeyChar <> "-" Then
@@ -418,7 +418,7 @@ Partial Public Class frmAlinhamentoHorizontalComplementar
         End Try
     End Sub
 
-    Private Sub ExecuteButton_Click1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExecuteButton.Click
+    Private Sub ExecuteButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExecuteButton.Click
         Try
             ' The lock is checked again when the report is run, not only on load.
             Dim valHardLock As String = Util.ChecaHardLock()
@@ -541,7 +541,7 @@ Partial Public Class frmAlinhamentoHorizontalComplementar
 
     End Sub
 
-    Private Sub FileSelectionButton_Click_(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FileSelectionButton.Click
+    Private Sub FileSelectionButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FileSelectionButton.Click
         Try
             Dim myDlg As SaveFileDialog
 

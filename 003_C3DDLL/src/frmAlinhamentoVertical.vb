@@ -271,7 +271,7 @@ Public Class frmAlinhamentoVertical
         End Try
     End Sub
 
-    Private Sub StartStaEdit_KeyPress1(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles StartStaEdit.KeyPress
+    Private Sub StartStaEdit_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles StartStaEdit.KeyPress
         Try
             If e.KeyChar <> ChrW(Keys.Back) And (e.KeyChar < "0"c Or e.KeyChar > "9"c) And e.KeyChar <> "."c And e.KeyChar <> "+" And e.KeyChar <> "-" Then
                 Beep()
@@ -352,7 +352,7 @@ Public Class frmAlinhamentoVertical
     ''' each per-profile call return text; anything other than the expected value stops the run with
     ''' that text shown.
     ''' </summary>
-    Private Sub ExecuteButton_Click1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExecuteButton.Click
+    Private Sub ExecuteButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExecuteButton.Click
         Try
             ' A non-empty status is a message to show, and the report is not started.
             Dim Status As String = ChecaHardLock()
@@ -468,7 +468,7 @@ Public Class frmAlinhamentoVertical
 
     End Sub
 
-    Private Sub FileSelectionButton_Click_(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FileSelectionButton.Click
+    Private Sub FileSelectionButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FileSelectionButton.Click
         Dim SaveFileDialog1 As SaveFileDialog
         SaveFileDialog1 = New SaveFileDialog()
         SaveFileDialog1.DefaultExt = "xls"

@@ -161,7 +161,7 @@ Public Class frmVerticalporEstaca
                         CheckBox1.Checked = True
                         ' g_profileArr(i) is filled only for listed profiles, in the same order as
                         ' ListView.Items. Because of this, a ListView item's Index is its
-                        ' profile's slot, and ExecuteButton_Click1 and
+                        ' profile's slot, and ExecuteButton_Click and
                         ' ListView_SelectedIndexChanged depend on it.
                         g_profileArr(i) = oProfile
 
@@ -271,7 +271,7 @@ Public Class frmVerticalporEstaca
     Private Sub EndStaEdit_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles EndStaEdit.KeyPress
         Try
 
-            ' Only beeps; the character is still inserted. See StartStaEdit_KeyPress1.
+            ' Only beeps; the character is still inserted. See StartStaEdit_KeyPress.
             If Not e.KeyChar = ChrW(8) And (e.KeyChar < "0"c Or e.KeyChar > "9"c) And Not e.KeyChar = "."c And e.KeyChar <> "+" And e.KeyChar <> "-" Then
                 Beep()
             End If
@@ -332,7 +332,7 @@ Public Class frmVerticalporEstaca
         End Try
     End Sub
 
-    Private Sub StartStaEdit_KeyPress1(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles StartStaEdit.KeyPress
+    Private Sub StartStaEdit_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles StartStaEdit.KeyPress
         Try
     
             ' Only beeps. e.Handled is left False, so the character is still inserted, and the
@@ -438,7 +438,7 @@ Public Class frmVerticalporEstaca
         End Try
     End Sub
 
-    Private Sub ExecuteButton_Click1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExecuteButton.Click
+    Private Sub ExecuteButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExecuteButton.Click
 
         Try
 
@@ -593,7 +593,7 @@ Public Class frmVerticalporEstaca
         g_oProfile = g_profileArr(ListView.SelectedItems(0).Index)
 
     End Sub
-    Private Sub FileSelectionButton_Click_(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FileSelectionButton.Click
+    Private Sub FileSelectionButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FileSelectionButton.Click
         '' Allow the user to select or change the filename to save the file
 
         Try
