@@ -60,7 +60,7 @@ Public Class frmHorizontalporEstaca
     ''' Builds the dialog: licence check, default report path, default increment, list columns, then
     ''' the alignment rows.
     ''' </summary>
-    Private Sub ReportForm_AlignStaInc_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmHorizontalporEstaca_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         Try
             Dim Msg As String = ""

@@ -32,7 +32,7 @@ Public Class frmAlinhamentoHorizontal
     ''' The shared Civil 3D references on DLLC3DDLLCommands are cleared whenever this dialog closes,
     ''' including through Cancel.
     ''' </summary>
-    Private Sub frmHorizontalporEstaca_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+    Private Sub frmAlinhamentoHorizontal_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         Try
             If Not DLLC3DDLLCommands.g_oCivilApp Is Nothing Then
                 DLLC3DDLLCommands.g_oCivilApp = Nothing
@@ -50,7 +50,7 @@ Public Class frmAlinhamentoHorizontal
         End Try
     End Sub
 
-    Private Sub ReportForm_AlignStaInc_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub frmAlinhamentoHorizontal_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         Try
             ' Load assumes the command set g_oCivilApp, g_oAeccDoc and g_oAeccDb before showing
             ' the form. FillGrid reads them without checking.

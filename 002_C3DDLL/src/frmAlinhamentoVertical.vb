@@ -59,7 +59,7 @@ Public Class frmAlinhamentoVertical
         End Try
     End Sub
 
-    Private Sub ReportForm_AlignStaInc_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
+    Private Sub frmAlinhamentoVertical_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
 
         Dim profileArr() As Object
 

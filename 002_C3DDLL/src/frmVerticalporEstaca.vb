@@ -59,7 +59,7 @@ Public Class frmVerticalporEstaca
     ''' Requires DLLC3DDLLCommands.g_oAeccDoc and g_oAeccDb to be set before the form is shown,
     ''' because FillGrid reads them.
     ''' </summary>
-    Private Sub ReportForm_AlignStaInc_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmVerticalporEstaca_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim sRet As String
         Dim oArr() As Object
         Dim oDoc As AcadDocument

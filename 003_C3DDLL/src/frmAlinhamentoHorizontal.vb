@@ -41,7 +41,7 @@ Partial Public Class frmAlinhamentoHorizontal
     ''' Clears the shared Civil 3D references held in DLLC3DDLLCommands, so the next command must
     ''' set them again before this form loads.
     ''' </summary>
-    Private Sub frmHorizontalporEstaca_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
+    Private Sub frmAlinhamentoHorizontal_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
         Try
             DLLC3DDLLCommands.g_oCivilApp = Nothing
             DLLC3DDLLCommands.g_oAeccDoc = Nothing
@@ -55,7 +55,7 @@ Partial Public Class frmAlinhamentoHorizontal
     ''' Needs DLLC3DDLLCommands.g_oCivilApp, g_oAeccDoc and g_oAeccDb already set; they are read
     ''' here and in FillGrid.
     ''' </summary>
-    Private Sub ReportForm_AlignStaInc_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmAlinhamentoHorizontal_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             Dim oAlignment As Autodesk.AECC.Interop.Land.AeccAlignment
 

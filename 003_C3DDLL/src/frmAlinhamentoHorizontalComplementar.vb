@@ -55,7 +55,7 @@ Partial Public Class frmAlinhamentoHorizontalComplementar
         End Try
     End Sub
 
-    Private Sub ReportForm_AlignStaInc_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmAlinhamentoHorizontalComplementar_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             ' A non-empty string is the message to show. The form is then closed through
             ' CancelButton_Click instead of loading.

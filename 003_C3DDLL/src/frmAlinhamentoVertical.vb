@@ -41,7 +41,7 @@ Public Class frmAlinhamentoVertical
             MsgBox(ex.Message)
         End Try
     End Sub
-    Private Sub ReportForm_AlignStaInc_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmAlinhamentoVertical_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
 
             Dim oCheckListItem(nLastIndex) As Object

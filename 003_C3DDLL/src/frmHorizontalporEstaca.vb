@@ -50,7 +50,7 @@ Public Class frmHorizontalporEstaca
         End Try
     End Sub
 
-    Private Sub ReportForm_AlignStaInc_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmHorizontalporEstaca_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             ' A non-empty string from ChecaHardLock is an error message. The form then closes
             ' through CancelButton_Click before any Civil 3D object is read.
