@@ -143,9 +143,9 @@ Public Class frmVerticalporEstaca
                 ReDim Preserve g_profileArr(j)
 
                 For Each oProfile In oAlignment.Profiles
-                    ' Only profiles whose Type is 2 are listed and stored. Skipping the others
+                    ' Only existing-ground profiles are listed and stored. Skipping the others
                     ' without advancing i keeps slots and rows in step.
-                    If oProfile.Type = CType(2, AeccProfileType) Then
+                    If oProfile.Type = AeccProfileType.aeccProfileSurfaceExisting Then
                         atrvalue = oAlignment.StationIndexIncrement
                         oListItem = New ListViewItem
                         oListItem.SubItems.Add(oProfile.Name)
@@ -179,7 +179,7 @@ Public Class frmVerticalporEstaca
                     ReDim Preserve g_profileArr(j)
 
                     For Each oProfile In oAlignment.Profiles
-                        If oProfile.Type = CType(2, AeccProfileType) Then
+                        If oProfile.Type = AeccProfileType.aeccProfileSurfaceExisting Then
 
                             oListItem = New ListViewItem
                             atrvalue = oAlignment.StationIndexIncrement

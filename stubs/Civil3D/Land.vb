@@ -27,8 +27,8 @@ Namespace Autodesk.AECC.Interop.Land
     End Enum
 
     ''' <summary>
-    ''' Kinds of profile; names meaning the same kind share a value. 003's Vertical por Estaca lists
-    ''' the ground profiles as CType(2, AeccProfileType), which 002 names aeccProfileSurfaceExisting.
+    ''' Kinds of profile; names meaning the same kind share a value. Both Vertical por Estaca forms
+    ''' list the ground profiles as aeccProfileSurfaceExisting.
     ''' </summary>
     Public Enum AeccProfileType
         aeccProfileExistingGround = 2
