@@ -245,7 +245,7 @@ Public Class frmVerticalporEstaca
 
             oHelpFileName = General.getReportsHelpFile()
 
-            General.ReportsHH_hWnd = General.ReportsHtmlHelp(CLng(i), oHelpFileName, CLng(General.HH_HELP_CONTEXT), CLng(5790))
+            General.ReportsHH_hWnd = General.ReportsHtmlHelp(i, oHelpFileName, General.HH_HELP_CONTEXT, 5790)
 
         Catch oEx As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(oEx.Message)
@@ -276,7 +276,7 @@ Public Class frmVerticalporEstaca
 
             Dim oItem As ListViewItem
             Dim dEndSta As Double
-            If ListView.SelectedItems.Count > 0 Then oItem = ListView.SelectedItems(CInt(0))
+            If ListView.SelectedItems.Count > 0 Then oItem = ListView.SelectedItems(0)
 
             If g_oProfile Is Nothing Or oItem Is Nothing Then
                 EndStaEdit.Text = ""
@@ -313,10 +313,10 @@ Public Class frmVerticalporEstaca
         Try
 
             Dim oItem As ListViewItem
-            If ListView.SelectedItems.Count > 0 Then oItem = ListView.SelectedItems(CInt(0))
+            If ListView.SelectedItems.Count > 0 Then oItem = ListView.SelectedItems(0)
             If Not oItem Is Nothing Then
                 ' Column 4 of the selected row is the end station read by ExecuteButton.
-                oItem.SubItems(CInt(4)).Text = EndStaEdit.Text
+                oItem.SubItems(nStationEndIndex).Text = EndStaEdit.Text
             End If
 
         Catch oEx As Autodesk.AutoCAD.Runtime.Exception
@@ -348,7 +348,7 @@ Public Class frmVerticalporEstaca
             Try
                 Dim oItem As ListViewItem
                 Dim dStartSta As Double
-                If ListView.SelectedItems.Count > 0 Then oItem = ListView.SelectedItems(CInt(0))
+                If ListView.SelectedItems.Count > 0 Then oItem = ListView.SelectedItems(0)
 
                 If g_oProfile Is Nothing Or oItem Is Nothing Then
                     StartStaEdit.Text = ""
@@ -387,11 +387,11 @@ Public Class frmVerticalporEstaca
         Try
 
             Dim oItem As ListViewItem
-            If ListView.SelectedItems.Count > 0 Then oItem = ListView.SelectedItems(CInt(0))
+            If ListView.SelectedItems.Count > 0 Then oItem = ListView.SelectedItems(0)
 
             If Not oItem Is Nothing Then
                 ' Column 3 of the selected row is the start station read by ExecuteButton.
-                oItem.SubItems(CInt(3)).Text = StartStaEdit.Text
+                oItem.SubItems(nStationStartIndex).Text = StartStaEdit.Text
             End If
 
         Catch oEx As Autodesk.AutoCAD.Runtime.Exception
@@ -480,7 +480,7 @@ Public Class frmVerticalporEstaca
             ProgressBar.Visible = True
 
             ' Write the Report Header
-            reportHeaderResult = ReportWriter.WriteReportHeader(CStr(g_reportFileName), "VERTICALPORESTACA", "")
+            reportHeaderResult = ReportWriter.WriteReportHeader(g_reportFileName, "VERTICALPORESTACA", "")
             If reportHeaderResult <> "" Then
                 MsgBox(reportHeaderResult)
                 Exit Sub
@@ -493,13 +493,13 @@ Public Class frmVerticalporEstaca
 
             For i = 0 To ListView.Items.Count - 1
 
-                oItem = ListView.Items(CInt(i))
+                oItem = ListView.Items(i)
 
                 'if the profiles was checked
                 If oItem.Checked Then
 
                     'set the profile object
-                    oProfile = g_profileArr(CInt(oItem.Index))
+                    oProfile = g_profileArr(oItem.Index)
 
 
                     If Not oProfile Is Nothing Then
@@ -507,13 +507,13 @@ Public Class frmVerticalporEstaca
                         ' The start and end text in columns 3 and 4 is the only per-profile store
                         ' of the edited range. The TextChanged handlers write into it, and it is
                         ' parsed again here.
-                        vStartStation = valorEstacaV(oItem.SubItems(CInt(3)).Text, oProfile)
+                        vStartStation = valorEstacaV(oItem.SubItems(nStationStartIndex).Text, oProfile)
                         dStartStation = CDbl(vStartStation)
-                        vEndStation = valorEstacaV(oItem.SubItems(CInt(4)).Text, oProfile)
+                        vEndStation = valorEstacaV(oItem.SubItems(nStationEndIndex).Text, oProfile)
                         dEndStation = CDbl(vEndStation)
 
 
-                        Dim appendResult As String = ReportWriter.AppendReportVerticalPorEstaca(oProfile, dStartStation, dEndStation, CStr(g_reportFileName), CLng(reportRowIndex))
+                        Dim appendResult As String = ReportWriter.AppendReportVerticalPorEstaca(oProfile, dStartStation, dEndStation, g_reportFileName, reportRowIndex)
                         If IsNumeric(appendResult) Then
                             reportRowIndex = Convert.ToInt32(appendResult)
                         Else
@@ -559,15 +559,15 @@ Public Class frmVerticalporEstaca
         StartStaEdit.Enabled = True
         EndStaEdit.Enabled = True
 
-        StartStaEdit.Text = ListView.SelectedItems(CInt(0)).SubItems(CInt(3)).Text
-        EndStaEdit.Text = ListView.SelectedItems(CInt(0)).SubItems(CInt(4)).Text
+        StartStaEdit.Text = ListView.SelectedItems(0).SubItems(nStationStartIndex).Text
+        EndStaEdit.Text = ListView.SelectedItems(0).SubItems(nStationEndIndex).Text
 
-        g_StartStation = Util.valorEstaca(StartStaEdit.Text, g_profileArr(CInt(ListView.SelectedItems(CInt(0)).Index)).Alignment)
-        g_EndStation = Util.valorEstaca(EndStaEdit.Text, g_profileArr(CInt(ListView.SelectedItems(CInt(0)).Index)).Alignment)
+        g_StartStation = Util.valorEstaca(StartStaEdit.Text, g_profileArr(ListView.SelectedItems(0).Index).Alignment)
+        g_EndStation = Util.valorEstaca(EndStaEdit.Text, g_profileArr(ListView.SelectedItems(0).Index).Alignment)
 
         ' The profile is looked up through the item index; see the g_profileArr ordering in
         ' FillGrid.
-        g_oProfile = g_profileArr(CInt(ListView.SelectedItems(CInt(0)).Index))
+        g_oProfile = g_profileArr(ListView.SelectedItems(0).Index)
     End Sub
 
     Private Sub FileSelectionButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FileSelectionButton.Click
@@ -608,12 +608,12 @@ Public Class frmVerticalporEstaca
 
             If CheckBox1.Checked Then
                 For i = 0 To ListView.Items.Count - 1
-                    ListView.Items(CInt(i)).Checked = True
+                    ListView.Items(i).Checked = True
                 Next
 
             Else
                 For i = 0 To ListView.Items.Count - 1
-                    ListView.Items(CInt(i)).Checked = False
+                    ListView.Items(i).Checked = False
                 Next
             End If
 
@@ -670,7 +670,7 @@ Public Class frmVerticalporEstaca
             Valor_M = Mid(valor, F, Tamanho - F + 1)
         End If
 
-        Estaca = CDbl(Val(Valor_C) * incremento + Val(Valor_M))
+        Estaca = Val(Valor_C) * incremento + Val(Valor_M)
 
         valorEstacaV = Estaca
 
