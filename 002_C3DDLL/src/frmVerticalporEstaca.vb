@@ -458,8 +458,6 @@ Public Class frmVerticalporEstaca
 
             Dim dStartStation As Double
             Dim dEndStation As Double
-            Dim vStartStation As String
-            Dim vEndStation As String
             Dim reportHeaderResult As String
             Dim reportRowIndex As Long
 
@@ -507,10 +505,8 @@ Public Class frmVerticalporEstaca
                         ' The start and end text in columns 3 and 4 is the only per-profile store
                         ' of the edited range. The TextChanged handlers write into it, and it is
                         ' parsed again here.
-                        vStartStation = valorEstacaV(oItem.SubItems(nStationStartIndex).Text, oProfile)
-                        dStartStation = CDbl(vStartStation)
-                        vEndStation = valorEstacaV(oItem.SubItems(nStationEndIndex).Text, oProfile)
-                        dEndStation = CDbl(vEndStation)
+                        dStartStation = valorEstacaV(oItem.SubItems(nStationStartIndex).Text, oProfile)
+                        dEndStation = valorEstacaV(oItem.SubItems(nStationEndIndex).Text, oProfile)
 
 
                         Dim appendResult As String = ReportWriter.AppendReportVerticalPorEstaca(oProfile, dStartStation, dEndStation, g_reportFileName, reportRowIndex)
