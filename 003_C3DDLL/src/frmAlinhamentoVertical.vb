@@ -247,7 +247,7 @@ Public Class frmAlinhamentoVertical
                 stationVal = g_oProfile.EndingStation
             End If
 
-            g_EndStation = CDbl(stationVal)
+            g_EndStation = stationVal
             ' Setting Text fires TextChanged, which copies the value into the selected list item
             ' that ExecuteButton reads.
             EndStaEdit.Text = g_oProfile.Alignment.GetStationStringWithEquations(stationVal)
@@ -306,7 +306,7 @@ Public Class frmAlinhamentoVertical
                 stationVal = g_oProfile.StartingStation
             End If
 
-            g_StartStation = CDbl(stationVal)
+            g_StartStation = stationVal
             StartStaEdit.Text = g_oProfile.Alignment.GetStationStringWithEquations(stationVal)
 
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
