@@ -29,7 +29,7 @@ Public Class frmAlinhamentoVertical
     Private g_reportFileName As String
 
     ''' <summary>
-    ''' Column positions in the ListView. Captions, SubItems.Add order and the SubItems(3)/(4) reads
+    ''' Column positions in the ListView. Captions, SubItems.Add order and the SubItems reads
     ''' all depend on these staying in step.
     ''' </summary>
     Private Const nIncludeIndex As Integer = 0
@@ -323,8 +323,7 @@ Public Class frmAlinhamentoVertical
             If ListView.SelectedItems.Count > 0 Then lvwItem = ListView.SelectedItems(0)
             If lvwItem Is Nothing Then
             Else
-                ' Index 4 is nStationEndIndex.
-                lvwItem.SubItems(4).Text = EndStaEdit.Text
+                lvwItem.SubItems(nStationEndIndex).Text = EndStaEdit.Text
             End If
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(ex.Message)
@@ -402,7 +401,7 @@ Public Class frmAlinhamentoVertical
             If ListView.SelectedItems.Count > 0 Then lvwItem = ListView.SelectedItems(0)
             If lvwItem Is Nothing Then
             Else
-                lvwItem.SubItems.Item(3).Text = StartStaEdit.Text
+                lvwItem.SubItems.Item(nStationStartIndex).Text = StartStaEdit.Text
             End If
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(ex.Message)
@@ -491,9 +490,9 @@ Public Class frmAlinhamentoVertical
                         ' gera o relatório das estacas
 
                         ' Pega os dados da listview com estaca
-                        Dim estaca_i As String = valorEstacaV(oLVItem.SubItems(3).Text, oProfile)
+                        Dim estaca_i As String = valorEstacaV(oLVItem.SubItems(nStationStartIndex).Text, oProfile)
                         nEstacaInicio = estaca_i
-                        Dim estaca_f As String = valorEstacaV(oLVItem.SubItems(4).Text, oProfile)
+                        Dim estaca_f As String = valorEstacaV(oLVItem.SubItems(nStationEndIndex).Text, oProfile)
                         nEstacaFim = estaca_f
 
                         ' Writes a single station
@@ -538,8 +537,8 @@ Public Class frmAlinhamentoVertical
         EndStaEdit.Enabled = True
 
         ' Setting the text raises TextChanged, which writes the same value back into the row.
-        StartStaEdit.Text = ListView.SelectedItems(0).SubItems(3).Text
-        EndStaEdit.Text = ListView.SelectedItems(0).SubItems(4).Text
+        StartStaEdit.Text = ListView.SelectedItems(0).SubItems(nStationStartIndex).Text
+        EndStaEdit.Text = ListView.SelectedItems(0).SubItems(nStationEndIndex).Text
 
         ' These become the cross-limits checked in both LostFocus handlers.
         g_StartStation = valorEstacaV(StartStaEdit.Text, g_profileArr(ListView.SelectedItems(0).Index))

@@ -476,8 +476,8 @@ Public Class frmHorizontalporEstaca
                     If Not oAlignment Is Nothing Then
                         ' Stations come from columns 3 and 4, as edited through StartStaEdit and
                         ' EndStaEdit.
-                        Dim x As Double = Util.valorEstaca(listItem.SubItems.Item(3).Text, oAlignment)
-                        Dim y As Double = Util.valorEstaca(listItem.SubItems.Item(4).Text, oAlignment)
+                        Dim x As Double = Util.valorEstaca(listItem.SubItems.Item(nStationStartIndex).Text, oAlignment)
+                        Dim y As Double = Util.valorEstaca(listItem.SubItems.Item(nStationEndIndex).Text, oAlignment)
                         Dim dTempIndex As String = ReportWriter.AppendReportHorizontalPorEstaca(oAlignment, x, y, g_reportFileName, headerIndex)
 
                         ' Non-numeric text is an error message from the writer. The loop stops and

@@ -264,7 +264,7 @@ Public Class frmAlinhamentoVertical
             If itm Is Nothing Then
                 Exit Sub
             End If
-            itm.SubItems(4).Text = EndStaEdit.Text
+            itm.SubItems(nStationEndIndex).Text = EndStaEdit.Text
 
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(ex.Message)
@@ -320,7 +320,7 @@ Public Class frmAlinhamentoVertical
             If itm Is Nothing Then
                 Exit Sub
             End If
-            itm.SubItems(3).Text = StartStaEdit.Text
+            itm.SubItems(nStationStartIndex).Text = StartStaEdit.Text
 
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(ex.Message)
@@ -412,9 +412,9 @@ Public Class frmAlinhamentoVertical
                         ' Stations are read back from the list text, which the edit boxes keep in
                         ' sync, and turned into raw values using the alignment's station
                         ' increment.
-                        start_sta = CDbl(valorEstacaV(oListViewItem.SubItems(3).Text, oProfile))
+                        start_sta = CDbl(valorEstacaV(oListViewItem.SubItems(nStationStartIndex).Text, oProfile))
 
-                        end_sta = CDbl(valorEstacaV(oListViewItem.SubItems(4).Text, oProfile))
+                        end_sta = CDbl(valorEstacaV(oListViewItem.SubItems(nStationEndIndex).Text, oProfile))
 
                         Dim ReportingReturnStr = AppendReportAlinhamentoVertical(oProfile, start_sta, end_sta, g_reportFileName, i_prof)
                         If IsNumeric(ReportingReturnStr) Then
@@ -455,8 +455,8 @@ Public Class frmAlinhamentoVertical
 
         ' Setting these texts fires the TextChanged handlers, which write the same text back into
         ' the selected item.
-        StartStaEdit.Text = ListView.SelectedItems(0).SubItems(3).Text
-        EndStaEdit.Text = ListView.SelectedItems(0).SubItems(4).Text
+        StartStaEdit.Text = ListView.SelectedItems(0).SubItems(nStationStartIndex).Text
+        EndStaEdit.Text = ListView.SelectedItems(0).SubItems(nStationEndIndex).Text
 
         g_StartStation = valorEstacaV(StartStaEdit.Text, g_profileArr(ListView.SelectedItems(0).Index))
         g_EndStation = valorEstacaV(EndStaEdit.Text, g_profileArr(ListView.SelectedItems(0).Index))
