@@ -226,12 +226,11 @@ Public Class frmAlinhamentoVertical
     ''' </summary>
     Private Function GetRoundedStationVal(rawVal As Double, oAlignment As AeccAlignment) As Double
         'enclose the doubles into strings
-        Dim validString, rawString As String
+        Dim rawString As String
 
         rawString = oAlignment.GetStationStringWithEquations(rawVal)
-        validString = rawString
         'Round the string back into double
-        GetRoundedStationVal = Util.valorEstaca(validString, oAlignment)
+        GetRoundedStationVal = Util.valorEstaca(rawString, oAlignment)
 
     End Function
 
@@ -490,10 +489,8 @@ Public Class frmAlinhamentoVertical
                         ' gera o relatório das estacas
 
                         ' Pega os dados da listview com estaca
-                        Dim estaca_i As String = valorEstacaV(oLVItem.SubItems(nStationStartIndex).Text, oProfile)
-                        nEstacaInicio = estaca_i
-                        Dim estaca_f As String = valorEstacaV(oLVItem.SubItems(nStationEndIndex).Text, oProfile)
-                        nEstacaFim = estaca_f
+                        nEstacaInicio = valorEstacaV(oLVItem.SubItems(nStationStartIndex).Text, oProfile)
+                        nEstacaFim = valorEstacaV(oLVItem.SubItems(nStationEndIndex).Text, oProfile)
 
                         ' Writes a single station
                         Dim sRetorno As String = ReportWriter.AppendReportAlinhamentoVertical(oProfile, nEstacaInicio, nEstacaFim, g_reportFileName, nUltimaLinhaInserida)
