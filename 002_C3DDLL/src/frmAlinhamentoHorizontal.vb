@@ -186,7 +186,7 @@ Public Class frmAlinhamentoHorizontal
         Try
             Dim n As Long = 0
             Dim sHelpFile As String = General.getReportsHelpFile()
-            General.ReportsHH_hWnd = General.ReportsHtmlHelp(n, sHelpFile, 15, 5790)
+            General.ReportsHH_hWnd = General.ReportsHtmlHelp(n, sHelpFile, General.HH_HELP_CONTEXT, General.IDH_AECC_REPORTS_CREATE_INCREMENTAL_STATIONING_REPORT_ALIGNMENTS)
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(ex.Message)
         End Try

@@ -233,7 +233,7 @@ Public Class frmAlinhamentoHorizontalComplementar
             Dim sHelpFileName As String
 
             sHelpFileName = General.getReportsHelpFile
-            General.ReportsHH_hWnd = General.ReportsHtmlHelp(hWndChm, sHelpFileName, 15, 5790)
+            General.ReportsHH_hWnd = General.ReportsHtmlHelp(hWndChm, sHelpFileName, General.HH_HELP_CONTEXT, General.IDH_AECC_REPORTS_CREATE_INCREMENTAL_STATIONING_REPORT_ALIGNMENTS)
 
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(ex.Message)

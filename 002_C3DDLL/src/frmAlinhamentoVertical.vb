@@ -243,7 +243,7 @@ Public Class frmAlinhamentoVertical
             lCall = 0
             sHelpFile = General.getReportsHelpFile
 
-            General.ReportsHH_hWnd = General.ReportsHtmlHelp(lCall, sHelpFile, &HF, &H16A0)
+            General.ReportsHH_hWnd = General.ReportsHtmlHelp(lCall, sHelpFile, General.HH_HELP_CONTEXT, General.IDH_AECC_REPORTS_CREATE_PVI_STATION_AND_CURVE_REPORT)
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(ex.Message)
         End Try

@@ -246,7 +246,7 @@ Public Class frmHorizontalporEstaca
             Dim Command As Long = 0&
             Dim HelpFile As String = General.getReportsHelpFile()
 
-            General.ReportsHH_hWnd = General.ReportsHtmlHelp(Command, HelpFile, 15, 5790)
+            General.ReportsHH_hWnd = General.ReportsHtmlHelp(Command, HelpFile, General.HH_HELP_CONTEXT, General.IDH_AECC_REPORTS_CREATE_INCREMENTAL_STATIONING_REPORT_ALIGNMENTS)
 
         Catch eExcept As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(eExcept.Message)

@@ -245,7 +245,7 @@ Public Class frmVerticalporEstaca
 
             oHelpFileName = General.getReportsHelpFile()
 
-            General.ReportsHH_hWnd = General.ReportsHtmlHelp(i, oHelpFileName, General.HH_HELP_CONTEXT, 5790)
+            General.ReportsHH_hWnd = General.ReportsHtmlHelp(i, oHelpFileName, General.HH_HELP_CONTEXT, General.IDH_AECC_REPORTS_CREATE_INCREMENTAL_STATIONING_REPORT_ALIGNMENTS)
 
         Catch oEx As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(oEx.Message)

@@ -213,7 +213,7 @@ Partial Public Class frmAlinhamentoHorizontal
     Private Sub HelpButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles HelpButton.Click
         Try
             Dim hWndPopup As Long = 0
-            General.ReportsHH_hWnd = General.ReportsHtmlHelp(hWndPopup, General.getReportsHelpFile(), 15, 5790)
+            General.ReportsHH_hWnd = General.ReportsHtmlHelp(hWndPopup, General.getReportsHelpFile(), General.HH_HELP_CONTEXT, General.IDH_AECC_REPORTS_CREATE_INCREMENTAL_STATIONING_REPORT_ALIGNMENTS)
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(ex.Message)
         End Try

@@ -236,7 +236,7 @@ Partial Public Class frmAlinhamentoHorizontalComplementar
             Dim hHelp As Long
             hHelp = 0
 
-            General.ReportsHH_hWnd = General.ReportsHtmlHelp(hHelp, General.getReportsHelpFile(), 15, 5790)
+            General.ReportsHH_hWnd = General.ReportsHtmlHelp(hHelp, General.getReportsHelpFile(), General.HH_HELP_CONTEXT, General.IDH_AECC_REPORTS_CREATE_INCREMENTAL_STATIONING_REPORT_ALIGNMENTS)
         Catch ae As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(ae.Message)
         End Try

@@ -202,7 +202,7 @@ Public Class frmAlinhamentoVertical
             Lngvalue = 0
             S = getReportsHelpFile()
 
-            ReportsHH_hWnd = ReportsHtmlHelp(Lngvalue, S, &HF, &H16A0)
+            ReportsHH_hWnd = ReportsHtmlHelp(Lngvalue, S, HH_HELP_CONTEXT, IDH_AECC_REPORTS_CREATE_PVI_STATION_AND_CURVE_REPORT)
 
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(ex.Message)

@@ -190,7 +190,7 @@ Public Class frmHorizontalporEstaca
         Try
             Dim zero As Long = 0&
             Dim strhelpFile As String = General.getReportsHelpFile()
-            General.ReportsHH_hWnd = General.ReportsHtmlHelp(zero, strhelpFile, 15&, 5790&)
+            General.ReportsHH_hWnd = General.ReportsHtmlHelp(zero, strhelpFile, General.HH_HELP_CONTEXT, General.IDH_AECC_REPORTS_CREATE_INCREMENTAL_STATIONING_REPORT_ALIGNMENTS)
         Catch eA As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(eA.Message)
         End Try

@@ -258,7 +258,7 @@ Public Class frmVerticalporEstaca
         Try
             dwData = 0&
             pszFile = General.getReportsHelpFile()
-            hWnd = General.ReportsHtmlHelp(dwData, pszFile, 15, 5790)
+            hWnd = General.ReportsHtmlHelp(dwData, pszFile, General.HH_HELP_CONTEXT, General.IDH_AECC_REPORTS_CREATE_INCREMENTAL_STATIONING_REPORT_ALIGNMENTS)
             General.ReportsHH_hWnd = hWnd
 
 
