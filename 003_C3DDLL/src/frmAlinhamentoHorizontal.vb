@@ -66,9 +66,9 @@ Partial Public Class frmAlinhamentoHorizontal
             Dim oCurVsbLst As Autodesk.AECC.Interop.Land.AeccVerticalBaseLine
             Dim oCurVertical As Autodesk.AECC.Interop.Land.AeccVerticalBase
             Dim oAlignsSiteless As Autodesk.AECC.Interop.Land.AeccAlignmentsSiteless
-            Dim numSites As Integer
+            Dim numAligns As Integer
             Dim sCurType As String
-            Dim sNewName As String
+            Dim sStaIncrement As String
             Dim sCurName As String
             Dim lNumSiteItems As Long
             Dim nHandle As Integer
@@ -126,26 +126,26 @@ Partial Public Class frmAlinhamentoHorizontal
         Dim oAlignment As Autodesk.AECC.Interop.Land.AeccAlignment
         Dim oCurHsbLst As Autodesk.AECC.Interop.Land.AeccHorizontalBaseLine
         Dim oCurVsbLst As Autodesk.AECC.Interop.Land.AeccVerticalBaseLine
-        Dim numSites As Long
+        Dim numAligns As Long
         Dim sCurType As String
         Dim sCurName As String
         Dim nItemCount As Long
         Dim addItem As ListViewItem
         Dim sCurVal As String
 
-        Dim sNewName As String
+        Dim sStaIncrement As String
         Dim nOffsetAlign As Double
 
         ' Does nothing when the drawing has no sites and no siteless alignments, which leaves the
         ' list empty.
         If Not (DLLC3DDLLCommands.g_oAeccDb.Sites.Count = 0 And DLLC3DDLLCommands.g_oAeccDoc.AlignmentsSiteless.Count = 0) Then
             nItemCount = 0
-            numSites = DLLC3DDLLCommands.g_oAeccDoc.AlignmentsSiteless.Count
-            ' numSites is a running count of alignments, not sites. ReDim to an upper bound of n
+            numAligns = DLLC3DDLLCommands.g_oAeccDoc.AlignmentsSiteless.Count
+            ' numAligns is a running count of alignments. ReDim to an upper bound of n
             ' gives n + 1 slots, so the array always has room for the rows added.
-            ReDim Preserve g_alignArr(numSites)
+            ReDim Preserve g_alignArr(numAligns)
             For Each oAlignment In DLLC3DDLLCommands.g_oAeccDoc.AlignmentsSiteless
-                sNewName = oAlignment.StationIndexIncrement
+                sStaIncrement = oAlignment.StationIndexIncrement
                 addItem = New ListViewItem
                 addItem.SubItems.Add(oAlignment.Name)
                 addItem.SubItems.Add(oAlignment.Description)
@@ -160,11 +160,11 @@ Partial Public Class frmAlinhamentoHorizontal
                 ListView.Items.Add(addItem)
             Next
             For Each oSite In DLLC3DDLLCommands.g_oAeccDb.Sites
-                numSites = numSites + oSite.Alignments.Count
-                ReDim Preserve g_alignArr(numSites)
+                numAligns = numAligns + oSite.Alignments.Count
+                ReDim Preserve g_alignArr(numAligns)
                 For Each oAlignment In oSite.Alignments
                     addItem = New ListViewItem
-                    sNewName = oAlignment.StationIndexIncrement
+                    sStaIncrement = oAlignment.StationIndexIncrement
                     addItem.SubItems.Add(oAlignment.Name)
                     addItem.SubItems.Add(oAlignment.Description)
                     addItem.SubItems.Add(Util.formataEstacaExibeAlinhHorizontal(oAlignment, oAlignment.StartingStation))
@@ -352,7 +352,7 @@ Partial Public Class frmAlinhamentoHorizontal
             Dim nEndIndex As Integer
             Dim oAlignment As Autodesk.AECC.Interop.Land.AeccAlignment
             Dim lvItem As ListViewItem
-            Dim nIndexSta As Double
+            Dim nStartSta As Double
             Dim nEndSta As Double
             Dim ret As String
 
@@ -365,7 +365,7 @@ Partial Public Class frmAlinhamentoHorizontal
             End If
 
             ''INICIO DA BARRA DE PROGRESSO
-            Dim nnProgIncr As Single
+            Dim nProgIncr As Single
             For nIndex = 0 To ListView.Items.Count - 1
                 If ListView.Items(nIndex).Checked Then
                     nCount = nCount + 1
@@ -374,7 +374,7 @@ Partial Public Class frmAlinhamentoHorizontal
             ' The bar starts at 10 and shares the remaining 90 among the checked rows. With 7 rows
             ' each step is 12.857; the Integer Value rounds each step up to 13, giving 10 + 6 × 13
             ' = 88, then 100.857, which the cap below holds at 100.
-            nnProgIncr = 90 / nCount
+            nProgIncr = 90 / nCount
             progressBarLabel.Enabled = False
             progressBarLabel.Enabled = True
             progressBarLabel.Visible = True
@@ -405,19 +405,19 @@ Partial Public Class frmAlinhamentoHorizontal
 
                         ' Uses the row's own station columns, so rows that were never selected
                         ' keep their full alignment range.
-                        nIndexSta = Util.valorEstaca(lvItem.SubItems().Item(nStationStartIndex).Text, oAlignment)
+                        nStartSta = Util.valorEstaca(lvItem.SubItems().Item(nStationStartIndex).Text, oAlignment)
                         nEndSta = Util.valorEstaca(lvItem.SubItems().Item(nStationEndIndex).Text, oAlignment)
-                        ret = ReportWriter.AppendReportAlinhamentoHorizontal(oAlignment, nIndexSta, nEndSta, g_reportFileName, nRowIndex)
+                        ret = ReportWriter.AppendReportAlinhamentoHorizontal(oAlignment, nStartSta, nEndSta, g_reportFileName, nRowIndex)
                         If IsNumeric(ret) Then
                             nRowIndex = Convert.ToInt32(ret)
                         Else
                             MsgBox(ret)
                             Exit Sub
                         End If
-                        If ProgressBar.Value + nnProgIncr > 100 Then
+                        If ProgressBar.Value + nProgIncr > 100 Then
                             ProgressBar.Value = 100
                         Else
-                            ProgressBar.Value += nnProgIncr
+                            ProgressBar.Value += nProgIncr
                         End If
                     End If
                 End If

@@ -90,13 +90,13 @@ Public Class frmAlinhamentoVertical
         Dim oSite As AeccSite
         Dim oAlignment As AeccAlignment
         Dim oProfile As AeccProfile
-        Dim m_profileIndex As Long
+        Dim profileIndex As Long
         Dim n_profile As Long
         ' Uses And, not AndAlso, so both counts are always read; the list stays empty only when
         ' there are no sites and no siteless alignments.
         If Not (g_oAeccDb.Sites.Count = 0 And g_oAeccDoc.AlignmentsSiteless().Count = 0) Then
 
-            m_profileIndex = 0
+            profileIndex = 0
             'sem site
             For Each oAlignment In g_oAeccDoc.AlignmentsSiteless
                 ' The array is grown by the count of all profiles, not only finished-grade ones,
@@ -122,8 +122,8 @@ Public Class frmAlinhamentoVertical
                         ' unchecked to checked; the handler then checks every item already added.
                         CheckBox1.Checked = True
 
-                        g_profileArr(m_profileIndex) = oProfile
-                        m_profileIndex = m_profileIndex + 1
+                        g_profileArr(profileIndex) = oProfile
+                        profileIndex = profileIndex + 1
                     End If
                 Next
             Next
@@ -148,8 +148,8 @@ Public Class frmAlinhamentoVertical
                             ListView.Items.Add(item)
                             CheckBox1.Checked = True
 
-                            g_profileArr(m_profileIndex) = oProfile
-                            m_profileIndex = m_profileIndex + 1
+                            g_profileArr(profileIndex) = oProfile
+                            profileIndex = profileIndex + 1
                         End If
                     Next
                 Next
@@ -366,14 +366,14 @@ Public Class frmAlinhamentoVertical
             End If
 
             Dim i As Integer
-            Dim end_increment As Single
+            Dim prog_increment As Single
 
             Dim oProfile As AeccProfile
             Dim oListViewItem As ListViewItem
             Dim start_sta As Double
             Dim end_sta As Double
             Dim reportStatus As String
-            Dim i_prof As Long
+            Dim i_row As Long
 
             Dim tot_profiles As Integer
 
@@ -385,7 +385,7 @@ Public Class frmAlinhamentoVertical
             ' After the header the bar sits at 10, and the other 90 is split evenly across checked
             ' profiles, e.g. 3 profiles gives 30 each. With none checked this is infinity, but it
             ' is never added because only checked items advance the bar.
-            end_increment = 90.0 / tot_profiles
+            prog_increment = 90.0 / tot_profiles
             Me.progressBarLabel.Enabled = False
             Me.progressBarLabel.Enabled = True
             Me.progressBarLabel.Visible = True
@@ -401,7 +401,7 @@ Public Class frmAlinhamentoVertical
             ' Start position handed to the first profile's report call. Each call returns the
             ' position for the next one as a numeric string; a non-numeric return is an error
             ' message.
-            i_prof = 4
+            i_row = 4
             For i = 0 To Me.ListView.Items.Count - 1
                 oListViewItem = ListView.Items.Item(i)
 
@@ -416,19 +416,19 @@ Public Class frmAlinhamentoVertical
 
                         end_sta = CDbl(valorEstacaV(oListViewItem.SubItems(nStationEndIndex).Text, oProfile))
 
-                        Dim ReportingReturnStr = AppendReportAlinhamentoVertical(oProfile, start_sta, end_sta, g_reportFileName, i_prof)
+                        Dim ReportingReturnStr = AppendReportAlinhamentoVertical(oProfile, start_sta, end_sta, g_reportFileName, i_row)
                         If IsNumeric(ReportingReturnStr) Then
-                            i_prof = Convert.ToInt32(ReportingReturnStr)
+                            i_row = Convert.ToInt32(ReportingReturnStr)
                         Else
                             MsgBox(ReportingReturnStr)
                             Exit Sub
                         End If
                         ' ProgressBar.Value is an Integer, so each step is rounded; the clamp
                         ' keeps the accumulated total within Maximum.
-                        If Me.ProgressBar.Value + end_increment > 100 Then
+                        If Me.ProgressBar.Value + prog_increment > 100 Then
                             Me.ProgressBar.Value = 100
                         Else
-                            Me.ProgressBar.Value = Me.ProgressBar.Value + end_increment   ' update progress bar
+                            Me.ProgressBar.Value = Me.ProgressBar.Value + prog_increment   ' update progress bar
                         End If
 
                     End If

@@ -374,7 +374,7 @@ Public Class frmHorizontalporEstaca
             ' The bar reaches 10 after the header and shares the remaining 90 among checked rows.
             ' For example, 3 rows give 30 each: 10 + 90 = 100. The clamp below keeps
             ' single-precision sums from passing 100.
-            Dim valCount As Single = CType(90 / (alignCount), Single)
+            Dim valIncrement As Single = CType(90 / (alignCount), Single)
 
 
             progressBarLabel.Enabled = False
@@ -406,17 +406,17 @@ Public Class frmHorizontalporEstaca
                     If oAlignment IsNot Nothing Then
                         Dim dStartStation As Double = Util.valorEstaca(lvi.SubItems(nStationStartIndex).Text, oAlignment)
                         Dim dEndStation As Double = Util.valorEstaca(lvi.SubItems(nStationEndIndex).Text, oAlignment)
-                        Dim reportXLS As String = ReportWriter.AppendReportHorizontalPorEstaca(oAlignment, dStartStation, dEndStation, g_reportFileName, nRowIndex)
-                        If IsNumeric(reportXLS) Then
-                            nRowIndex = Convert.ToInt32(reportXLS)
+                        Dim sAppendResult As String = ReportWriter.AppendReportHorizontalPorEstaca(oAlignment, dStartStation, dEndStation, g_reportFileName, nRowIndex)
+                        If IsNumeric(sAppendResult) Then
+                            nRowIndex = Convert.ToInt32(sAppendResult)
                         Else
-                            MsgBox(reportXLS)
+                            MsgBox(sAppendResult)
                             Exit Sub
                         End If
-                        If (ProgressBar.Value + valCount > 100) Then
+                        If (ProgressBar.Value + valIncrement > 100) Then
                             ProgressBar.Value = 100
                         Else
-                            ProgressBar.Value = ProgressBar.Value + valCount
+                            ProgressBar.Value = ProgressBar.Value + valIncrement
                         End If
                     End If
                 End If

@@ -129,7 +129,7 @@ Public Class frmVerticalporEstaca
         Dim oAlignment As AeccAlignment
         Dim aStringArray() As Object
         Dim oSite As AeccSite
-        Dim atrvalue As String
+        Dim sStaIncrement As String
         Dim oProfile As AeccProfile
         Dim oListItem As ListViewItem
         If Not (DLLC3DDLLCommands.g_oAeccDb.Sites Is Nothing And DLLC3DDLLCommands.g_oAeccDb.Sites.Count = 0 And DLLC3DDLLCommands.g_oAeccDoc.AlignmentsSiteless.Count = 0) Then
@@ -146,7 +146,7 @@ Public Class frmVerticalporEstaca
                     ' Only existing-ground profiles are listed and stored. Skipping the others
                     ' without advancing i keeps slots and rows in step.
                     If oProfile.Type = AeccProfileType.aeccProfileSurfaceExisting Then
-                        atrvalue = oAlignment.StationIndexIncrement
+                        sStaIncrement = oAlignment.StationIndexIncrement
                         oListItem = New ListViewItem
                         oListItem.SubItems.Add(oProfile.Name)
                         oListItem.SubItems.Add(oProfile.Description)
@@ -182,7 +182,7 @@ Public Class frmVerticalporEstaca
                         If oProfile.Type = AeccProfileType.aeccProfileSurfaceExisting Then
 
                             oListItem = New ListViewItem
-                            atrvalue = oAlignment.StationIndexIncrement
+                            sStaIncrement = oAlignment.StationIndexIncrement
                             oListItem.SubItems.Add(oProfile.Name)
                             oListItem.SubItems.Add(oProfile.Description)
                             oListItem.SubItems.Add(oAlignment.GetStationStringWithEquations(oProfile.StartingStation))
@@ -286,10 +286,10 @@ Public Class frmVerticalporEstaca
 
 
             Dim d As Double
-            Dim oAeccProfile As ListViewItem
-            If ListView.SelectedItems.Count > 0 Then oAeccProfile = ListView.SelectedItems(0)
+            Dim oSelItem As ListViewItem
+            If ListView.SelectedItems.Count > 0 Then oSelItem = ListView.SelectedItems(0)
 
-            If g_oProfile Is Nothing Or oAeccProfile Is Nothing Then
+            If g_oProfile Is Nothing Or oSelItem Is Nothing Then
                 EndStaEdit.Text = ""
                 Exit Sub
             End If
@@ -354,11 +354,11 @@ Public Class frmVerticalporEstaca
         Try
             Try
                 Dim d As Double
-                Dim oAeccProfile As ListViewItem
-                If ListView.SelectedItems.Count > 0 Then oAeccProfile = ListView.SelectedItems(0)
+                Dim oSelItem As ListViewItem
+                If ListView.SelectedItems.Count > 0 Then oSelItem = ListView.SelectedItems(0)
 
 
-                If g_oProfile Is Nothing Or oAeccProfile Is Nothing Then
+                If g_oProfile Is Nothing Or oSelItem Is Nothing Then
                     StartStaEdit.Text = ""
                     Exit Sub
                 End If
