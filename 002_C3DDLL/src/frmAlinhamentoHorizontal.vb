@@ -101,7 +101,7 @@ Public Class frmAlinhamentoHorizontal
         Dim oAlignment As AeccAlignment
         Dim AlignCnt As Long = 0
         Dim AlignTotalCnt As Long = 0
-        Dim sSta As String
+        Dim sStaIncrement As String
 
         'Process the alignments outside sites first.
         AlignTotalCnt = DLLC3DDLLCommands.g_oAeccDoc.AlignmentsSiteless.Count
@@ -111,7 +111,7 @@ Public Class frmAlinhamentoHorizontal
         ' Siteless alignments are added before site alignments. The row order and the g_alignArr
         ' order must stay in step.
         For Each oAlignment In DLLC3DDLLCommands.g_oAeccDoc.AlignmentsSiteless
-            sSta = oAlignment.StationIndexIncrement
+            sStaIncrement = oAlignment.StationIndexIncrement
             Dim lviAlign As New ListViewItem
             lviAlign.SubItems.Add(oAlignment.Name)
             lviAlign.SubItems.Add(oAlignment.Description)
@@ -135,7 +135,7 @@ Public Class frmAlinhamentoHorizontal
             AlignTotalCnt += oSite.Alignments.Count
             ReDim Preserve g_alignArr(AlignTotalCnt)
             For Each oAlignment In oSite.Alignments
-                sSta = oAlignment.StationIndexIncrement
+                sStaIncrement = oAlignment.StationIndexIncrement
                 Dim lviAlign As New ListViewItem
                 lviAlign.SubItems.Add(oAlignment.Name)
                 lviAlign.SubItems.Add(oAlignment.Description)
@@ -358,7 +358,7 @@ Public Class frmAlinhamentoHorizontal
             Dim oAlignment As AeccAlignment
             Dim dStartStation, dEndStation As Double
             Dim strStatus As String
-            Dim lStartSta As Long
+            Dim lNextRow As Long
 
             progressBarLabel.Enabled = False
             progressBarLabel.Enabled = True
@@ -374,7 +374,7 @@ Public Class frmAlinhamentoHorizontal
             End If
 
             ProgressBar.Value = 10
-            lStartSta = 4
+            lNextRow = 4
 
             For i = 0 To ListView.Items.Count - 1
                 oProjectItem = ListView.Items(i)
@@ -389,12 +389,12 @@ Public Class frmAlinhamentoHorizontal
                         dStartStation = Util.valorEstaca(oProjectItem.SubItems(nStationStartIndex).Text, oAlignment)
                         dEndStation = Util.valorEstaca(oProjectItem.SubItems(nStationEndIndex).Text, oAlignment)
 
-                        ' Each append call returns the next lStartSta as numeric text for the
+                        ' Each append call returns the next lNextRow as numeric text for the
                         ' following alignment. Any non-numeric return is treated as a message and
                         ' ends the report.
-                        Dim sStatus As String = ReportWriter.AppendReportAlinhamentoHorizontal(oAlignment, dStartStation, dEndStation, g_reportFileName, lStartSta)
+                        Dim sStatus As String = ReportWriter.AppendReportAlinhamentoHorizontal(oAlignment, dStartStation, dEndStation, g_reportFileName, lNextRow)
                         If IsNumeric(sStatus) Then
-                            lStartSta = Convert.ToInt32(sStatus)
+                            lNextRow = Convert.ToInt32(sStatus)
                         Else
                             MsgBox(sStatus)
                             Exit Sub

@@ -100,7 +100,7 @@ Public Class frmAlinhamentoHorizontalComplementar
         Dim alignIndex As Long 'counter of the alignments found in the sites
         Dim oAlign As AeccAlignment
         Dim alignCount As Long
-        Dim iStaInc As String
+        Dim sStaIncrement As String
 
         ' The grid is filled only when the drawing has at least one site or at least one siteless
         ' alignment.
@@ -115,7 +115,7 @@ Public Class frmAlinhamentoHorizontalComplementar
 
             For Each oAlign In DLLC3DDLLCommands.g_oAeccDoc.AlignmentsSiteless
 
-                iStaInc = oAlign.StationIndexIncrement
+                sStaIncrement = oAlign.StationIndexIncrement
 
                 ' A new item's text is subitem 0, which holds the checkbox under the "Incluir"
                 ' column. The added subitems therefore land at indices 1 to 5, matching nNameIndex
@@ -155,7 +155,7 @@ Public Class frmAlinhamentoHorizontalComplementar
 
                 For Each oAlign In oAeccSite.Alignments
 
-                    iStaInc = oAlign.StationIndexIncrement
+                    sStaIncrement = oAlign.StationIndexIncrement
 
                     Dim aliItem As New ListViewItem
 
@@ -446,7 +446,7 @@ Public Class frmAlinhamentoHorizontalComplementar
 
             Dim sta_inic As Double
             Dim sta_final As Double
-            Dim err_Text2 As String
+            Dim append_Text As String
 
             ' Report rows start at row 4. Each append returns the next free row as a number, or
             ' returns an error message instead.
@@ -465,13 +465,13 @@ Public Class frmAlinhamentoHorizontalComplementar
                         sta_inic = Util.valorEstaca(lvItem.SubItems(nStationStartIndex).Text, oAlign)
                         sta_final = Util.valorEstaca(lvItem.SubItems(nStationEndIndex).Text, oAlign)
 
-                        err_Text2 = ReportWriter.AppendReportAlinhamentoHorizontalComplementar(oAlign, sta_inic, sta_final, g_reportFileName, nextRow)
+                        append_Text = ReportWriter.AppendReportAlinhamentoHorizontalComplementar(oAlign, sta_inic, sta_final, g_reportFileName, nextRow)
                         ' A non-numeric result is taken as an error text, and the report stops at
                         ' that alignment.
-                        If (IsNumeric(err_Text2)) Then
-                            nextRow = Convert.ToInt32(err_Text2)
+                        If (IsNumeric(append_Text)) Then
+                            nextRow = Convert.ToInt32(append_Text)
                         Else
-                            MsgBox(err_Text2)
+                            MsgBox(append_Text)
                             Exit Sub
                         End If
                         If ((ProgressBar.Value + Increm) > 100) Then

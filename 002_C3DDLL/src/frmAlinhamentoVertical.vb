@@ -114,7 +114,7 @@ Public Class frmAlinhamentoVertical
 
         Dim nProfileCount As Long = 0
         Dim nTotProfiles As Long
-        Dim sTag As String
+        Dim sStaIncrement As String
 
         For Each oAlignment As AeccAlignment In DLLC3DDLLCommands.g_oAeccDoc.AlignmentsSiteless
 
@@ -126,22 +126,21 @@ Public Class frmAlinhamentoVertical
             For Each oProfile As AeccProfile In oAlignment.Profiles
                 If oProfile.Type = AeccProfileType.aeccProfileFG Then
                     'instantiate a new alignment item
-                    Dim newProfile As New ListViewItem
-                    'assign tag
-                    sTag = oAlignment.StationIndexIncrement
+                    Dim newItem As New ListViewItem
+                    sStaIncrement = oAlignment.StationIndexIncrement
                     ' The item's own text (column 0) is left empty, so the checkbox sits alone
                     ' under "Incluir". Name, description, start, end and alignment follow as
                     ' SubItems 1 to 5.
-                    newProfile.SubItems.Add(oProfile.Name)
-                    newProfile.SubItems.Add(oProfile.Description)
+                    newItem.SubItems.Add(oProfile.Name)
+                    newItem.SubItems.Add(oProfile.Description)
                     ' Stations are stored as formatted text. valorEstacaV turns them back into
                     ' numbers when the report is built.
-                    newProfile.SubItems.Add(oAlignment.GetStationStringWithEquations(oProfile.StartingStation))
-                    newProfile.SubItems.Add(oAlignment.GetStationStringWithEquations(oProfile.EndingStation))
-                    newProfile.SubItems.Add(oProfile.Alignment.Name)
+                    newItem.SubItems.Add(oAlignment.GetStationStringWithEquations(oProfile.StartingStation))
+                    newItem.SubItems.Add(oAlignment.GetStationStringWithEquations(oProfile.EndingStation))
+                    newItem.SubItems.Add(oProfile.Alignment.Name)
 
-                    newProfile.Checked = True
-                    ListView.Items.Add(newProfile)
+                    newItem.Checked = True
+                    ListView.Items.Add(newItem)
                     ' Raises CheckBox1_CheckedChanged, which checks every row already in the list.
                     CheckBox1.Checked = True
 
@@ -166,17 +165,16 @@ Public Class frmAlinhamentoVertical
                 For Each oProfile As AeccProfile In oAlignment.Profiles
                     If oProfile.Type = AeccProfileType.aeccProfileFG Then
                         'instantiate a new alignment item
-                        Dim newProfile As New ListViewItem
-                        'assign tag
-                        sTag = oAlignment.StationIndexIncrement
-                        newProfile.SubItems.Add(oProfile.Name)
-                        newProfile.SubItems.Add(oProfile.Description)
-                        newProfile.SubItems.Add(oAlignment.GetStationStringWithEquations(oProfile.StartingStation))
-                        newProfile.SubItems.Add(oAlignment.GetStationStringWithEquations(oProfile.EndingStation))
-                        newProfile.SubItems.Add(oProfile.Alignment.Name)
+                        Dim newItem As New ListViewItem
+                        sStaIncrement = oAlignment.StationIndexIncrement
+                        newItem.SubItems.Add(oProfile.Name)
+                        newItem.SubItems.Add(oProfile.Description)
+                        newItem.SubItems.Add(oAlignment.GetStationStringWithEquations(oProfile.StartingStation))
+                        newItem.SubItems.Add(oAlignment.GetStationStringWithEquations(oProfile.EndingStation))
+                        newItem.SubItems.Add(oProfile.Alignment.Name)
 
-                        newProfile.Checked = True
-                        ListView.Items.Add(newProfile)
+                        newItem.Checked = True
+                        ListView.Items.Add(newItem)
                         CheckBox1.Checked = True
 
                         'put the profile in the array

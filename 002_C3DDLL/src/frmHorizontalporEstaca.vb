@@ -463,7 +463,7 @@ Public Class frmHorizontalporEstaca
 
             ' The row where the first alignment's data starts. Each append returns the next row as
             ' text.
-            Dim headerIndex As Int64 = 4
+            Dim nextRowIndex As Int64 = 4
             For selIndex = 0 To ListView.Items.Count - 1
 
                 Dim listItem As ListViewItem = ListView.Items(selIndex)
@@ -478,14 +478,14 @@ Public Class frmHorizontalporEstaca
                         ' EndStaEdit.
                         Dim x As Double = Util.valorEstaca(listItem.SubItems.Item(nStationStartIndex).Text, oAlignment)
                         Dim y As Double = Util.valorEstaca(listItem.SubItems.Item(nStationEndIndex).Text, oAlignment)
-                        Dim dTempIndex As String = ReportWriter.AppendReportHorizontalPorEstaca(oAlignment, x, y, g_reportFileName, headerIndex)
+                        Dim sAppendResult As String = ReportWriter.AppendReportHorizontalPorEstaca(oAlignment, x, y, g_reportFileName, nextRowIndex)
 
                         ' Non-numeric text is an error message from the writer. The loop stops and
                         ' the spreadsheet is not opened.
-                        If IsNumeric(dTempIndex) Then
-                            headerIndex = Convert.ToInt32(dTempIndex)
+                        If IsNumeric(sAppendResult) Then
+                            nextRowIndex = Convert.ToInt32(sAppendResult)
                         Else
-                            MsgBox(dTempIndex)
+                            MsgBox(sAppendResult)
                             Exit Sub
                         End If
 

@@ -125,7 +125,7 @@ Public Class frmVerticalporEstaca
         Dim oSite As AeccSite
         Dim oAlignment As AeccAlignment
         Dim oProfile As AeccProfile
-        Dim alignNameTemp As String
+        Dim sStaIncrement As String
 
         If DLLC3DDLLCommands.g_oAeccDb.Sites Is Nothing And DLLC3DDLLCommands.g_oAeccDb.Sites.Count = 0 And DLLC3DDLLCommands.g_oAeccDoc.AlignmentsSiteless.Count = 0 Then
             Exit Sub
@@ -145,7 +145,7 @@ Public Class frmVerticalporEstaca
             For Each oProfile In oAlignment.Profiles
                 ' Only existing-ground profiles are listed.
                 If oProfile.Type = AeccProfileType.aeccProfileSurfaceExisting Then
-                    alignNameTemp = CStr(oAlignment.StationIndexIncrement)
+                    sStaIncrement = CStr(oAlignment.StationIndexIncrement)
 
                     Dim oItem As ListViewItem
                     oItem = New ListViewItem
@@ -182,7 +182,7 @@ Public Class frmVerticalporEstaca
                     If oProfile.Type = AeccProfileType.aeccProfileSurfaceExisting Then
                         Dim oItem As ListViewItem
                         oItem = New ListViewItem
-                        alignNameTemp = CStr(oAlignment.StationIndexIncrement)
+                        sStaIncrement = CStr(oAlignment.StationIndexIncrement)
                         oItem.SubItems.Add(oProfile.Name)
                         oItem.SubItems.Add(oProfile.Description)
                         oItem.SubItems.Add(oAlignment.GetStationStringWithEquations(oProfile.StartingStation))
