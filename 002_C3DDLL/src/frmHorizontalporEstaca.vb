@@ -476,9 +476,9 @@ Public Class frmHorizontalporEstaca
                     If Not oAlignment Is Nothing Then
                         ' Stations come from columns 3 and 4, as edited through StartStaEdit and
                         ' EndStaEdit.
-                        Dim x As Double = Util.valorEstaca(listItem.SubItems.Item(nStationStartIndex).Text, oAlignment)
-                        Dim y As Double = Util.valorEstaca(listItem.SubItems.Item(nStationEndIndex).Text, oAlignment)
-                        Dim sAppendResult As String = ReportWriter.AppendReportHorizontalPorEstaca(oAlignment, x, y, g_reportFileName, nextRowIndex)
+                        Dim dStartStation As Double = Util.valorEstaca(listItem.SubItems.Item(nStationStartIndex).Text, oAlignment)
+                        Dim dEndStation As Double = Util.valorEstaca(listItem.SubItems.Item(nStationEndIndex).Text, oAlignment)
+                        Dim sAppendResult As String = ReportWriter.AppendReportHorizontalPorEstaca(oAlignment, dStartStation, dEndStation, g_reportFileName, nextRowIndex)
 
                         ' Non-numeric text is an error message from the writer. The loop stops and
                         ' the spreadsheet is not opened.

@@ -442,8 +442,8 @@ Public Class frmVerticalporEstaca
 
         Try
 
-            Dim d As Double
-            Dim d1 As Double
+            Dim dStartSta As Double
+            Dim dEndSta As Double
             Dim i As Integer
             Dim j As Integer
             Dim oProfile As AeccProfile
@@ -529,10 +529,10 @@ Public Class frmVerticalporEstaca
                         ' The range comes from the row's sub-item text, not from g_StartStation or
                         ' g_EndStation. Edits reach it through the TextChanged handlers of the
                         ' station boxes.
-                        d = valorEstacaV(oListItem.SubItems(nStationStartIndex).Text, oProfile)
-                        d1 = valorEstacaV(oListItem.SubItems(nStationEndIndex).Text, oProfile)
+                        dStartSta = valorEstacaV(oListItem.SubItems(nStationStartIndex).Text, oProfile)
+                        dEndSta = valorEstacaV(oListItem.SubItems(nStationEndIndex).Text, oProfile)
                         Dim strResult1 As String
-                        strResult1 = ReportWriter.AppendReportVerticalPorEstaca(oProfile, d, d1, g_reportFileName, countRecords)
+                        strResult1 = ReportWriter.AppendReportVerticalPorEstaca(oProfile, dStartSta, dEndSta, g_reportFileName, countRecords)
 
                         ' The writer returns the next record counter as numeric text. Any
                         ' non-numeric result is treated as an error message and stops the report,
