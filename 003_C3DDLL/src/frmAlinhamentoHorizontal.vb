@@ -358,7 +358,7 @@ Partial Public Class frmAlinhamentoHorizontal
 
             If ListView.Items.Count = 0 Then Exit Sub
 
-            ' verificações do sta_incremento @@@@
+            ' verificações do sta_incremento
             If (DataExtractorAlinhamentoHorizontal.g_staInc < 0.01) Then
                 MsgBox("The station increment value is invalid.")
                 Exit Sub

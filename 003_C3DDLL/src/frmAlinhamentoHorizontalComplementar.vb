@@ -412,7 +412,7 @@ Partial Public Class frmAlinhamentoHorizontalComplementar
             g_oAlignment = Nothing
             Me.Close()
             Me.Dispose()
-            'DT 13N135956 - Also need to release the form.
+            'Also need to release the form.
         Catch ae As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(ae.Message)
         End Try
@@ -434,7 +434,6 @@ Partial Public Class frmAlinhamentoHorizontalComplementar
                 End If
                 ' Check the Input Value
                 If DataExtractorAlinhamentoHorizontal.g_staInc < 0.01 Then
-                    'See dtNA - 13N136005.
                     MsgBox("The station increment value is invalid.")
                     Exit Sub
                 End If
