@@ -220,14 +220,10 @@ Partial Public Class frmAlinhamentoHorizontalComplementar
         'Return Value:
         '   Returns the station value in double format.
 
-        Dim retVal As Double
         ' Formatting and parsing back gives the station at the precision shown in the edit boxes.
         ' The range checks then compare like with like, and a station typed exactly as displayed
         ' is not rejected for hidden decimals.
-        retVal = Util.valorEstaca(Util.formataEstacaExibeAlinhHorizontal(oAlignment, rawVal), oAlignment)
-
-
-        GetRoundedStationVal = retVal
+        GetRoundedStationVal = Util.valorEstaca(Util.formataEstacaExibeAlinhHorizontal(oAlignment, rawVal), oAlignment)
     End Function
     ' End of GetRoundedStationVal
 

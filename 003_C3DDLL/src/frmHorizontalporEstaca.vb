@@ -181,9 +181,7 @@ Public Class frmHorizontalporEstaca
     ''' fraction.
     ''' </summary>
     Private Function GetRoundedStationVal(ByVal rawVal As Double, ByVal oAlignment As AeccAlignment) As Double
-        Dim roundedVal As Double
-        roundedVal = Util.valorEstaca(Util.formataEstacaExibeHorizontalPorEstaca(oAlignment, rawVal), oAlignment)
-        GetRoundedStationVal = roundedVal
+        GetRoundedStationVal = Util.valorEstaca(Util.formataEstacaExibeHorizontalPorEstaca(oAlignment, rawVal), oAlignment)
     End Function
 
     Private Sub HelpButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles HelpButton.Click

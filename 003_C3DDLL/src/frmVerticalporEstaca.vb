@@ -251,15 +251,13 @@ Public Class frmVerticalporEstaca
     Private Sub HelpButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles HelpButton.Click
         Dim pszFile As String
         Dim dwData As Long
-        Dim hWnd As Long
         Dim dwLcid As Long
 
 
         Try
             dwData = 0&
             pszFile = General.getReportsHelpFile()
-            hWnd = General.ReportsHtmlHelp(dwData, pszFile, General.HH_HELP_CONTEXT, General.IDH_AECC_REPORTS_CREATE_INCREMENTAL_STATIONING_REPORT_ALIGNMENTS)
-            General.ReportsHH_hWnd = hWnd
+            General.ReportsHH_hWnd = General.ReportsHtmlHelp(dwData, pszFile, General.HH_HELP_CONTEXT, General.IDH_AECC_REPORTS_CREATE_INCREMENTAL_STATIONING_REPORT_ALIGNMENTS)
 
 
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
