@@ -354,7 +354,7 @@ Public Class frmAlinhamentoHorizontal
             ' For example, 3 ticked rows give 30 each.
             increment = 90 / itemNum
 
-            Dim oProjectItem As ListViewItem
+            Dim oRowItem As ListViewItem
             Dim oAlignment As AeccAlignment
             Dim dStartStation, dEndStation As Double
             Dim strStatus As String
@@ -377,17 +377,17 @@ Public Class frmAlinhamentoHorizontal
             lNextRow = 4
 
             For i = 0 To ListView.Items.Count - 1
-                oProjectItem = ListView.Items(i)
-                If oProjectItem.Checked = True Then
+                oRowItem = ListView.Items(i)
+                If oRowItem.Checked = True Then
                     ' g_alignArr is filled in the same order the rows are added in FillGrid, so a
                     ' row's Index is also its slot in the array. Sorting, inserting or removing
                     ' rows without rebuilding the array would report the wrong alignment.
-                    oAlignment = g_alignArr(oProjectItem.Index)
+                    oAlignment = g_alignArr(oRowItem.Index)
                     If oAlignment Is Nothing = False Then
                         ' The stations are parsed again from the row text, so each ticked row uses
                         ' whatever was last shown in its cells.
-                        dStartStation = Util.valorEstaca(oProjectItem.SubItems(nStationStartIndex).Text, oAlignment)
-                        dEndStation = Util.valorEstaca(oProjectItem.SubItems(nStationEndIndex).Text, oAlignment)
+                        dStartStation = Util.valorEstaca(oRowItem.SubItems(nStationStartIndex).Text, oAlignment)
+                        dEndStation = Util.valorEstaca(oRowItem.SubItems(nStationEndIndex).Text, oAlignment)
 
                         ' Each append call returns the next lNextRow as numeric text for the
                         ' following alignment. Any non-numeric return is treated as a message and

@@ -626,12 +626,12 @@ Public Class frmVerticalporEstaca
     ''' </summary>
     Private Function valorEstacaV(ByVal valor As String, oProfile As AeccProfile) As String
 
-        Dim ValorNew As String
+        Dim Letra As String
         Dim Valor_C As String
         Dim Valor_M As String = ""
         Dim Tamanho As Integer
         Dim i As Integer
-        Dim Velho As Boolean
+        Dim Mais As Boolean
         Dim F As Integer
         Dim Estaca As Double
 
@@ -640,29 +640,29 @@ Public Class frmVerticalporEstaca
         ' CInt rounds the increment, so an increment of 20.4 is used as 20.
         incremento = CInt(oProfile.Alignment.StationIndexIncrement)
 
-        ValorNew = ""
+        Letra = ""
         Valor_C = ""
 
         Tamanho = Len(valor)
-        Velho = False
+        Mais = False
         For i = 1 To Tamanho
-            ValorNew = Mid(valor, i, 1)
-            If ValorNew = "+" Then
-                Velho = True
+            Letra = Mid(valor, i, 1)
+            If Letra = "+" Then
+                Mais = True
                 F = i + 1
                 ' Pushing i past Tamanho ends the loop at the first "+". F marks where the
                 ' remainder starts.
                 i = Tamanho + 1
             Else
-                If Velho = False Then
-                    If ValorNew <> "+" Then
-                        Valor_C = Valor_C & ValorNew
+                If Mais = False Then
+                    If Letra <> "+" Then
+                        Valor_C = Valor_C & Letra
                     End If
                 End If
             End If
         Next
 
-        If Velho = True Then
+        If Mais = True Then
             Valor_M = Mid(valor, F, Tamanho - F + 1)
         End If
 
