@@ -152,24 +152,24 @@ Public Class frmHorizontalporEstaca
             staInc = oAlign.StationIndexIncrement
             ' The item's own text stays empty so the checkbox column shows no text. SubItems.Add
             ' then fills indexes 1 to 5.
-            Dim item1 As New ListViewItem
-            item1.SubItems.Add(oAlign.Name)
-            item1.SubItems.Add(oAlign.Description)
+            Dim rowItem As New ListViewItem
+            rowItem.SubItems.Add(oAlign.Name)
+            rowItem.SubItems.Add(oAlign.Description)
             ' Siteless rows format stations with Util.formataEstacaExibeHorizontalPorEstaca. Site
             ' rows use GetStationStringWithEquations. Both texts are later parsed by
             ' Util.valorEstaca.
-            item1.SubItems.Add(Util.formataEstacaExibeHorizontalPorEstaca(oAlign, oAlign.StartingStation))
-            item1.SubItems.Add(Util.formataEstacaExibeHorizontalPorEstaca(oAlign, oAlign.EndingStation))
-            item1.SubItems.Add(oAlign.StationIndexIncrement)
+            rowItem.SubItems.Add(Util.formataEstacaExibeHorizontalPorEstaca(oAlign, oAlign.StartingStation))
+            rowItem.SubItems.Add(Util.formataEstacaExibeHorizontalPorEstaca(oAlign, oAlign.EndingStation))
+            rowItem.SubItems.Add(oAlign.StationIndexIncrement)
 
-            item1.Checked = True
+            rowItem.Checked = True
             ' The first change fires CheckBox1_CheckedChanged, which checks every row added so
             ' far.
             CheckBox1.Checked = True
 
             g_alignArr(nCount) = oAlign
             nCount = nCount + 1
-            ListView.Items.Add(item1)
+            ListView.Items.Add(rowItem)
 
 
         Next

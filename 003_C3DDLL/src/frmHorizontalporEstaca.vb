@@ -113,41 +113,41 @@ Public Class frmHorizontalporEstaca
 
             For Each oAlignment As AeccAlignment In DLLC3DDLLCommands.g_oAeccDoc.AlignmentsSiteless
                 Dim strIncrement As String = oAlignment.StationIndexIncrement
-                Dim item1 As ListViewItem = New ListViewItem()
-                item1.SubItems.Add(oAlignment.Name)
-                item1.SubItems.Add(oAlignment.Description)
+                Dim rowItem As ListViewItem = New ListViewItem()
+                rowItem.SubItems.Add(oAlignment.Name)
+                rowItem.SubItems.Add(oAlignment.Description)
                 ' The text shown here is what ExecuteButton parses back with Util.valorEstaca, so
                 ' the display format fixes the reported range. Site alignments below use
                 ' GetStationStringWithEquations instead.
-                item1.SubItems.Add(Util.formataEstacaExibeHorizontalPorEstaca(oAlignment, oAlignment.StartingStation))
-                item1.SubItems.Add(Util.formataEstacaExibeHorizontalPorEstaca(oAlignment, oAlignment.EndingStation))
-                item1.SubItems.Add(oAlignment.StationIndexIncrement)
-                item1.Checked = True
+                rowItem.SubItems.Add(Util.formataEstacaExibeHorizontalPorEstaca(oAlignment, oAlignment.StartingStation))
+                rowItem.SubItems.Add(Util.formataEstacaExibeHorizontalPorEstaca(oAlignment, oAlignment.EndingStation))
+                rowItem.SubItems.Add(oAlignment.StationIndexIncrement)
+                rowItem.Checked = True
                 ' Setting this fires CheckBox1_CheckedChanged, which re-checks every row added so
                 ' far.
                 Me.CheckBox1.Checked = True
                 g_alignArr(index) = oAlignment
                 index = index + 1
-                ListView.Items.Add(item1)
+                ListView.Items.Add(rowItem)
             Next
 
             For Each oSite As AeccSite In DLLC3DDLLCommands.g_oAeccDb.Sites
                 nCount = nCount + oSite.Alignments.Count
                 ReDim Preserve g_alignArr(nCount)
                 For Each oAlignment As AeccAlignment In oSite.Alignments
-                    Dim item1 As ListViewItem = New ListViewItem()
+                    Dim rowItem As ListViewItem = New ListViewItem()
                     Dim strIncrement As String = oAlignment.StationIndexIncrement
-                    item1.SubItems.Add(oAlignment.Name)
-                    item1.SubItems.Add(oAlignment.Description)
-                    item1.SubItems.Add(oAlignment.GetStationStringWithEquations(oAlignment.StartingStation))
-                    item1.SubItems.Add(oAlignment.GetStationStringWithEquations(oAlignment.EndingStation))
+                    rowItem.SubItems.Add(oAlignment.Name)
+                    rowItem.SubItems.Add(oAlignment.Description)
+                    rowItem.SubItems.Add(oAlignment.GetStationStringWithEquations(oAlignment.StartingStation))
+                    rowItem.SubItems.Add(oAlignment.GetStationStringWithEquations(oAlignment.EndingStation))
 
-                    item1.SubItems.Add(oAlignment.StationIndexIncrement)
-                    item1.Checked = True
+                    rowItem.SubItems.Add(oAlignment.StationIndexIncrement)
+                    rowItem.Checked = True
                     Me.CheckBox1.Checked = True
                     g_alignArr(index) = oAlignment
                     index = index + 1
-                    ListView.Items.Add(item1)
+                    ListView.Items.Add(rowItem)
                 Next
             Next
         End If

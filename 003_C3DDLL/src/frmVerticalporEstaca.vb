@@ -529,16 +529,16 @@ Public Class frmVerticalporEstaca
                         ' station boxes.
                         dStartSta = valorEstacaV(oListItem.SubItems(nStationStartIndex).Text, oProfile)
                         dEndSta = valorEstacaV(oListItem.SubItems(nStationEndIndex).Text, oProfile)
-                        Dim strResult1 As String
-                        strResult1 = ReportWriter.AppendReportVerticalPorEstaca(oProfile, dStartSta, dEndSta, g_reportFileName, countRecords)
+                        Dim strAppendResult As String
+                        strAppendResult = ReportWriter.AppendReportVerticalPorEstaca(oProfile, dStartSta, dEndSta, g_reportFileName, countRecords)
 
                         ' The writer returns the next record counter as numeric text. Any
                         ' non-numeric result is treated as an error message and stops the report,
                         ' leaving a partly written file.
-                        If IsNumeric(strResult1) Then
-                            countRecords = Convert.ToInt32(strResult1)
+                        If IsNumeric(strAppendResult) Then
+                            countRecords = Convert.ToInt32(strAppendResult)
                         Else
-                            MsgBox(strResult1)
+                            MsgBox(strAppendResult)
                             Exit Sub
                         End If
 
