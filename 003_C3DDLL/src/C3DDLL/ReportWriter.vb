@@ -1911,28 +1911,28 @@ Public Module ReportWriter
     ''' table is shifted so its EIXO column lines up with the EIXO of every other table.
     ''' </summary>
     Private Sub preencheExcel(ByRef xlWorkSheet As Excel.Worksheet)
-        ' sidepos is not reset per row. The Dist and Cota rows hold no EIXO and reuse the shift
+        ' desloc is not reset per row. The Dist and Cota rows hold no EIXO and reuse the shift
         ' found on the Pto. row above them. matrizExcelLastCol2 is raised by one first because it
         ' held a matrizNSCompacta index, while matrizExcel columns sit one to the right.
-        Dim lin As Long = 0, i As Integer = 0, sidepos As Integer = 0, col As Integer = 0
+        Dim lin As Long = 0, i As Integer = 0, desloc As Integer = 0, col As Integer = 0
         'situacao 1 : preencher eixo=MAIOR i E CALCULAR DESLOCAMENTO = OFFSET ESQ MAIOR EIXO - MAIOR I 
         matrizExcelLastCol2 = matrizExcelLastCol2 + 1
         'situacao 2: desloca eixo = 2
         For lin = 4 To matrizExcelLastLin
             ' Rows below 4 are never written by this pass, so tables must start at row 4 or later.
             For col = 1 To matrizExcelLastCol2
-                ' Example: matrizExcelLastCol1 = 6 and EIXO in column 4 give sidepos 3, so the
-                ' axis goes to sheet column 7. A table whose EIXO is in column 6 gets sidepos 1
+                ' Example: matrizExcelLastCol1 = 6 and EIXO in column 4 give desloc 3, so the
+                ' axis goes to sheet column 7. A table whose EIXO is in column 6 gets desloc 1
                 ' and also lands in column 7.
-                If matrizExcel(lin, col, 0) = "EIXO" Then sidepos = matrizExcelLastCol1 - col + 1 : Exit For
+                If matrizExcel(lin, col, 0) = "EIXO" Then desloc = matrizExcelLastCol1 - col + 1 : Exit For
             Next col
             ' The left side is written from the axis outward, then the right side. preencheCells
             ' leaves column 1 unshifted, so the row labels stay in column 1.
             For i = matrizExcelLastCol1 To 1 Step -1
-                preencheCells(xlWorkSheet, lin, i, sidepos)
+                preencheCells(xlWorkSheet, lin, i, desloc)
             Next i
             For i = matrizExcelLastCol1 + 1 To matrizExcelLastCol2
-                preencheCells(xlWorkSheet, lin, i, sidepos)
+                preencheCells(xlWorkSheet, lin, i, desloc)
             Next i
         Next lin
 
