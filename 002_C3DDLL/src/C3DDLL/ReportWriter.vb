@@ -104,9 +104,7 @@ Partial Public Module ReportWriter
 
       Try
          If File.Exists(arq) Then
-            Dim F As FileStream
-            F = File.Open(arq, FileMode.Open, FileAccess.Read, FileShare.None)
-            F.Close()
+            File.Open(arq, FileMode.Open, FileAccess.Read, FileShare.None).Close()
          End If
          CheckFile = False
       Catch
@@ -163,8 +161,7 @@ Partial Public Module ReportWriter
          End With
 
          ' INSER LOGOTIPO
-         Dim assy As Reflection.Assembly = Reflection.Assembly.GetExecutingAssembly
-         Dim folder As String = assy.Location
+         Dim folder As String = Reflection.Assembly.GetExecutingAssembly.Location
          folder = folder.Substring(0, folder.LastIndexOf(IO.Path.DirectorySeparatorChar))
          Dim sImagem As String = folder & "/logotipo.jpg"
          ' Without logotipo.jpg next to the assembly, the report is written with no logo.
