@@ -12,9 +12,9 @@ Imports NPOI.SS.Util
 Namespace Microsoft.Office.Interop.Excel
 
     Public Enum XlHAlign
-        xlHAlignLeft = 2
-        xlHAlignCenter = 3
-        xlHAlignRight = 4
+        xlHAlignLeft = -4131
+        xlHAlignCenter = -4108
+        xlHAlignRight = -4152
     End Enum
 
     Public Enum XlLineStyle
@@ -22,11 +22,11 @@ Namespace Microsoft.Office.Interop.Excel
     End Enum
 
     Public Enum XlBorderWeight
-        xlMedium = 2
+        xlMedium = -4138
     End Enum
 
     Public Enum XlColorIndex
-        xlColorIndexAutomatic = 0
+        xlColorIndexAutomatic = -4105
     End Enum
 
     ''' <summary>An Excel instance: its open workbooks; the last one opened or added is active.</summary>

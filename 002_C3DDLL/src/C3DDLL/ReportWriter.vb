@@ -58,7 +58,7 @@ Partial Public Module ReportWriter
 
       ' DADOS
       estilos(2).fonte = "Arial"
-      estilos(2).fonteAlinhamento = Excel.XlHAlign.xlHAlignCenter
+      estilos(2).fonteAlinhamento = 3
       estilos(2).fonteBold = False
       estilos(2).fonteColor = RGB(0, 0, 0)
       estilos(2).fonteSize = 1

@@ -64,7 +64,7 @@ Public Module ReportWriter
         estilos(1).fonteColor = RGB(0, 0, 0)
         estilos(1).fonteSize = 1
         estilos(2).fonte = "Arial"
-        estilos(2).fonteAlinhamento = Excel.XlHAlign.xlHAlignCenter
+        estilos(2).fonteAlinhamento = 3
         estilos(2).fonteBold = False
         estilos(2).fonteColor = RGB(0, 0, 0)
         estilos(2).fonteSize = 1
@@ -162,7 +162,7 @@ Public Module ReportWriter
 
             With xlWorkSheet.Cells(2, 1)
                 .FormulaR1C1 = Titulo
-                .HorizontalAlignment = Excel.XlHAlign.xlHAlignLeft
+                .HorizontalAlignment = 2
                 .Font.Name = "Arial Unicode"
                 .Font.Size = 20
                 .Font.Color = RGB(0, 0, 0)
@@ -236,7 +236,7 @@ Public Module ReportWriter
             PreencheEstilos()
 
             xlWorkSheet.Cells(lastrow, 1).FormulaR1C1 = oProfile.Name
-            xlWorkSheet.Cells(lastrow, 1).HorizontalAlignment = Excel.XlHAlign.xlHAlignLeft
+            xlWorkSheet.Cells(lastrow, 1).HorizontalAlignment = 2
             lastrow = lastrow + 2
             xlWorkSheet.Cells(lastrow, 1).FormulaR1C1 = "Estaca"
             xlWorkSheet.Cells(lastrow, 2).FormulaR1C1 = "Cota"
@@ -247,7 +247,7 @@ Public Module ReportWriter
                 .Font.Size = 10
                 .Font.Name = "Arial Unicode MS"
                 .Font.Bold = True
-                .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                .HorizontalAlignment = 3
             End With
 
             DataExtractorVerticalPorEstaca.ExtractData(oProfile, stationStart, stationEnd)
@@ -261,7 +261,7 @@ Public Module ReportWriter
                         .Font.Size = 10
                         .Font.Name = "Arial Unicode MS"
                         .NumberFormat = "#.##0,0000"
-                        If col = 0 Then .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        If col = 0 Then .HorizontalAlignment = 3
                     End With
                 Next
             Next
@@ -270,7 +270,7 @@ Public Module ReportWriter
             With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow - 1, 1), xlWorkSheet.Cells(lastrow + DataExtractorVerticalPorEstaca.linhaDadosFinais - 1, 2))
                 .Borders.Color = RGB(0, 0, 0)
                 .BorderAround(Excel.XlLineStyle.xlContinuous, Excel.XlBorderWeight.xlMedium, Excel.XlColorIndex.xlColorIndexAutomatic, Excel.XlColorIndex.xlColorIndexAutomatic)
-                .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                .HorizontalAlignment = 3
                 .Cells.ColumnWidth = 12
                 xlApp.ActiveWindow.DisplayGridlines = False
             End With
@@ -342,7 +342,7 @@ Public Module ReportWriter
                         .Interior.Color = RGB(211, 211, 211)
                         .Merge()
                         .FormulaR1C1 = Titulo
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                 Next
@@ -350,49 +350,49 @@ Public Module ReportWriter
                     .Interior.Color = RGB(211, 211, 211)
                     .Merge()
                     .FormulaR1C1 = " Comprimento "
-                    .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                    .HorizontalAlignment = 3
                     .Borders.Color = RGB(0, 0, 0)
                 End With
                 With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow + 1, 6), xlWorkSheet.Cells(lastrow + 1, 6))
                     .Interior.Color = RGB(211, 211, 211)
                     .Merge()
                     .FormulaR1C1 = " L1 "
-                    .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                    .HorizontalAlignment = 3
                     .Borders.Color = RGB(0, 0, 0)
                 End With
                 With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow + 1, 7), xlWorkSheet.Cells(lastrow + 1, 7))
                     .Interior.Color = RGB(211, 211, 211)
                     .Merge()
                     .FormulaR1C1 = " L2 "
-                    .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                    .HorizontalAlignment = 3
                     .Borders.Color = RGB(0, 0, 0)
                 End With
                 With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 8), xlWorkSheet.Cells(lastrow + 1, 8))
                     .Interior.Color = RGB(211, 211, 211)
                     .Merge()
                     .FormulaR1C1 = "Fmáx(m)"
-                    .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                    .HorizontalAlignment = 3
                     .Borders.Color = RGB(0, 0, 0)
                 End With
                 With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 9), xlWorkSheet.Cells(lastrow, 10))
                     .Interior.Color = RGB(211, 211, 211)
                     .Merge()
                     .FormulaR1C1 = " Constante K "
-                    .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                    .HorizontalAlignment = 3
                     .Borders.Color = RGB(0, 0, 0)
                 End With
                 With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow + 1, 9), xlWorkSheet.Cells(lastrow + 1, 9))
                     .Interior.Color = RGB(211, 211, 211)
                     .Merge()
                     .FormulaR1C1 = " K1 "
-                    .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                    .HorizontalAlignment = 3
                     .Borders.Color = RGB(0, 0, 0)
                 End With
                 With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow + 1, 10), xlWorkSheet.Cells(lastrow + 1, 10))
                     .Interior.Color = RGB(211, 211, 211)
                     .Merge()
                     .FormulaR1C1 = " K2 "
-                    .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                    .HorizontalAlignment = 3
                     .Borders.Color = RGB(0, 0, 0)
                 End With
             End If
@@ -433,7 +433,7 @@ Public Module ReportWriter
                         .FormulaR1C1 = DataExtractorAlinhamentoVertical.matrizDadosFinais(linha, col)
                         .Font.Size = 10
                         .Font.Name = "Arial Unicode MS"
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         ' Columns 0, 5 and 6 are whole numbers, and 3, 4, 7, 8 and 9 get four
                         ' decimals; columns 1 and 2 keep Excel's default format.
                         Select Case col
@@ -451,7 +451,7 @@ Public Module ReportWriter
                 ' The box starts two rows above the data to enclose both header rows.
                 .Borders.Color = RGB(0, 0, 0)
                 .BorderAround(Excel.XlLineStyle.xlContinuous, Excel.XlBorderWeight.xlMedium, Excel.XlColorIndex.xlColorIndexAutomatic, Excel.XlColorIndex.xlColorIndexAutomatic)
-                .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                .HorizontalAlignment = 3
                 .Cells.ColumnWidth = 14
 
                 xlApp.ActiveWindow.DisplayGridlines = False
@@ -507,7 +507,7 @@ Public Module ReportWriter
                 .Font.Size = 10
                 .Font.Name = "Arial Unicode MS"
                 .Font.Bold = True
-                .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                .HorizontalAlignment = 3
             End With
             '####################################  EXTRAI DADOS ######################################################
 
@@ -522,7 +522,7 @@ Public Module ReportWriter
                         .Font.Size = 10
                         .Font.Name = "Arial Unicode MS"
                         .NumberFormat = "#.##0,0000"
-                        If col = 0 Then .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        If col = 0 Then .HorizontalAlignment = 3
                     End With
                 Next
             Next
@@ -531,7 +531,7 @@ Public Module ReportWriter
             With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow - 1, 1), xlWorkSheet.Cells(lastrow + DataExtractorHorizontalPorEstaca.linhaDadosFinais - 1, 3))
                 .Borders.Color = RGB(0, 0, 0)
                 .BorderAround(Excel.XlLineStyle.xlContinuous, Excel.XlBorderWeight.xlMedium, Excel.XlColorIndex.xlColorIndexAutomatic, Excel.XlColorIndex.xlColorIndexAutomatic)
-                .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                .HorizontalAlignment = 3
                 .Cells.ColumnWidth = 15
 
                 xlApp.ActiveWindow.DisplayGridlines = False
@@ -583,7 +583,7 @@ Public Module ReportWriter
                 .Interior.Color = RGB(211, 211, 211)
                 .Merge()
                 .FormulaR1C1 = " CURVA Nº "
-                .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                .HorizontalAlignment = 3
                 .Borders.Color = RGB(0, 0, 0)
             End With
 
@@ -591,28 +591,28 @@ Public Module ReportWriter
                 .Interior.Color = RGB(211, 211, 211)
                 .Merge()
                 .FormulaR1C1 = " COORDENADAS PI "
-                .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                .HorizontalAlignment = 3
                 .Borders.Color = RGB(0, 0, 0)
             End With
             With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 4), xlWorkSheet.Cells(lastrow + 1, 4))
                 .Interior.Color = RGB(211, 211, 211)
                 .Merge()
                 .FormulaR1C1 = " AZIMUTE "
-                .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                .HorizontalAlignment = 3
                 .Borders.Color = RGB(0, 0, 0)
             End With
             With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 5), xlWorkSheet.Cells(lastrow, 9))
                 .Interior.Color = RGB(211, 211, 211)
                 .Merge()
                 .FormulaR1C1 = " COORDENADAS "
-                .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                .HorizontalAlignment = 3
                 .Borders.Color = RGB(0, 0, 0)
             End With
             With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 10), xlWorkSheet.Cells(lastrow, 13))
                 .Interior.Color = RGB(211, 211, 211)
                 .Merge()
                 .FormulaR1C1 = " ESTACA "
-                .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                .HorizontalAlignment = 3
                 .Borders.Color = RGB(0, 0, 0)
             End With
 
@@ -641,7 +641,7 @@ Public Module ReportWriter
                 With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow + 1, cc), xlWorkSheet.Cells(lastrow + 1, cc))
                     .Interior.Color = RGB(211, 211, 211)
                     .FormulaR1C1 = Titulo
-                    .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                    .HorizontalAlignment = 3
                     .Borders.Color = RGB(0, 0, 0)
                 End With
             Next
@@ -679,7 +679,7 @@ Public Module ReportWriter
                         .FormulaR1C1 = DataExtractorAlinhamentoHorizontal.dadosfinais(linha, col)
                         .Font.Size = 10
                         .Font.Name = "Arial Unicode MS"
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         ' Columns 3 and 5..9 get four decimals; 1, 2, 4 and 10..13 keep Excel's
                         ' default format.
                         Select Case col + 1
@@ -695,7 +695,7 @@ Public Module ReportWriter
             With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow - 2, 1), xlWorkSheet.Cells(lastrow + DataExtractorAlinhamentoHorizontal.linhaFinal - 1, 13))
                 .Borders.Color = RGB(0, 0, 0)
                 .BorderAround(Excel.XlLineStyle.xlContinuous, Excel.XlBorderWeight.xlMedium, Excel.XlColorIndex.xlColorIndexAutomatic, Excel.XlColorIndex.xlColorIndexAutomatic)
-                .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                .HorizontalAlignment = 3
                 .Cells.ColumnWidth = 14
 
             End With
@@ -751,7 +751,7 @@ Public Module ReportWriter
                     .Interior.Color = RGB(211, 211, 211)
                     .Merge()
                     .FormulaR1C1 = dado.tipoElemento.ToString
-                    .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                    .HorizontalAlignment = 3
                     .Borders.Color = RGB(0, 0, 0)
                 End With
                 lastrow = lastrow + 1
@@ -759,14 +759,14 @@ Public Module ReportWriter
                     .Interior.Color = RGB(211, 211, 211)
                     .Merge()
                     .FormulaR1C1 = "Elementos"
-                    .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                    .HorizontalAlignment = 3
                     .Borders.Color = RGB(0, 0, 0)
                 End With
                 With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 4), xlWorkSheet.Cells(lastrow, 6))
                     .Interior.Color = RGB(211, 211, 211)
                     .Merge()
                     .FormulaR1C1 = "Coordenadas dos Pontos Notáveis"
-                    .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                    .HorizontalAlignment = 3
                     .Borders.Color = RGB(0, 0, 0)
                 End With
                 lastrow = lastrow + 1
@@ -774,42 +774,42 @@ Public Module ReportWriter
                     .Interior.Color = RGB(211, 211, 211)
                     .Merge()
                     .FormulaR1C1 = "Parâm"
-                    .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                    .HorizontalAlignment = 3
                     .Borders.Color = RGB(0, 0, 0)
                 End With
                 With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 2), xlWorkSheet.Cells(lastrow, 2))
                     .Interior.Color = RGB(211, 211, 211)
                     .Merge()
                     .FormulaR1C1 = "Valor"
-                    .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                    .HorizontalAlignment = 3
                     .Borders.Color = RGB(0, 0, 0)
                 End With
                 With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 3), xlWorkSheet.Cells(lastrow, 3))
                     .Interior.Color = RGB(211, 211, 211)
                     .Merge()
                     .FormulaR1C1 = "Descr."
-                    .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                    .HorizontalAlignment = 3
                     .Borders.Color = RGB(0, 0, 0)
                 End With
                 With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 4), xlWorkSheet.Cells(lastrow, 4))
                     .Interior.Color = RGB(211, 211, 211)
                     .Merge()
                     .FormulaR1C1 = "Km"
-                    .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                    .HorizontalAlignment = 3
                     .Borders.Color = RGB(0, 0, 0)
                 End With
                 With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 5), xlWorkSheet.Cells(lastrow, 5))
                     .Interior.Color = RGB(211, 211, 211)
                     .Merge()
                     .FormulaR1C1 = "Norte"
-                    .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                    .HorizontalAlignment = 3
                     .Borders.Color = RGB(0, 0, 0)
                 End With
                 With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 6), xlWorkSheet.Cells(lastrow, 6))
                     .Interior.Color = RGB(211, 211, 211)
                     .Merge()
                     .FormulaR1C1 = "Este"
-                    .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                    .HorizontalAlignment = 3
                     .Borders.Color = RGB(0, 0, 0)
                 End With
                 lastrow = lastrow + 1
@@ -819,593 +819,593 @@ Public Module ReportWriter
                 If dado.tipoElemento.Equals("TANGENTE") Then
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 1), xlWorkSheet.Cells(lastrow, 1))
                         .FormulaR1C1 = "D:"
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 2), xlWorkSheet.Cells(lastrow, 2))
                         .FormulaR1C1 = dado.d.ToString
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 3), xlWorkSheet.Cells(lastrow, 3))
                         .FormulaR1C1 = "Início:"
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 4), xlWorkSheet.Cells(lastrow, 4))
                         .FormulaR1C1 = Util.formataEstacaExibeAlinhHorizontal(oAlignment, dado.estacaInicial)
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 5), xlWorkSheet.Cells(lastrow, 5))
                         .FormulaR1C1 = dado.norteInicial.ToString
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 6), xlWorkSheet.Cells(lastrow, 6))
                         .FormulaR1C1 = dado.esteInicial.ToString
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     lastrow = lastrow + 1
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 1), xlWorkSheet.Cells(lastrow, 1))
                         .FormulaR1C1 = "AZ:"
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 2), xlWorkSheet.Cells(lastrow, 2))
                         .FormulaR1C1 = dado.azimuteT.ToString
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 3), xlWorkSheet.Cells(lastrow, 3))
                         .FormulaR1C1 = "Fim:"
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 4), xlWorkSheet.Cells(lastrow, 4))
                         .FormulaR1C1 = Util.formataEstacaExibeAlinhHorizontal(oAlignment, dado.estacaFinal)
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 5), xlWorkSheet.Cells(lastrow, 5))
                         .FormulaR1C1 = dado.norteFinal.ToString
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 6), xlWorkSheet.Cells(lastrow, 6))
                         .FormulaR1C1 = dado.esteFinal.ToString
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     lastrow = lastrow + 1
                 ElseIf dado.tipoElemento.Contains("ESPIRAL") Then
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 1), xlWorkSheet.Cells(lastrow, 1))
                         .FormulaR1C1 = "Tipo:"
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 2), xlWorkSheet.Cells(lastrow, 2))
                         .FormulaR1C1 = dado.tipo.ToString
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 3), xlWorkSheet.Cells(lastrow, 3))
                         .FormulaR1C1 = "TS:"
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 4), xlWorkSheet.Cells(lastrow, 4))
                         .FormulaR1C1 = Util.formataEstacaExibeAlinhHorizontal(oAlignment, dado.estacaInicial)
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 5), xlWorkSheet.Cells(lastrow, 5))
                         .FormulaR1C1 = dado.norteInicial.ToString
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 6), xlWorkSheet.Cells(lastrow, 6))
                         .FormulaR1C1 = dado.esteInicial.ToString
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     lastrow = lastrow + 1
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 1), xlWorkSheet.Cells(lastrow, 1))
                         .FormulaR1C1 = "Lc:"
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 2), xlWorkSheet.Cells(lastrow, 2))
                         .FormulaR1C1 = dado.lc.ToString
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 3), xlWorkSheet.Cells(lastrow, 3))
                         .FormulaR1C1 = "SPI:"
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 4), xlWorkSheet.Cells(lastrow, 4))
                         .FormulaR1C1 = ""
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 5), xlWorkSheet.Cells(lastrow, 5))
                         .FormulaR1C1 = dado.centroEspiralNorte.ToString
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 6), xlWorkSheet.Cells(lastrow, 6))
                         .FormulaR1C1 = dado.centroEspiralEste.ToString
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     lastrow = lastrow + 1
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 1), xlWorkSheet.Cells(lastrow, 1))
                         .FormulaR1C1 = "Lx:"
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 2), xlWorkSheet.Cells(lastrow, 2))
                         .FormulaR1C1 = dado.lx.ToString
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 3), xlWorkSheet.Cells(lastrow, 3))
                         .FormulaR1C1 = "SC:"
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 4), xlWorkSheet.Cells(lastrow, 4))
                         .FormulaR1C1 = Util.formataEstacaExibeAlinhHorizontal(oAlignment, dado.estacaFinal)
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 5), xlWorkSheet.Cells(lastrow, 5))
                         .FormulaR1C1 = dado.norteFinal.ToString
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 6), xlWorkSheet.Cells(lastrow, 6))
                         .FormulaR1C1 = dado.esteFinal.ToString
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     lastrow = lastrow + 1
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 1), xlWorkSheet.Cells(lastrow, 1))
                         .FormulaR1C1 = "Yc:"
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 2), xlWorkSheet.Cells(lastrow, 2))
                         .FormulaR1C1 = dado.yc.ToString
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 3), xlWorkSheet.Cells(lastrow, 3))
                         .FormulaR1C1 = ""
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 4), xlWorkSheet.Cells(lastrow, 4))
                         .FormulaR1C1 = ""
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 5), xlWorkSheet.Cells(lastrow, 5))
                         .FormulaR1C1 = ""
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 6), xlWorkSheet.Cells(lastrow, 6))
                         .FormulaR1C1 = ""
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     lastrow = lastrow + 1
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 1), xlWorkSheet.Cells(lastrow, 1))
                         .FormulaR1C1 = "P:"
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 2), xlWorkSheet.Cells(lastrow, 2))
                         .FormulaR1C1 = dado.p.ToString
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 3), xlWorkSheet.Cells(lastrow, 3))
                         .FormulaR1C1 = ""
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 4), xlWorkSheet.Cells(lastrow, 4))
                         .FormulaR1C1 = ""
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 5), xlWorkSheet.Cells(lastrow, 5))
                         .FormulaR1C1 = ""
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 6), xlWorkSheet.Cells(lastrow, 6))
                         .FormulaR1C1 = ""
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     lastrow = lastrow + 1
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 1), xlWorkSheet.Cells(lastrow, 1))
                         .FormulaR1C1 = "A:"
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 2), xlWorkSheet.Cells(lastrow, 2))
                         .FormulaR1C1 = dado.a.ToString
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 3), xlWorkSheet.Cells(lastrow, 3))
                         .FormulaR1C1 = ""
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 4), xlWorkSheet.Cells(lastrow, 4))
                         .FormulaR1C1 = ""
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 5), xlWorkSheet.Cells(lastrow, 5))
                         .FormulaR1C1 = ""
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 6), xlWorkSheet.Cells(lastrow, 6))
                         .FormulaR1C1 = ""
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     lastrow = lastrow + 1
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 1), xlWorkSheet.Cells(lastrow, 1))
                         .FormulaR1C1 = "Azi:"
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 2), xlWorkSheet.Cells(lastrow, 2))
                         .FormulaR1C1 = dado.azimuteInicial.ToString
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 3), xlWorkSheet.Cells(lastrow, 3))
                         .FormulaR1C1 = ""
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 4), xlWorkSheet.Cells(lastrow, 4))
                         .FormulaR1C1 = ""
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 5), xlWorkSheet.Cells(lastrow, 5))
                         .FormulaR1C1 = ""
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 6), xlWorkSheet.Cells(lastrow, 6))
                         .FormulaR1C1 = ""
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     lastrow = lastrow + 1
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 1), xlWorkSheet.Cells(lastrow, 1))
                         .FormulaR1C1 = "Azf:"
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 2), xlWorkSheet.Cells(lastrow, 2))
                         .FormulaR1C1 = dado.azimuteFinal.ToString
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 3), xlWorkSheet.Cells(lastrow, 3))
                         .FormulaR1C1 = ""
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 4), xlWorkSheet.Cells(lastrow, 4))
                         .FormulaR1C1 = ""
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 5), xlWorkSheet.Cells(lastrow, 5))
                         .FormulaR1C1 = ""
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 6), xlWorkSheet.Cells(lastrow, 6))
                         .FormulaR1C1 = ""
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     lastrow = lastrow + 1
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 1), xlWorkSheet.Cells(lastrow, 1))
                         .FormulaR1C1 = "Sc:"
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 2), xlWorkSheet.Cells(lastrow, 2))
                         .FormulaR1C1 = dado.sc.ToString
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 3), xlWorkSheet.Cells(lastrow, 3))
                         .FormulaR1C1 = ""
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 4), xlWorkSheet.Cells(lastrow, 4))
                         .FormulaR1C1 = ""
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 5), xlWorkSheet.Cells(lastrow, 5))
                         .FormulaR1C1 = ""
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 6), xlWorkSheet.Cells(lastrow, 6))
                         .FormulaR1C1 = ""
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
 
                     lastrow = lastrow + 1
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 1), xlWorkSheet.Cells(lastrow, 1))
                         .FormulaR1C1 = "Lr:"
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 2), xlWorkSheet.Cells(lastrow, 2))
                         .FormulaR1C1 = dado.lr.ToString
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 3), xlWorkSheet.Cells(lastrow, 3))
                         .FormulaR1C1 = ""
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 4), xlWorkSheet.Cells(lastrow, 4))
                         .FormulaR1C1 = ""
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 5), xlWorkSheet.Cells(lastrow, 5))
                         .FormulaR1C1 = ""
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 6), xlWorkSheet.Cells(lastrow, 6))
                         .FormulaR1C1 = ""
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     lastrow = lastrow + 1
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 1), xlWorkSheet.Cells(lastrow, 1))
                         .FormulaR1C1 = "S:"
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 2), xlWorkSheet.Cells(lastrow, 2))
                         .FormulaR1C1 = dado.s.ToString
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 3), xlWorkSheet.Cells(lastrow, 3))
                         .FormulaR1C1 = ""
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 4), xlWorkSheet.Cells(lastrow, 4))
                         .FormulaR1C1 = ""
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 5), xlWorkSheet.Cells(lastrow, 5))
                         .FormulaR1C1 = ""
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 6), xlWorkSheet.Cells(lastrow, 6))
                         .FormulaR1C1 = ""
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     lastrow = lastrow + 1
                 ElseIf dado.tipoElemento.Contains("CIRCULAR") Then
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 1), xlWorkSheet.Cells(lastrow, 1))
                         .FormulaR1C1 = "R:"
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 2), xlWorkSheet.Cells(lastrow, 2))
                         .FormulaR1C1 = dado.r.ToString
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 3), xlWorkSheet.Cells(lastrow, 3))
                         .FormulaR1C1 = "SC:"
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 4), xlWorkSheet.Cells(lastrow, 4))
                         .FormulaR1C1 = Util.formataEstacaExibeAlinhHorizontal(oAlignment, dado.estacaInicial)
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 5), xlWorkSheet.Cells(lastrow, 5))
                         .FormulaR1C1 = dado.norteInicial.ToString
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 6), xlWorkSheet.Cells(lastrow, 6))
                         .FormulaR1C1 = dado.esteInicial.ToString
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     lastrow = lastrow + 1
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 1), xlWorkSheet.Cells(lastrow, 1))
                         .FormulaR1C1 = "DC:"
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 2), xlWorkSheet.Cells(lastrow, 2))
                         .FormulaR1C1 = dado.dc.ToString
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 3), xlWorkSheet.Cells(lastrow, 3))
                         .FormulaR1C1 = "CC"
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 4), xlWorkSheet.Cells(lastrow, 4))
                         .FormulaR1C1 = ""
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 5), xlWorkSheet.Cells(lastrow, 5))
                         .FormulaR1C1 = dado.circInicialNorteInicial.ToString
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 6), xlWorkSheet.Cells(lastrow, 6))
                         .FormulaR1C1 = dado.circInicialEsteInicial.ToString
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     lastrow = lastrow + 1
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 1), xlWorkSheet.Cells(lastrow, 1))
                         .FormulaR1C1 = "TC:"
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 2), xlWorkSheet.Cells(lastrow, 2))
                         .FormulaR1C1 = dado.tc.ToString
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 3), xlWorkSheet.Cells(lastrow, 3))
                         .FormulaR1C1 = "CS:"
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 4), xlWorkSheet.Cells(lastrow, 4))
                         .FormulaR1C1 = Util.formataEstacaExibeAlinhHorizontal(oAlignment, dado.estacaFinal)
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 5), xlWorkSheet.Cells(lastrow, 5))
                         .FormulaR1C1 = dado.norteFinal.ToString
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 6), xlWorkSheet.Cells(lastrow, 6))
                         .FormulaR1C1 = dado.esteFinal.ToString
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     lastrow = lastrow + 1
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 1), xlWorkSheet.Cells(lastrow, 1))
                         .FormulaR1C1 = "Azi:"
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 2), xlWorkSheet.Cells(lastrow, 2))
                         .FormulaR1C1 = dado.azimuteInicial.ToString
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 3), xlWorkSheet.Cells(lastrow, 3))
                         .FormulaR1C1 = "VC:"
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 4), xlWorkSheet.Cells(lastrow, 4))
                         .FormulaR1C1 = ""
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 5), xlWorkSheet.Cells(lastrow, 5))
                         .FormulaR1C1 = dado.circInicialNorteFinal.ToString
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 6), xlWorkSheet.Cells(lastrow, 6))
                         .FormulaR1C1 = dado.circInicialEsteFinal.ToString
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     lastrow = lastrow + 1
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 1), xlWorkSheet.Cells(lastrow, 1))
                         .FormulaR1C1 = "Azf:"
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 2), xlWorkSheet.Cells(lastrow, 2))
                         .FormulaR1C1 = dado.azimuteFinal.ToString
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 3), xlWorkSheet.Cells(lastrow, 3))
                         .FormulaR1C1 = ""
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 4), xlWorkSheet.Cells(lastrow, 4))
                         .FormulaR1C1 = ""
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 5), xlWorkSheet.Cells(lastrow, 5))
                         .FormulaR1C1 = ""
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 6), xlWorkSheet.Cells(lastrow, 6))
                         .FormulaR1C1 = ""
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     lastrow = lastrow + 1
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 1), xlWorkSheet.Cells(lastrow, 1))
                         .FormulaR1C1 = "AC:"
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 2), xlWorkSheet.Cells(lastrow, 2))
                         .FormulaR1C1 = dado.ac.ToString
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 3), xlWorkSheet.Cells(lastrow, 3))
                         .FormulaR1C1 = ""
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 4), xlWorkSheet.Cells(lastrow, 4))
                         .FormulaR1C1 = ""
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 5), xlWorkSheet.Cells(lastrow, 5))
                         .FormulaR1C1 = ""
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     With xlWorkSheet.Range(xlWorkSheet.Cells(lastrow, 6), xlWorkSheet.Cells(lastrow, 6))
                         .FormulaR1C1 = ""
-                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                        .HorizontalAlignment = 3
                         .Borders.Color = RGB(0, 0, 0)
                     End With
                     lastrow = lastrow + 1
