@@ -68,7 +68,7 @@ Public Class frmAlinhamentoHorizontal
             ProgressBar.Minimum = 0
             ProgressBar.Maximum = 100
             ProgressBar.Visible = False
-            progressBarLabel.Visible = False
+            progressBarGroup.Visible = False
 
             Call GetCaptions()
             ' There are six columns: the checkbox column, then the five sub-items added per row in
@@ -360,9 +360,9 @@ Public Class frmAlinhamentoHorizontal
             Dim strStatus As String
             Dim lNextRow As Long
 
-            progressBarLabel.Enabled = False
-            progressBarLabel.Enabled = True
-            progressBarLabel.Visible = True
+            progressBarGroup.Enabled = False
+            progressBarGroup.Enabled = True
+            progressBarGroup.Visible = True
             ProgressBar.Visible = True
 
             ' The header is written first. If it fails, nothing is appended and the progress bar
@@ -414,7 +414,7 @@ Public Class frmAlinhamentoHorizontal
             Next
             ProgressBar.Value = 100
             ProgressBar.Visible = False
-            progressBarLabel.Visible = False
+            progressBarGroup.Visible = False
 
             General.OpenFileByDefaultBrowser(g_reportFileName)
         Catch ex As Autodesk.AutoCAD.Runtime.Exception

@@ -68,7 +68,7 @@ Public Class frmAlinhamentoHorizontalComplementar
             ProgressBar.Maximum = 100
 
             ProgressBar.Visible = False
-            progressBarLabel.Visible = False
+            progressBarGroup.Visible = False
 
             GetCaptions()
 
@@ -429,10 +429,10 @@ Public Class frmAlinhamentoHorizontalComplementar
 
 
             ' Toggling Enabled off and on before showing the progress group repaints it.
-            progressBarLabel.Enabled = False
-            progressBarLabel.Enabled = True
+            progressBarGroup.Enabled = False
+            progressBarGroup.Enabled = True
 
-            progressBarLabel.Visible = True
+            progressBarGroup.Visible = True
             ProgressBar.Visible = True
 
             Dim err_Text As String
@@ -488,7 +488,7 @@ Public Class frmAlinhamentoHorizontalComplementar
             ProgressBar.Value = 100
 
             ProgressBar.Visible = False
-            progressBarLabel.Visible = False
+            progressBarGroup.Visible = False
 
             General.OpenFileByDefaultBrowser(g_reportFileName)
 

@@ -77,7 +77,7 @@ Public Class frmAlinhamentoVertical
             ProgressBar.Minimum = 0
             ProgressBar.Maximum = 100
             ProgressBar.Visible = False
-            progressBarLabel.Visible = False
+            progressBarGroup.Visible = False
             ' Must run before the columns are added, because the column headers are read from
             ' sCaptionArr.
             GetCaptions()
@@ -456,9 +456,9 @@ Public Class frmAlinhamentoVertical
             ' infinity rather than an error, and the loop writes no profile.
             rIncremento = 90 / nChecados
 
-            progressBarLabel.Enabled = False
-            progressBarLabel.Enabled = True
-            progressBarLabel.Visible = True
+            progressBarGroup.Enabled = False
+            progressBarGroup.Enabled = True
+            progressBarGroup.Visible = True
             ProgressBar.Visible = True
 
             'cria o cabeçalho do documento
@@ -514,7 +514,7 @@ Public Class frmAlinhamentoVertical
 
             ProgressBar.Value = 100
             ProgressBar.Visible = False
-            progressBarLabel.Visible = False
+            progressBarGroup.Visible = False
 
             General.OpenFileByDefaultBrowser(g_reportFileName)
 

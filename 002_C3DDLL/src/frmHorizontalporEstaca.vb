@@ -100,7 +100,7 @@ Public Class frmHorizontalporEstaca
             ProgressBar.Minimum = 0
             ProgressBar.Maximum = 100
             ProgressBar.Visible = False
-            progressBarLabel.Visible = False
+            progressBarGroup.Visible = False
 
             Call GetCaptions()
 
@@ -447,9 +447,9 @@ Public Class frmHorizontalporEstaca
             ' checked rows each adds 22.5. If none are checked the division gives infinity, but no
             ' row reaches the increment.
             Dim xIncrement As Single = 90 / checkCount
-            progressBarLabel.Enabled = False
-            progressBarLabel.Enabled = True
-            progressBarLabel.Visible = True
+            progressBarGroup.Enabled = False
+            progressBarGroup.Enabled = True
+            progressBarGroup.Visible = True
             ProgressBar.Visible = True
             Dim sMensagem As String
             ' A non-empty result is an error message, and nothing more is written.
@@ -506,7 +506,7 @@ Public Class frmHorizontalporEstaca
 
             ProgressBar.Value = 100
             ProgressBar.Visible = False
-            progressBarLabel.Visible = False
+            progressBarGroup.Visible = False
             General.OpenFileByDefaultBrowser(g_reportFileName)
 
         Catch eExcept As Autodesk.AutoCAD.Runtime.Exception

@@ -98,7 +98,7 @@ Public Class frmVerticalporEstaca
             ProgressBar.Minimum = 0
             ProgressBar.Maximum = 100
             ProgressBar.Visible = False
-            progressBarLabel.Visible = False
+            progressBarGroup.Visible = False
 
             GetCaptions()
 
@@ -472,9 +472,9 @@ Public Class frmVerticalporEstaca
             ValeIncrement = CSng(90.0 / nCount)
 
             ' Show the Progress Bar
-            progressBarLabel.Enabled = False
-            progressBarLabel.Enabled = True
-            progressBarLabel.Visible = True
+            progressBarGroup.Enabled = False
+            progressBarGroup.Enabled = True
+            progressBarGroup.Visible = True
             ProgressBar.Visible = True
 
             ' Write the Report Header
@@ -534,7 +534,7 @@ Public Class frmVerticalporEstaca
             ' Close the Progress Bar
             ProgressBar.Value = 100
             ProgressBar.Visible = False
-            progressBarLabel.Visible = False
+            progressBarGroup.Visible = False
 
             ' The report opens only after every checked profile has been appended. Any earlier
             ' failure leaves the bar visible and the file unopened.

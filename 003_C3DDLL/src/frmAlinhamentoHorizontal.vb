@@ -93,7 +93,7 @@ Partial Public Class frmAlinhamentoHorizontal
             ProgressBar.Minimum = 0
             ProgressBar.Maximum = 100
             ProgressBar.Visible = False
-            progressBarLabel.Visible = False
+            progressBarGroup.Visible = False
             ' Column headers must be added before FillGrid, because each row fills six columns.
             GetCaptions()
             ListView.Columns.Add(sCaptionArr(0), 40, HorizontalAlignment.Left)
@@ -375,9 +375,9 @@ Partial Public Class frmAlinhamentoHorizontal
             ' each step is 12.857; the Integer Value rounds each step up to 13, giving 10 + 6 × 13
             ' = 88, then 100.857, which the cap below holds at 100.
             nProgIncr = 90 / nCount
-            progressBarLabel.Enabled = False
-            progressBarLabel.Enabled = True
-            progressBarLabel.Visible = True
+            progressBarGroup.Enabled = False
+            progressBarGroup.Enabled = True
+            progressBarGroup.Visible = True
             ProgressBar.Visible = True
             Dim retErr As String
 
@@ -426,7 +426,7 @@ Partial Public Class frmAlinhamentoHorizontal
             Next
             ProgressBar.Value = 100
             ProgressBar.Visible = False
-            progressBarLabel.Visible = False
+            progressBarGroup.Visible = False
 
             ' Opens the finished report with the program associated with its file type.
             General.OpenFileByDefaultBrowser(g_reportFileName)

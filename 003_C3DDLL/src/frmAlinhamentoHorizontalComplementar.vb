@@ -84,7 +84,7 @@ Partial Public Class frmAlinhamentoHorizontalComplementar
                 ProgressBar.Minimum = 0
                 ProgressBar.Maximum = 100
                 ProgressBar.Visible = False
-                progressBarLabel.Visible = False
+                progressBarGroup.Visible = False
 
                 ' Must run before the columns are added, since they take their headers from
                 ' sCaptionArr.
@@ -454,9 +454,9 @@ Partial Public Class frmAlinhamentoHorizontalComplementar
                 Dim ValRet As String
                 Dim nIndex As Long
 
-                progressBarLabel.Enabled = False
-                progressBarLabel.Enabled = True
-                progressBarLabel.Visible = True
+                progressBarGroup.Enabled = False
+                progressBarGroup.Enabled = True
+                progressBarGroup.Visible = True
                 ProgressBar.Visible = True
 
                 ' A non-empty return is an error message, and no alignment is appended after it.
@@ -507,7 +507,7 @@ Partial Public Class frmAlinhamentoHorizontalComplementar
                 Next
                 ProgressBar.Value = 100
                 ProgressBar.Visible = False
-                progressBarLabel.Visible = False
+                progressBarGroup.Visible = False
                 General.OpenFileByDefaultBrowser(g_reportFileName)
             End If
         Catch ae As Autodesk.AutoCAD.Runtime.Exception

@@ -32,7 +32,7 @@ Partial Class frmAlinhamentoVertical
         Me.StartStaEdit = New System.Windows.Forms.TextBox()
         Me.Label13 = New System.Windows.Forms.Label()
         Me.Label12 = New System.Windows.Forms.Label()
-        Me.progressBarLabel = New System.Windows.Forms.GroupBox()
+        Me.progressBarGroup = New System.Windows.Forms.GroupBox()
         Me.ProgressBar = New System.Windows.Forms.ProgressBar()
         Me.ExecuteButton = New System.Windows.Forms.Button()
         Me.CancelButton = New System.Windows.Forms.Button()
@@ -41,7 +41,7 @@ Partial Class frmAlinhamentoVertical
         Me.GroupBox1 = New System.Windows.Forms.GroupBox()
         Me.ListView = New System.Windows.Forms.ListView()
         Me.Frame3.SuspendLayout()
-        Me.progressBarLabel.SuspendLayout()
+        Me.progressBarGroup.SuspendLayout()
         Me.GroupBox1.SuspendLayout()
         Me.SuspendLayout()
         '
@@ -153,15 +153,15 @@ Partial Class frmAlinhamentoVertical
         Me.Label12.TabIndex = 0
         Me.Label12.Text = "Estaca Inicial:"
         '
-        'progressBarLabel
+        'progressBarGroup
         '
-        Me.progressBarLabel.Controls.Add(Me.ProgressBar)
-        Me.progressBarLabel.Location = New System.Drawing.Point(13, 401)
-        Me.progressBarLabel.Name = "progressBarLabel"
-        Me.progressBarLabel.Size = New System.Drawing.Size(227, 46)
-        Me.progressBarLabel.TabIndex = 5
-        Me.progressBarLabel.TabStop = False
-        Me.progressBarLabel.Text = "Criando Relatório..."
+        Me.progressBarGroup.Controls.Add(Me.ProgressBar)
+        Me.progressBarGroup.Location = New System.Drawing.Point(13, 401)
+        Me.progressBarGroup.Name = "progressBarGroup"
+        Me.progressBarGroup.Size = New System.Drawing.Size(227, 46)
+        Me.progressBarGroup.TabIndex = 5
+        Me.progressBarGroup.TabStop = False
+        Me.progressBarGroup.Text = "Criando Relatório..."
         '
         'ProgressBar
         '
@@ -243,7 +243,7 @@ Partial Class frmAlinhamentoVertical
         Me.Controls.Add(Me.HelpButton)
         Me.Controls.Add(Me.CancelButton)
         Me.Controls.Add(Me.ExecuteButton)
-        Me.Controls.Add(Me.progressBarLabel)
+        Me.Controls.Add(Me.progressBarGroup)
         Me.Controls.Add(Me.Frame3)
         Me.Controls.Add(Me.Label15)
         Me.MaximizeBox = False
@@ -253,7 +253,7 @@ Partial Class frmAlinhamentoVertical
         Me.Text = "Alinhamento Vertical"
         Me.Frame3.ResumeLayout(False)
         Me.Frame3.PerformLayout()
-        Me.progressBarLabel.ResumeLayout(False)
+        Me.progressBarGroup.ResumeLayout(False)
         Me.GroupBox1.ResumeLayout(False)
         Me.ResumeLayout(False)
         Me.PerformLayout()
@@ -267,7 +267,7 @@ Partial Class frmAlinhamentoVertical
     Friend WithEvents Label7 As System.Windows.Forms.Label
     Friend WithEvents EndStaEdit As System.Windows.Forms.TextBox
     Friend WithEvents StartStaEdit As System.Windows.Forms.TextBox
-    Friend WithEvents progressBarLabel As System.Windows.Forms.GroupBox
+    Friend WithEvents progressBarGroup As System.Windows.Forms.GroupBox
     Friend WithEvents ProgressBar As System.Windows.Forms.ProgressBar
     Friend WithEvents ExecuteButton As System.Windows.Forms.Button
     Friend WithEvents CancelButton As System.Windows.Forms.Button

@@ -75,7 +75,7 @@ Public Class frmHorizontalporEstaca
             ProgressBar.Minimum = 0
             ProgressBar.Maximum = 100
             ProgressBar.Visible = False
-            progressBarLabel.Visible = False
+            progressBarGroup.Visible = False
             GetCaptions()
 
             ' All six columns must exist before FillGrid, because each row gets five subitems
@@ -375,9 +375,9 @@ Public Class frmHorizontalporEstaca
             Dim valIncrement As Single = CType(90 / (alignCount), Single)
 
 
-            progressBarLabel.Enabled = False
-            progressBarLabel.Enabled = True
-            progressBarLabel.Visible = True
+            progressBarGroup.Enabled = False
+            progressBarGroup.Enabled = True
+            progressBarGroup.Visible = True
             ProgressBar.Visible = True
 
 
@@ -425,7 +425,7 @@ Public Class frmHorizontalporEstaca
 
 
             ProgressBar.Visible = False
-            progressBarLabel.Visible = False
+            progressBarGroup.Visible = False
 
             General.OpenFileByDefaultBrowser(g_reportFileName)
 

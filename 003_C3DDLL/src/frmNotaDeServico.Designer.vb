@@ -49,7 +49,7 @@ Partial Class frmNotaDeServico
         Me.Label5 = New System.Windows.Forms.Label()
         Me.Label6 = New System.Windows.Forms.Label()
         Me.Label8 = New System.Windows.Forms.Label()
-        Me.progressBarLabel = New System.Windows.Forms.GroupBox()
+        Me.progressBarGroup = New System.Windows.Forms.GroupBox()
         Me.ProgressBar = New System.Windows.Forms.ProgressBar()
         Me.ExecuteButton = New System.Windows.Forms.Button()
         Me.CancelButton = New System.Windows.Forms.Button()
@@ -59,7 +59,7 @@ Partial Class frmNotaDeServico
         Me.GroupBox2.SuspendLayout()
         Me.Frame3.SuspendLayout()
         Me.GroupBox3.SuspendLayout()
-        Me.progressBarLabel.SuspendLayout()
+        Me.progressBarGroup.SuspendLayout()
         Me.SuspendLayout()
         '
         'Label15
@@ -354,15 +354,15 @@ Partial Class frmNotaDeServico
         Me.TituloProjetoEdit.Size = New System.Drawing.Size(389, 21)
         Me.TituloProjetoEdit.TabIndex = 26
         '
-        'progressBarLabel
+        'progressBarGroup
         '
-        Me.progressBarLabel.Controls.Add(Me.ProgressBar)
-        Me.progressBarLabel.Location = New System.Drawing.Point(13, 521)
-        Me.progressBarLabel.Name = "progressBarLabel"
-        Me.progressBarLabel.Size = New System.Drawing.Size(227, 46)
-        Me.progressBarLabel.TabIndex = 27
-        Me.progressBarLabel.TabStop = False
-        Me.progressBarLabel.Text = "Criando Relatório..."
+        Me.progressBarGroup.Controls.Add(Me.ProgressBar)
+        Me.progressBarGroup.Location = New System.Drawing.Point(13, 521)
+        Me.progressBarGroup.Name = "progressBarGroup"
+        Me.progressBarGroup.Size = New System.Drawing.Size(227, 46)
+        Me.progressBarGroup.TabIndex = 27
+        Me.progressBarGroup.TabStop = False
+        Me.progressBarGroup.Text = "Criando Relatório..."
         '
         'ProgressBar
         '
@@ -419,7 +419,7 @@ Partial Class frmNotaDeServico
         Me.Controls.Add(Me.HelpButton)
         Me.Controls.Add(Me.CancelButton)
         Me.Controls.Add(Me.ExecuteButton)
-        Me.Controls.Add(Me.progressBarLabel)
+        Me.Controls.Add(Me.progressBarGroup)
         Me.Controls.Add(Me.Frame3)
         Me.Controls.Add(Me.Label15)
         Me.MaximizeBox = False
@@ -434,7 +434,7 @@ Partial Class frmNotaDeServico
         Me.Frame3.PerformLayout()
         Me.GroupBox3.ResumeLayout(False)
         Me.GroupBox3.PerformLayout()
-        Me.progressBarLabel.ResumeLayout(False)
+        Me.progressBarGroup.ResumeLayout(False)
         Me.ResumeLayout(False)
         Me.PerformLayout()
 
@@ -466,7 +466,7 @@ Partial Class frmNotaDeServico
     Friend WithEvents Label5 As System.Windows.Forms.Label
     Friend WithEvents Label6 As System.Windows.Forms.Label
     Friend WithEvents Label8 As System.Windows.Forms.Label
-    Friend WithEvents progressBarLabel As System.Windows.Forms.GroupBox
+    Friend WithEvents progressBarGroup As System.Windows.Forms.GroupBox
     Friend WithEvents ProgressBar As System.Windows.Forms.ProgressBar
     Friend WithEvents ExecuteButton As System.Windows.Forms.Button
     Friend WithEvents CancelButton As System.Windows.Forms.Button

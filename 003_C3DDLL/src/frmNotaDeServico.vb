@@ -43,7 +43,7 @@ Public Class frmNotaDeServico
             ProgressBar.Minimum = 0
             ProgressBar.Maximum = 100
             ProgressBar.Visible = False
-            progressBarLabel.Visible = False
+            progressBarGroup.Visible = False
 
             ' The drawing job has no report file; the table job has no title-block fields, and
             ' the buttons move up over their frame.
@@ -60,7 +60,7 @@ Public Class frmNotaDeServico
             Else
                 Me.Text = "Nota de Serviço-Tabela"
                 Dim desloc As Integer = GroupBox3.Height + 7
-                progressBarLabel.Top = progressBarLabel.Top - desloc
+                progressBarGroup.Top = progressBarGroup.Top - desloc
                 ExecuteButton.Top = ExecuteButton.Top - desloc
                 CancelButton.Top = CancelButton.Top - desloc
                 HelpButton.Top = HelpButton.Top - desloc
@@ -189,7 +189,7 @@ Public Class frmNotaDeServico
             Dim start_sta As Double = CDbl(Util.valorEstaca(StartStaEdit.Text, oBaseline.Alignment))
             Dim end_sta As Double = CDbl(Util.valorEstaca(EndStaEdit.Text, oBaseline.Alignment))
 
-            Me.progressBarLabel.Visible = True
+            Me.progressBarGroup.Visible = True
             Me.ProgressBar.Visible = True
 
             If g_desenho Then
@@ -217,7 +217,7 @@ Public Class frmNotaDeServico
 
             Me.ProgressBar.Value = 100
             Me.ProgressBar.Visible = False
-            Me.progressBarLabel.Visible = False
+            Me.progressBarGroup.Visible = False
             If Not g_desenho Then OpenFileByDefaultBrowser(g_reportFileName)
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(ex.Message)

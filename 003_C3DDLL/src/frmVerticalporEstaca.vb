@@ -97,7 +97,7 @@ Public Class frmVerticalporEstaca
             ProgressBar.Minimum = 0
             ProgressBar.Maximum = 100
             ProgressBar.Visible = False
-            progressBarLabel.Visible = False
+            progressBarGroup.Visible = False
             GetCaptions()
 
             ListView.Columns.Add(sCaptionArr(0), 40, HorizontalAlignment.Left)
@@ -490,11 +490,11 @@ Public Class frmVerticalporEstaca
             ' The header takes the first 10% and the checked profiles share the other 90%. For
             ' example, 7 checked gives about 12.86 each.
             increment = 90 / totalnc
-            progressBarLabel.Enabled = False
+            progressBarGroup.Enabled = False
 
 
-            progressBarLabel.Enabled = True
-            progressBarLabel.Visible = True
+            progressBarGroup.Enabled = True
+            progressBarGroup.Visible = True
             ProgressBar.Visible = True
 
             strErr = ReportWriter.WriteReportHeader(g_reportFileName, "VERTICALPORESTACA", "")
@@ -559,7 +559,7 @@ Public Class frmVerticalporEstaca
 
             ProgressBar.Value = 100
             ProgressBar.Visible = False
-            progressBarLabel.Visible = False
+            progressBarGroup.Visible = False
 
 
             '---------------------------------------------------------------------------------------------
