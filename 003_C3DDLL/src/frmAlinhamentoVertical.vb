@@ -57,7 +57,7 @@ Public Class frmAlinhamentoVertical
             ProgressBar.Minimum = 0
             ProgressBar.Maximum = 100
             ProgressBar.Visible = False
-            progressBarLabel.Visible = False
+            progressBarGroup.Visible = False
 
             GetCaptions()
 
@@ -196,13 +196,7 @@ Public Class frmAlinhamentoVertical
 
     Private Sub HelpButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles HelpButton.Click
         Try
-            Dim Lngvalue As Long
-            Dim S As String
-
-            Lngvalue = 0
-            S = getReportsHelpFile()
-
-            ReportsHH_hWnd = ReportsHtmlHelp(Lngvalue, S, HH_HELP_CONTEXT, IDH_AECC_REPORTS_CREATE_PVI_STATION_AND_CURVE_REPORT)
+            ReportsHH_hWnd = ReportsHtmlHelp(0, getReportsHelpFile(), HH_HELP_CONTEXT, IDH_AECC_REPORTS_CREATE_PVI_STATION_AND_CURVE_REPORT)
 
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(ex.Message)
@@ -386,9 +380,9 @@ Public Class frmAlinhamentoVertical
             ' profiles, e.g. 3 profiles gives 30 each. With none checked this is infinity, but it
             ' is never added because only checked items advance the bar.
             prog_increment = 90.0 / tot_profiles
-            Me.progressBarLabel.Enabled = False
-            Me.progressBarLabel.Enabled = True
-            Me.progressBarLabel.Visible = True
+            Me.progressBarGroup.Enabled = False
+            Me.progressBarGroup.Enabled = True
+            Me.progressBarGroup.Visible = True
             Me.ProgressBar.Visible = True
 
             reportStatus = WriteReportHeader(g_reportFileName, "ALINHAMENTOVERTICAL", "")
@@ -437,7 +431,7 @@ Public Class frmAlinhamentoVertical
             Next
             Me.ProgressBar.Value = 100
             Me.ProgressBar.Visible = False
-            Me.progressBarLabel.Visible = False
+            Me.progressBarGroup.Visible = False
             OpenFileByDefaultBrowser(g_reportFileName)
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(ex.Message)
